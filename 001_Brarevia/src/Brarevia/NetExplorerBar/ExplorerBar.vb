@@ -24,7 +24,7 @@ Public Class ExplorerBar
     Private _groupCacheScroolar As Hashtable = New Hashtable
     Private _keyItem As Object = Nothing
     Private _focusSource As FocusSource = FocusSource.None
-    Private _autoScroller As AutoScroller
+    Private _autoScroller As App.Toggles.ExplorerBarMessageFilter
     Private _lgColor As Color = Color.FromKnownColor(KnownColor.ControlLightLight)
     Private _lgEnable As Boolean = False
     Private _lgMode As LinearGradientMode = LinearGradientMode.Horizontal
@@ -68,7 +68,7 @@ Public Class ExplorerBar
         ' this call is required by the Windows Form Designer.
         InitializeComponent()
 
-        _autoScroller = New AutoScroller(Me)
+        _autoScroller = New App.Toggles.ExplorerBarMessageFilter(Me)
 
         ' Add any initialization after the InitializeComponent() call
         _mainContainer = New ExplorerBarGroups(Me)
@@ -104,7 +104,7 @@ Public Class ExplorerBar
         If _keyItem Is Nothing Then
             Dim oeg As Object = _groupCacheParent.Item(panel)
             If TypeOf oeg Is ExplorerBarItem Then
-                Dim foc As Object = Me.Focused
+                Dim foc As Object = oeg
                 xo = Me.FirstItem(foc, CheckFocus)
             Else
                 xo = Me.FirstItem(CheckFocus)
@@ -1477,7 +1477,7 @@ Public Class ExplorerBar
 
 #Region " Event handler method"
 
-    Private Sub ParentStructureChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub ParentStructureChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
         Call CleanResource()
     End Sub
 

@@ -49,6 +49,48 @@ Namespace Brarevia.NetExplorerBar
         Private m_ToolTipText As String
 
         ''' <summary>
+        ''' Only a blank item is marked for layout, so only it gets the numbered default text when
+        ''' it is inserted into a collection.
+        ''' </summary>
+        Public Sub New()
+            Me.New(ExplorerBarItemTypeEnum.Label, "", "", Nothing)
+            _layoutDirty = True
+        End Sub
+        Public Sub New(ByVal sText As String)
+            Me.New(ExplorerBarItemTypeEnum.Label, sText, "", Nothing)
+        End Sub
+        Public Sub New(ByVal sText As String, ByVal sKey As String)
+            Me.New(ExplorerBarItemTypeEnum.Label, sText, sKey, Nothing)
+        End Sub
+        Public Sub New(ByVal sText As String, ByVal sKey As String, ByVal oImage As Image)
+            Me.New(ExplorerBarItemTypeEnum.Label, sText, sKey, oImage)
+        End Sub
+        Public Sub New(ByVal eItemType As ExplorerBarItemTypeEnum)
+            Me.New(eItemType, "", "", Nothing)
+        End Sub
+        Public Sub New(ByVal eItemType As ExplorerBarItemTypeEnum, ByVal sText As String)
+            Me.New(eItemType, sText, "", Nothing)
+        End Sub
+        Public Sub New(ByVal eItemType As ExplorerBarItemTypeEnum, ByVal sText As String, ByVal sKey As String)
+            Me.New(eItemType, sText, sKey, Nothing)
+        End Sub
+        Public Sub New(ByVal eItemType As ExplorerBarItemTypeEnum, ByVal sText As String, ByVal sKey As String, ByVal oImage As Image)
+            ' The fields start at the values that the properties' DefaultValue attributes state.
+            m_Text = ""
+            m_Key = ""
+            m_ToolTipText = ""
+            m_ImageSize = New Size(16, 16)
+            m_ForeColor = Color.FromKnownColor(KnownColor.ControlText)
+            m_HighlightColor = Color.FromKnownColor(KnownColor.Window)
+            m_Enabled = True
+            m_ItemType = ExplorerBarItemTypeEnum.Label
+            Me.ItemType = eItemType
+            Me.Text = sText
+            Me.Key = sKey
+            Me.Image = oImage
+        End Sub
+
+        ''' <summary>
         ''' A size or font change in the hosted control changes the row height, so the bar lays out
         ''' again.
         ''' </summary>
@@ -275,13 +317,13 @@ Namespace Brarevia.NetExplorerBar
         Public Function Group() As ExplorerBarGroup
             If (Not m_ExplorerBar Is Nothing) Then
 
-                Return m_ExplorerBar.GetItemGroup(Me)
+                Return m_ExplorerBar.GroupFromItem(Me)
             End If
 
             Return Nothing
 
         End Function
-        Friend Function IsHit(ByVal pt As System.Drawing.Point) As Boolean
+        Friend Function ContainsPoint(ByVal pt As System.Drawing.Point) As Boolean
 
             '//Returns whether the item wast hit
 
@@ -379,7 +421,7 @@ Namespace Brarevia.NetExplorerBar
 
         End Sub
         Friend Sub DrawItem(ByVal dp As DrawParams)
-            ' Stores the painted position so that IsHit and the control placement use the last
+            ' Stores the painted position so that ContainsPoint and the control placement use the last
             ' drawn top.
             Me.m_nTop = dp.Top
             If (Me.m_ItemType = ExplorerBarItemTypeEnum.Control) Then
@@ -1253,7 +1295,7 @@ Namespace Brarevia.NetExplorerBar
             End Set
         End Property
 
-        Private Sub OnDisposed(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub OnDisposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
             ReleaseAllData()
         End Sub
 

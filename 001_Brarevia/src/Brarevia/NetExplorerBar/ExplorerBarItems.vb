@@ -101,7 +101,7 @@ Namespace Brarevia.NetExplorerBar
             Return oExplorerBar
         End Function
 
-        Friend Function FindFirstFocusable() As ExplorerBarItem
+        Friend Function GetFirstItem() As ExplorerBarItem
             Dim oFind As ExplorerBarItem = Nothing
             Dim i As Integer
 
@@ -118,7 +118,7 @@ Namespace Brarevia.NetExplorerBar
             Return oFind
         End Function
 
-        Friend Function FindLastFocusable() As ExplorerBarItem
+        Friend Function GetLastItem() As ExplorerBarItem
             Dim oFind As ExplorerBarItem = Nothing
             Dim i As Integer
 

@@ -234,7 +234,7 @@ Namespace Brarevia.NetExplorerBar
                     Arrow = ControlPaint.Light(background)
                 End If
 
-                Using Image As Bitmap = ScrollbarArrowImage(ExplorerBarHost.Resources.ScrollBarArrow, Color.White, background, Color.Black, Arrow)
+                Using Image As Bitmap = ScrollbarArrowImage(App.Toggles.ImageResources.ScrollBarArrow, Color.White, background, Color.Black, Arrow)
                     Dim xImage As Integer = (rect.Width \ 2) - (Image.Width \ 2)
                     Dim yImage As Integer = (rect.Height \ 2) - (Image.Height \ 2)
                     g.DrawImage(Image, xImage, yImage)
@@ -438,6 +438,54 @@ Namespace Brarevia.NetExplorerBar
         End Sub
 
         ''' <summary>
+        ''' Lays out both arrows, the track and the thumb along the bar's axis from the current
+        ''' size, range and value. The value is left as it is; only the thumb's pixels follow it.
+        ''' A bar too short for both arrows, such as one of zero size before its handle exists,
+        ''' gets an empty track and thumb.
+        ''' </summary>
+        Private Sub ReCalc()
+            Dim vertical As Boolean = (SmTrackBarOrientation = Orientation.Vertical)
+            Dim length As Integer = If(vertical, Me.Height, Me.Width)
+            Dim thickness As Integer = If(vertical, Me.Width, Me.Height)
+            Dim button As Integer = If(vertical, cTotalButtonHeight, cTotalButtonWidth)
+            Dim thumb As Integer = Math.Max(0, ThumbSizeFromRangeAndClientSize())
+
+            If vertical Then
+                cThumbHeight = thumb
+            Else
+                cThumbWidth = thumb
+            End If
+            ' For example, Height 200 with 17 px buttons and a 17 px thumb gives a track from 17
+            ' to 182, and the thumb's leading edge moves between 17 and 166.
+            cThumbTop = button
+            cThumbBottom = Math.Max(cThumbTop, length - button - thumb)
+            cTrackBottom = Math.Max(cThumbTop, length - button) - 1
+
+            Dim track As Integer = Math.Max(0, length - 2 * button)
+            Dim far As Integer = Math.Max(0, length - button)
+            Dim cross As Integer = Math.Max(0, thickness - 2)
+            Dim thumbPos As Integer = ThumbPosFromScrollPos()
+
+            If vertical Then
+                cNearArrowRect = New Rectangle(0, 0, thickness, button)
+                cFarArrowRect = New Rectangle(0, far, thickness, button)
+                cTrackRect = New Rectangle(0, button, thickness, track)
+                cThumbRect = New Rectangle(1, thumbPos, cross, thumb)
+                cNearOutRect.X = 1
+                cNearOutRect.Width = cross
+            Else
+                cNearArrowRect = New Rectangle(0, 0, button, thickness)
+                cFarArrowRect = New Rectangle(far, 0, button, thickness)
+                cTrackRect = New Rectangle(button, 0, track, thickness)
+                cThumbRect = New Rectangle(thumbPos, 1, thumb, cross)
+                cNearOutRect.Y = 1
+                cNearOutRect.Height = cross
+            End If
+
+            Me.Invalidate()
+        End Sub
+
+        ''' <summary>
         ''' Draws one arrow button. The unrotated image serves the far arrow of a vertical bar; the
         ''' near arrow is the same image turned 180°. For a horizontal bar, the image is turned 90°
         ''' or 270°.
@@ -603,7 +651,7 @@ Namespace Brarevia.NetExplorerBar
             End Using
 
             If Me.Enabled Then
-                Using img As Image = ScrollbarArrowImage(ExplorerBarHost.Resources.ScrollBarGrip, Color.White, ControlPaint.LightLight(baseColor), Color.Black, ControlPaint.Dark(baseColor))
+                Using img As Image = ScrollbarArrowImage(App.Toggles.ImageResources.ScrollBarGrip, Color.White, ControlPaint.LightLight(baseColor), Color.Black, ControlPaint.Dark(baseColor))
                     Dim r As Rectangle = rect
 
                     If SmTrackBarOrientation = Orientation.Horizontal Then
@@ -666,7 +714,7 @@ Namespace Brarevia.NetExplorerBar
 
         Protected Overrides Sub OnEnter(ByVal e As System.EventArgs)
             MyBase.OnEnter(e)
-            License.Validate()
+            License.ReviewLicense()
         End Sub
 
         Protected Overrides Sub OnHandleCreated(ByVal e As EventArgs)
