@@ -368,10 +368,10 @@ Namespace Brarevia.NetExplorerBar
         ''' 100 = 150. 201 and 100 also give 150, because \ truncates.
         ''' </summary>
         Private Function BlendColor(ByVal standargColor As Color, ByVal mixColor As Color) As Color
-            Dim red As Integer = mixColor.R - standargColor.R
-            Dim green As Integer = mixColor.G - standargColor.G
-            Dim blue As Integer = mixColor.B - standargColor.B
-            Dim alpha As Integer = mixColor.A - standargColor.A
+            Dim red As Integer = CInt(mixColor.R) - standargColor.R
+            Dim green As Integer = CInt(mixColor.G) - standargColor.G
+            Dim blue As Integer = CInt(mixColor.B) - standargColor.B
+            Dim alpha As Integer = CInt(mixColor.A) - standargColor.A
 
             alpha = Math.Abs(alpha) \ 2 + Math.Min(mixColor.A, standargColor.A)
             red = Math.Abs(red) \ 2 + Math.Min(mixColor.R, standargColor.R)
