@@ -8,7 +8,7 @@ Class ShapeBounds
 	Dim _height As Integer
 	Friend Sub New(oShape As Object)
 		_target = oShape
-		If TypeName(oShape) = b.i("TABpAG4AZQBTAGgAYQBwAGUA") Then
+		If TypeName(oShape) = a.k("TABpAG4AZQBTAGgAYQBwAGUA") Then
 			_left = oShape.X1
 			_top = oShape.Y1
 			_width = oShape.X2

@@ -116,7 +116,7 @@ Namespace Brarevia.NetResize
         Public Function FindShape(ByVal oShape As Object) As ControlShape
             If Not Me.OriginalShapes Is Nothing Then
                 For Each obj As ControlShape In Me.OriginalShapes
-                    If obj.OriginalShape Is oShape Then
+                    If obj.Shape Is oShape Then
                         Return obj
                     End If
                 Next
