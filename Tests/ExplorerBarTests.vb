@@ -226,6 +226,39 @@ Public Class ExplorerBarTests
     End Sub
 
     <Fact>
+    Public Sub ShiftTabAndTabFromAHostedControlFindTheNeighbouringItems()
+        Dim bar As ExplorerBar = Filled(New ExplorerBar(), "A", "B")
+        bar.Groups("A").Items.Add(ExplorerBarItemTypeEnum.Control)
+        bar.Groups("A").Items(2).Control = New TextBox()
+        Dim panels As ExplorerBarHost.ExplorerBarPanel() = bar.Controls.OfType(Of ExplorerBarHost.ExplorerBarPanel)().ToArray()
+        Assert.True(bar.ProcessNavigationKey(panels(1), Keys.Tab))
+        Assert.True(bar.Groups("B").Focused)
+        Assert.True(bar.ProcessNavigationKey(panels(0), Keys.Tab Or Keys.Shift))
+        Assert.True(bar.Groups("A").Items(2).Focused)
+        bar.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ItemTypeRules()
+        Dim bar As ClickableBar = CType(Filled(New ClickableBar(), "A"), ClickableBar)
+        Dim items As ExplorerBarItems = bar.Groups("A").Items
+        items.Add(ExplorerBarItemTypeEnum.LinkLabel, "off", "off")
+        items("off").Enabled = False
+        items.Add("-")
+        Dim clicks As Integer = 0
+        AddHandler bar.ItemClick, Sub(s, e) clicks += 1
+        Using f As Form = ShowForm(bar)
+            bar.ClickOn(items("off"))
+            Assert.Equal(0, clicks)
+            Assert.Equal(ExplorerBarItemTypeEnum.Separator, items(3).ItemType)
+            items(3).Text = "text"
+            items(3).Image = New Bitmap(4, 4)
+            Assert.Equal("", items(3).Text)
+            Assert.Null(items(3).Image)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DisposedBarReleasesItsGroups()
         Dim bar As ExplorerBar = Filled(New ExplorerBar(), "A")
         Dim group As ExplorerBarGroup = bar.Groups(0)

@@ -80,3 +80,19 @@ Friend Class ClickableBar
         ClickAt(PointOf(Me, target))
     End Sub
 End Class
+
+''' <summary>A scroll bar that a test presses and drags as the mouse would.</summary>
+Friend Class PressableScrollBar
+    Inherits ScrollBar
+
+    Friend Sub Press(ByVal x As Integer, ByVal y As Integer)
+        OnMouseDown(New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
+        OnMouseUp(New MouseEventArgs(MouseButtons.Left, 1, x, y, 0))
+    End Sub
+
+    Friend Sub Drag(ByVal x As Integer, ByVal fromY As Integer, ByVal toY As Integer)
+        OnMouseDown(New MouseEventArgs(MouseButtons.Left, 1, x, fromY, 0))
+        OnMouseMove(New MouseEventArgs(MouseButtons.Left, 0, x, toY, 0))
+        OnMouseUp(New MouseEventArgs(MouseButtons.Left, 1, x, toY, 0))
+    End Sub
+End Class
