@@ -1,10 +1,3 @@
-Option Compare Text
-
-Imports System.Collections.Generic
-Imports System.ComponentModel
-Imports System.Drawing
-Imports System.Windows.Forms
-
 Namespace Brarevia.NetResize
     ''' <summary>
     ''' Scales the bounds and fonts of the controls on ParentForm as the form is resized. Every
