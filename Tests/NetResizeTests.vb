@@ -1,6 +1,3 @@
-Imports System.Collections.Generic
-Imports System.Linq
-Imports System.Reflection
 Imports Brarevia.NetResize
 
 ''' <summary>
