@@ -140,8 +140,9 @@ Public Class ExplorerBarTests
     End Sub
 
     <Fact>
-    Public Sub TabAndArrowsMoveTheKeyboardTargetThroughTheHiddenPanel()
-        Dim bar As ExplorerBar = Filled(New ExplorerBar(), "A", "B")
+    Public Sub TabArrowsAndMnemonicsMoveTheKeyboardTargetThroughTheHiddenPanel()
+        Dim bar As ClickableBar = CType(Filled(New ClickableBar(), "A", "B"), ClickableBar)
+        bar.Groups("B").Items.Add(ExplorerBarItemTypeEnum.LinkLabel, "&Open")
         Dim clicked As New List(Of String)
         AddHandler bar.ItemClick, Sub(s, e) clicked.Add(e.Item.Text)
         Using f As Form = ShowForm(bar)
@@ -161,7 +162,9 @@ Public Class ExplorerBarTests
             Assert.True(a.Items(1).Checked)
             Assert.True(bar.ProcessNavigationKey(panel, Keys.Tab Or Keys.Shift))
             Assert.True(a.Focused)
-            Assert.Equal({"A check"}, clicked)
+            Assert.True(bar.Mnemonic("o"c))
+            Assert.True(bar.Groups("B").Items(2).Focused)
+            Assert.Equal({"A check", "&Open"}, clicked)
         End Using
     End Sub
 

@@ -72,6 +72,10 @@ Friend Class ClickableBar
         OnMouseUp(New MouseEventArgs(MouseButtons.Left, 1, pt.X, pt.Y, 0))
     End Sub
 
+    Friend Function Mnemonic(ByVal c As Char) As Boolean
+        Return ProcessMnemonic(c)
+    End Function
+
     Friend Sub Wheel(ByVal delta As Integer)
         OnMouseWheel(New MouseEventArgs(MouseButtons.None, 0, 40, 40, delta))
     End Sub
