@@ -16,6 +16,10 @@ Public Class ScrollBarTests
         Dim events As New List(Of ScrollEventArgs)
         Dim bar As PressableScrollBar = Shown(events)
         Using f As Form = bar.FindForm()
+            ' Paints its arrows and grip from the library's own placeholder art.
+            Using bmp As New Bitmap(bar.Width, bar.Height)
+                bar.DrawToBitmap(bmp, bar.ClientRectangle)
+            End Using
             bar.Position = 50
             Assert.Equal(ScrollEventType.ThumbPosition, events.Last().Type)
             bar.Press(5, bar.Height - 5)

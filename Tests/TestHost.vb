@@ -17,9 +17,6 @@ Friend Module TestHost
             NoticeCloser.Start()
             ' Without a handler, Mono ends the application on an exception in a paint.
             AddHandler Application.ThreadException, Sub(s, e) PaintErrors.Add(e.Exception)
-            ' The scroll bar's arrow and grip bitmaps are hidden resources that can't be found;
-            ' without them its paint fails and Mono puts a red cross in its place.
-            GetType(App.Toggles.ImageResources).GetField("resourceMan", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, New BlankImages())
         End If
         Dim f As New Form With {.ClientSize = New Size(300, 400), .StartPosition = FormStartPosition.Manual}
         f.Controls.AddRange(controls)
@@ -52,15 +49,6 @@ Friend Module TestHost
         Return New Point(40, (hits.First() + hits.Last()) \ 2)
     End Function
 End Module
-
-''' <summary>Serves a blank bitmap for every name, in place of the hidden scroll bar images.</summary>
-Friend Class BlankImages
-    Inherits Resources.ResourceManager
-
-    Public Overrides Function GetObject(ByVal name As String, ByVal culture As Globalization.CultureInfo) As Object
-        Return New Bitmap(7, 7)
-    End Function
-End Class
 
 ''' <summary>A bar that a test clicks as the mouse would.</summary>
 Friend Class ClickableBar
