@@ -169,6 +169,24 @@ Public Class ExplorerBarTests
     End Sub
 
     <Fact>
+    Public Sub OneReturnOrTabThroughThePanelsKeyPathActsOnce()
+        Dim bar As ExplorerBar = Filled(New ExplorerBar(), "A", "B")
+        Dim clicked As Integer = 0
+        AddHandler bar.ItemClick, Sub(s, e) clicked += 1
+        Using f As Form = ShowForm(bar)
+            Dim panel As ExplorerBarHost.ExplorerBarPanel = bar.Controls.OfType(Of ExplorerBarHost.ExplorerBarPanel)().First()
+            panel.Focus()
+            Dim check As ExplorerBarItem = bar.Groups("A").Items(1)
+            check.Focused = True
+            panel.PreProcessControlMessage(Message.Create(panel.Handle, &H100, New IntPtr(Keys.Return), IntPtr.Zero))
+            Assert.True(check.Checked)
+            Assert.Equal(1, clicked)
+            panel.PreProcessControlMessage(Message.Create(panel.Handle, &H100, New IntPtr(Keys.Tab), IntPtr.Zero))
+            Assert.True(bar.Groups("B").Focused)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ScrollBarAppearsWhenGroupsOutgrowTheBarAndScrolls()
         Dim bar As ClickableBar = CType(Filled(New ClickableBar(), "A"), ClickableBar)
         Using f As Form = ShowForm(bar)

@@ -55,8 +55,6 @@ Partial Friend Class ExplorerBarPanel
         ' to another control.
         Case Keys.Left, Keys.Up, Keys.Right, Keys.Down
           bHandled = True
-        Case Keys.Tab, Keys.Return
-          bHandled = Me.m_oExplorerBar.ProcessNavigationKey(Me, keyData)
         Case Else
           MyBase.IsInputKey(keyData)
       End Select
@@ -68,6 +66,15 @@ Partial Friend Class ExplorerBarPanel
     ' Without a bar, no key counts as input, so the form's normal focus navigation applies.
     Return False
 
+  End Function
+
+  ' Tab and Return are handled here: Mono asks IsInputKey twice per key press, ProcessDialogKey once.
+  Protected Overrides Function ProcessDialogKey(ByVal keyData As System.Windows.Forms.Keys) As Boolean
+    Select Case keyData
+      Case Keys.Tab, Keys.Tab Or Keys.Shift, Keys.Return
+        If Me.m_oExplorerBar Is Nothing = False AndAlso Me.m_oExplorerBar.ProcessNavigationKey(Me, keyData) Then Return True
+    End Select
+    Return MyBase.ProcessDialogKey(keyData)
   End Function
 
   Protected Overrides Sub OnGotFocus(ByVal e As System.EventArgs)
