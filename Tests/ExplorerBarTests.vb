@@ -210,6 +210,26 @@ Public Class ExplorerBarTests
     End Sub
 
     <Fact>
+    Public Sub WheelOverTheBarWithoutFocusScrollsItThroughItsMessageFilter()
+        Dim bar As ExplorerBar = Filled(New ExplorerBar(), "A", "B", "C", "D", "E", "F", "G", "H", "I", "J")
+        bar.Dock = DockStyle.Left
+        Dim box As New TextBox() With {.Left = 250}
+        Using f As Form = ShowForm(bar, box)
+            box.Focus()
+            Application.DoEvents()
+            Assert.True(bar.ScrollBarVisible)
+            Dim wheelDown As Message = Message.Create(box.Handle, &H20A, New IntPtr(-120 << 16), IntPtr.Zero)
+            Cursor.Position = box.PointToScreen(New Point(5, 5))
+            Assert.False(Application.FilterMessage(wheelDown))
+            Assert.Equal(0, bar.VScrollBar.Position)
+            Cursor.Position = bar.PointToScreen(New Point(40, 40))
+            Assert.True(Application.FilterMessage(wheelDown))
+            Assert.Equal(bar.VScrollBar.LargeChange, bar.VScrollBar.Position)
+            Assert.True(box.Focused)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub HostedControlFollowsItsItem()
         Dim bar As ExplorerBar = Filled(New ExplorerBar(), "A", "B")
         Dim box As New TextBox()
