@@ -28,7 +28,10 @@ Public Class ExplorerBarTests
         bar.Groups.Add("C", "c")
         bar.Groups.Add("D", "d", Solid(Color.Red))
         bar.Groups.Add(New ExplorerBarGroup("E"))
-        Assert.Equal(5, bar.Groups.Count)
+        bar.Groups.Add(New ExplorerBarGroup(Nothing))
+        bar.Groups(0).Text = Nothing
+        Assert.Equal(6, bar.Groups.Count)
+        Assert.Equal("", bar.Groups(5).Text)
 
         Dim items As ExplorerBarItems = bar.Groups("c").Items
         items.Add()
@@ -77,6 +80,8 @@ Public Class ExplorerBarTests
         Dim bar As ExplorerBar = Filled(New ExplorerBar(), "Title")
         bar.Groups(0).TitleBackColor = Color.Blue
         bar.Groups(0).Items.Add(ExplorerBarItemTypeEnum.LinkLabel, "red", "red", Solid(Color.Red))
+        bar.Groups(0).BackgroundImage = Solid(Color.Green)
+        bar.Groups(0).BackgroundImage = bar.Groups(0).BackgroundImage
         Using f As Form = ShowForm(bar)
             Using bmp As New Bitmap(bar.Width, bar.Height)
                 bar.DrawToBitmap(bmp, New Rectangle(Point.Empty, bar.Size))
@@ -90,6 +95,19 @@ Public Class ExplorerBarTests
                 Next
                 Assert.Equal(16 * 16, red)
             End Using
+            Assert.Equal(16, bar.Groups(0).BackgroundImage.Width)
+        End Using
+        Dim narrow As ExplorerBar = Filled(New ExplorerBar(), "A", "B", "C", "D", "E", "F", "G", "H", "I", "J")
+        narrow.Dock = DockStyle.None
+        narrow.Height = 200
+        Using f As Form = ShowForm(narrow)
+            Dim errors As Integer = PaintErrors.Count
+            narrow.Width = narrow.VScrollBar.Width
+            Assert.True(narrow.ScrollBarVisible)
+            Using bmp As New Bitmap(narrow.Width, 200)
+                narrow.DrawToBitmap(bmp, New Rectangle(0, 0, narrow.Width, 200))
+            End Using
+            Assert.Equal(errors, PaintErrors.Count)
         End Using
     End Sub
 
@@ -236,9 +254,15 @@ Public Class ExplorerBarTests
         bar.Groups("B").Items.Add(ExplorerBarItemTypeEnum.Control)
         Dim item As ExplorerBarItem = bar.Groups("B").Items(2)
         item.Control = box
+        Dim changes As New List(Of String)
+        AddHandler bar.BackColorChanged, Sub(s, e) changes.Add("BackColor")
+        AddHandler bar.FontChanged, Sub(s, e) changes.Add("Font")
         Using f As Form = ShowForm(bar)
             Assert.Same(bar, box.Parent)
             Assert.True(box.Visible)
+            bar.BackColor = Color.Yellow
+            bar.Font = New Font(bar.Font.FontFamily, 12)
+            Assert.Equal({"BackColor", "Font"}, changes)
             Dim top As Integer = box.Top
             bar.Groups("A").Expanded = False
             Application.DoEvents()
@@ -292,6 +316,7 @@ Public Class ExplorerBarTests
             bar.ClickOn(items("off"))
             Assert.Equal(0, clicks)
             Assert.Equal(ExplorerBarItemTypeEnum.Separator, items(3).ItemType)
+            Assert.Equal(ExplorerBarItemTypeEnum.CheckBox, CType(items(1).Clone(), ExplorerBarItem).ItemType)
             items(3).Text = "text"
             items(3).Image = New Bitmap(4, 4)
             Assert.Equal("", items(3).Text)

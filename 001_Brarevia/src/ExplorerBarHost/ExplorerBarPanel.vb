@@ -56,7 +56,7 @@ Partial Friend Class ExplorerBarPanel
         Case Keys.Left, Keys.Up, Keys.Right, Keys.Down
           bHandled = True
         Case Else
-          MyBase.IsInputKey(keyData)
+          bHandled = MyBase.IsInputKey(keyData)
       End Select
 
       Return bHandled
@@ -78,6 +78,7 @@ Partial Friend Class ExplorerBarPanel
   End Function
 
   Protected Overrides Sub OnGotFocus(ByVal e As System.EventArgs)
+    MyBase.OnGotFocus(e)
 
     If Me.m_oExplorerBar Is Nothing = False Then
       ' Gaining focus is reported to the bar as a click on this host.

@@ -362,11 +362,11 @@ Public Class ExplorerBar
     End Function
 
     ''' <summary>
-    ''' GetAsyncKeyState is nonzero when the key is down, and also when it was pressed since the
-    ''' previous query, so a recent press counts as pressed.
+    ''' GetAsyncKeyState sets its high bit while the key is down; its low bit, set when the key
+    ''' was pressed since the previous query, does not count.
     ''' </summary>
     Private Function IsKeyPressed(ByVal vKey As System.Windows.Forms.Keys) As Boolean
-        Return GetAsyncKeyState(CInt(vKey)) <> 0
+        Return (GetAsyncKeyState(CInt(vKey)) And &H8000) <> 0
     End Function
 
     ''' <summary>
@@ -424,6 +424,7 @@ Public Class ExplorerBar
                     Exit For
                 End If
             Next
+            If xx Then Exit For
         Next
 
         If xx Then
@@ -484,7 +485,7 @@ Public Class ExplorerBar
     ''' LinearGradientBrush rejects an empty rectangle.
     ''' </summary>
     Private Sub PaintCommonBackground(ByVal g As System.Drawing.Graphics, ByVal r As System.Drawing.Rectangle)
-        If Me.BackgroundImage Is Nothing Then
+        If Me.BackgroundImage Is Nothing AndAlso r.Width > 0 Then
             Dim s As Color = Me.BackColor
             ' With the gradient off, both colours equal BackColor, so the brush paints a solid
             ' fill.
@@ -971,6 +972,7 @@ Public Class ExplorerBar
     End Sub
 
     Protected Overrides Sub OnBackColorChanged(ByVal e As System.EventArgs)
+        MyBase.OnBackColorChanged(e)
         ' The scrollbar colour is derived from BackColor, so it follows every BackColor change.
         VScrollBar.BackColor = ControlPaint.Light(ControlPaint.LightLight(Me.BackColor))
         Invalidate()
@@ -982,6 +984,7 @@ Public Class ExplorerBar
     End Sub
 
     Protected Overrides Sub OnFontChanged(ByVal e As System.EventArgs)
+        MyBase.OnFontChanged(e)
         ' A font change is handled like a resize so that all groups are measured again.
         Call OnSizeChanged(EventArgs.Empty)
     End Sub
@@ -1040,8 +1043,8 @@ Public Class ExplorerBar
         Dim vv As ExplorerBarPanel = Nothing
         If Not oldHost Is Nothing Then
             If _groupCacheScroolar.ContainsKey(oldHost) Then
-                _groupCacheParent.Remove(item)
                 vv = CType(_groupCacheScroolar.Item(oldHost), ExplorerBarPanel)
+                _groupCacheParent.Remove(vv)
                 Controls.Remove(vv)
                 _groupCacheScroolar.Remove(oldHost)
                 vv.Dispose()
@@ -1341,6 +1344,7 @@ Public Class ExplorerBar
             ' flag.
             _dgb = Value
             ReloadAllGroupsBackgroundImage()
+            RecalculateLayout()
         End Set
     End Property
 

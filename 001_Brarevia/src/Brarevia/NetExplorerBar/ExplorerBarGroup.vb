@@ -1155,7 +1155,7 @@ Namespace Brarevia.NetExplorerBar
                     ' The scrollbar-showing width is adjusted by the difference between the two
                     ' client widths. Text that wraps to more lines there gives a taller Normal
                     ' title.
-                    iWmin = iWmin - (oMp.WidthWithScroll - oMp.WidthWithoutScroll)
+                    iWmin = iWmin - (oMp.WidthWithoutScroll - oMp.WidthWithScroll)
                     IFontSize = oMp.Graphics.MeasureString(m_Text, oFont, iWmin)
                     BorderImageMinNormal = CInt(IFontSize.Height) + 8
 
@@ -1424,8 +1424,8 @@ Namespace Brarevia.NetExplorerBar
             Set(ByVal Value As Image)
                 ' The group takes ownership of the assigned image. It is disposed when replaced by
                 ' another assignment and when the group is disposed, so callers must not dispose
-                ' it themselves.
-                If Not m_BackgroundImage Is Nothing Then
+                ' it themselves. The stored image assigned again is kept.
+                If Not m_BackgroundImage Is Nothing AndAlso Not m_BackgroundImage Is Value Then
                     m_BackgroundImage.Dispose()
                     m_BackgroundImage = Nothing
                 End If
@@ -1587,15 +1587,16 @@ Namespace Brarevia.NetExplorerBar
                 Return m_Font
             End Get
             Set(ByVal Value As Font)
-                If Not m_Font Is Nothing Then
+                If Not m_Font Is Nothing AndAlso Not m_Font Is Value Then
 
                     m_Font.Dispose()
                     m_Font = Nothing
 
                 End If
-                If Not Value Is Nothing Then
-                    ' A clone is stored and the previous font disposed. Nothing falls back to a
-                    ' bold version of the bar's default font at draw time.
+                If Not Value Is Nothing AndAlso Not m_Font Is Value Then
+                    ' A clone is stored and the previous font disposed; the stored font assigned
+                    ' again is kept. Nothing falls back to a bold version of the bar's default
+                    ' font at draw time.
                     m_Font = CType(Value.Clone, Font)
                 End If
                 OnFontChanged()
@@ -1752,7 +1753,7 @@ Namespace Brarevia.NetExplorerBar
                 ' A text change recomputes the mnemonic and relays out, since title height depends
                 ' on how the text wraps.
                 If Not m_Text.Equals(Value) Then
-                    m_Text = Value
+                    m_Text = If(Value, "")
                     InitMnemonicChar()
                     OnFontChanged()
                 End If

@@ -141,20 +141,20 @@ Namespace Brarevia.NetExplorerBar
 
         End Function
         Public Function Clone() As Object Implements System.ICloneable.Clone
-            Dim ret As New ExplorerBarItem()
+            Dim ret As New ExplorerBarItem(Me.m_ItemType)
 
-            ' The clone refers to the same hosted control object. Font and image are cloned so
-            ' that each item owns and disposes its own copy.
+            ' The clone refers to the same hosted control object. Font and image are cloned by
+            ' their setters so that each item owns and disposes its own copy.
             ret.Control = Me.m_Control
             ret.Tag = Me.m_Tag
             ret.ToolTipText = Me.m_ToolTipText
             ret.Bold = Me.m_Bold
             If (Not m_Font Is Nothing) Then
-                ret.Font = CType(m_Font.Clone(), Font)
+                ret.Font = m_Font
             End If
             ret.Key = Me.m_Key
             If (Not Me.m_Image Is Nothing) Then
-                ret.Image = CType(Me.m_Image.Clone(), Image)
+                ret.Image = Me.m_Image
             End If
             ' ImageSize is read-only, so the field is copied directly.
             ret.m_ImageSize = New Size(Me.m_ImageSize.Width, Me.m_ImageSize.Height)
@@ -997,12 +997,13 @@ Namespace Brarevia.NetExplorerBar
             End Get
             Set(ByVal value As Font)
                 ' The previous font is disposed because it is a private clone. The caller's font
-                ' is cloned, so the caller keeps ownership of it.
-                If (Not m_Font Is Nothing) Then
+                ' is cloned, so the caller keeps ownership of it. The stored font assigned again is
+                ' kept.
+                If (Not m_Font Is Nothing) AndAlso Not m_Font Is value Then
                     m_Font.Dispose()
                     m_Font = Nothing
                 End If
-                If (Not value Is Nothing) Then
+                If (Not value Is Nothing) AndAlso Not m_Font Is value Then
                     m_Font = CType(value.Clone(), Font)
                 End If
                 Me.RequestOwnerRedraw()
@@ -1059,14 +1060,14 @@ Namespace Brarevia.NetExplorerBar
             Set(ByVal value As Image)
                 ' Image follows the same rule as Font: the old clone is disposed and a new clone
                 ' is stored. Separators never keep an image.
-                If (Not m_Image Is Nothing) Then
+                If (Not m_Image Is Nothing) AndAlso Not m_Image Is value Then
 
                     m_Image.Dispose()
                     m_Image = Nothing
 
                 End If
 
-                If ((Not value Is Nothing)) AndAlso (m_ItemType <> ExplorerBarItemTypeEnum.Separator) Then
+                If ((Not value Is Nothing)) AndAlso (m_ItemType <> ExplorerBarItemTypeEnum.Separator) AndAlso Not m_Image Is value Then
 
                     m_Image = CType(value.Clone(), Image)
                 End If
@@ -1213,7 +1214,7 @@ Namespace Brarevia.NetExplorerBar
             Set(ByVal value As String)
 
                 Dim bChanged As Boolean
-                Dim _Text As String = value
+                Dim _Text As String = If(value, "")
 
                 bChanged = Not m_Text.Equals(_Text)
 

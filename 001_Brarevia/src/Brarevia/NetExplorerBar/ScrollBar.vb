@@ -1636,6 +1636,8 @@ Namespace Brarevia.NetExplorerBar
                 End If
 
                 cHeightWidth = CShort(newSize)
+                ' The thickness is now in this DPI, so a later call scales it only by a change.
+                m_DPI = dpi
             End If
 
             If Orientation = Orientation.Vertical Then
