@@ -257,12 +257,18 @@ Public Class ExplorerBarTests
         Dim changes As New List(Of String)
         AddHandler bar.BackColorChanged, Sub(s, e) changes.Add("BackColor")
         AddHandler bar.FontChanged, Sub(s, e) changes.Add("Font")
-        Using f As Form = ShowForm(bar)
+        Dim other As New TextBox()
+        Using f As Form = ShowForm(bar, other)
             Assert.Same(bar, box.Parent)
             Assert.True(box.Visible)
             bar.BackColor = Color.Yellow
             bar.Font = New Font(bar.Font.FontFamily, 12)
             Assert.Equal({"BackColor", "Font"}, changes)
+            item.Focused = True
+            Assert.True(box.Focused)
+            other.Focus()
+            item.Focused = False
+            Assert.True(other.Focused)
             Dim top As Integer = box.Top
             bar.Groups("A").Expanded = False
             Application.DoEvents()

@@ -980,7 +980,7 @@ Namespace Brarevia.NetExplorerBar
                     EnsureVisible()
                 End If
                 Me.NotifyOwnerChanged()
-                If (Me.m_ItemType = ExplorerBarItemTypeEnum.Control) Then
+                If value AndAlso (Me.m_ItemType = ExplorerBarItemTypeEnum.Control) Then
                     If (Not m_Control Is Nothing) Then
                         If (m_Control.CanFocus) Then
 
