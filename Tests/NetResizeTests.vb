@@ -241,6 +241,12 @@ Public Class NetResizeTests
     End Sub
 
     <Fact>
+    Public Sub ShapeBoundsRecordTheBoundsOfAShapeThatIsNoLine()
+        Dim bounds As New App.Shapes.ShapeBounds(At(Of Button)(10, 20, 30, 40))
+        Assert.Equal({10, 20, 30, 40}, {bounds.Left, bounds.Top, bounds.Width, bounds.Height})
+    End Sub
+
+    <Fact>
     Public Sub DisposingUnhooksTheForm()
         Dim b = At(Of Button)(10, 10, 50, 20)
         Attach(b)

@@ -17,7 +17,7 @@ Class ShapeBounds
 			_left = oShape.Left
 			_top = oShape.Top
 			_width = oShape.Width
-			_height = oShape._Height
+			_height = oShape.Height
 		End If
 	End Sub
 	' This property holds the shape.
