@@ -552,8 +552,8 @@ Partial Friend Class AutoCompleteTextBox
         Dim myDrives() As String = New String() {}
         drivesAvailable = GetLogicalDrives()
         ' Bit n of the mask stands for drive letter Chr(65 + n). Example: a mask of 12 sets bits 2
-        ' and 3 and gives {"C", "D"}. Only bits 0 to 20 (A to U) are checked.
-        For nDriveNum As Integer = 0 To 20
+        ' and 3 and gives {"C", "D"}. Bits 0 to 25 (A to Z) are checked.
+        For nDriveNum As Integer = 0 To 25
             If (2 ^ nDriveNum And drivesAvailable) = 2 ^ nDriveNum Then
                 I = (I + 1)
                 ReDim Preserve myDrives(0 To I)
