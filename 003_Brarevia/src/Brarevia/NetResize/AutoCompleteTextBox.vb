@@ -610,7 +610,7 @@ Partial Friend Class AutoCompleteTextBox
         Me.Width = GetListBoxWidth(rs)
         ' The list opens below if there is more room below than above, or if the clipped height
         ' still shows at least three items (39 px with ItemHeight 13); otherwise it opens above.
-        If (((rs.Bottom - rt.Bottom) > rt.Top) OrElse (iHeight >= GetListBoxItemsHeight(MinVisibleItems))) Then
+        If (((rs.Bottom - rt.Bottom) > (rt.Top - rs.Top)) OrElse (iHeight >= GetListBoxItemsHeight(MinVisibleItems))) Then
             Me.Top = (rt.Top + rt.Height)
             Me.Height = iHeight
         Else
