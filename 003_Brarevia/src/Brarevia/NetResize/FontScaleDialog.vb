@@ -123,7 +123,7 @@ Namespace Brarevia.NetResize
         ''' </summary>
         Private Sub DrawText(ByVal c As Panel, ByVal g As Graphics)
             Dim rc As New Rectangle(c.ClientRectangle.Location, c.ClientRectangle.Size)
-            rc.Inflate(-Padding.Left, -Padding.Right)
+            rc = New Rectangle(rc.Left + Padding.Left, rc.Top + Padding.Top, rc.Width - Padding.Horizontal, rc.Height - Padding.Vertical)
             Using sf As StringFormat = New StringFormat(StringFormat.GenericTypographic)
                 sf.Alignment = StringAlignment.Center
                 sf.FormatFlags = StringFormatFlags.NoWrap
