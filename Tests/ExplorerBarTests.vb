@@ -230,8 +230,8 @@ Public Class ExplorerBarTests
     <Fact>
     Public Sub WheelOverTheBarWithoutFocusScrollsItThroughItsMessageFilter()
         Dim bar As ExplorerBar = Filled(New ExplorerBar(), "A", "B", "C", "D", "E", "F", "G", "H", "I", "J")
-        bar.Dock = DockStyle.Left
-        Dim box As New TextBox() With {.Left = 250}
+        bar.Dock = DockStyle.Right
+        Dim box As New TextBox() With {.Left = 5}
         Using f As Form = ShowForm(bar, box)
             box.Focus()
             Application.DoEvents()

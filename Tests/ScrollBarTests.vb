@@ -37,6 +37,9 @@ Public Class ScrollBarTests
             Assert.Equal(ScrollEventType.EndScroll, events.Last().Type)
             bar.Drag(5, bar.Height - 25, -50)
             Assert.Equal(0, bar.Position)
+            bar.Orientation = Orientation.Horizontal
+            bar.Wheel(-120)
+            Assert.Equal(bar.SmallChange, bar.Position)
         End Using
     End Sub
 

@@ -87,4 +87,8 @@ Friend Class PressableScrollBar
         OnMouseMove(New MouseEventArgs(MouseButtons.Left, 0, x, toY, 0))
         OnMouseUp(New MouseEventArgs(MouseButtons.Left, 1, x, toY, 0))
     End Sub
+
+    Friend Sub Wheel(ByVal delta As Integer)
+        OnMouseWheel(New MouseEventArgs(MouseButtons.None, 0, 5, 5, delta))
+    End Sub
 End Class

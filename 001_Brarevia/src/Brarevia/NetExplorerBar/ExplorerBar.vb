@@ -1217,7 +1217,7 @@ Public Class ExplorerBar
                     End If
                     c = c + _mg3
                 Next
-                Call PaintGroupBorder(e.Graphics, w, pvt.Top, c, _mg3)
+                Call PaintGroupBorder(e.Graphics, w, pvt.Top, c, _mg2)
             End If
             top = pvt.Top
             For f = 0 To _mainContainer.Count - 1

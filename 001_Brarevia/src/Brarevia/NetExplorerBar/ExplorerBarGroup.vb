@@ -96,7 +96,7 @@ Namespace Brarevia.NetExplorerBar
             Group.BackgroundImageTransparent = m_BackgroundImageTransparent
             Group.Expanded = m_Expanded
             If Not (m_Font Is Nothing) Then
-                Group.Font = CType(m_Font.Clone(), Font)
+                Group.Font = m_Font
             End If
             Group.Key = m_Key
             Group.GradientColor = m_GradientColor
@@ -106,7 +106,7 @@ Namespace Brarevia.NetExplorerBar
             Group.Key = m_Key
             Group.Text = m_Text
             If Not (m_TitleImage Is Nothing) Then
-                Group.TitleImage = CType(m_TitleImage.Clone(), Image)
+                Group.TitleImage = m_TitleImage
             End If
             Group.TitleBackColor = m_TitleBackColor
             Group.TitleForeColor = m_TitleForeColor

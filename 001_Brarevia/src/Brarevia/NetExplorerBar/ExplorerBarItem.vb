@@ -1072,7 +1072,7 @@ Namespace Brarevia.NetExplorerBar
                     m_Image = CType(value.Clone(), Image)
                 End If
 
-                Me.NotifyOwnerChanged()
+                Me.RequestOwnerRedraw()
 
             End Set
         End Property

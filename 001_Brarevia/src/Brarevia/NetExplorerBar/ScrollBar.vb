@@ -890,16 +890,16 @@ Namespace Brarevia.NetExplorerBar
         End Sub
 
         ''' <summary>
-        ''' One wheel notch acts as one Up or Down key press. Turning the wheel away from the user
-        ''' decreases the value. A horizontal bar does not handle Up/Down here, so the wheel has no
-        ''' effect on it.
+        ''' One wheel notch acts as one Up or Down key press, Left or Right on a horizontal bar.
+        ''' Turning the wheel away from the user decreases the value.
         ''' </summary>
         Protected Overrides Sub OnMouseWheel(ByVal e As System.Windows.Forms.MouseEventArgs)
             MyBase.OnMouseWheel(e)
+            Dim horizontal As Boolean = (SmTrackBarOrientation = Orientation.Horizontal)
             If e.Delta > 0 Then
-                Dim b As Boolean = ProcessDialogKey(Keys.Up)
+                Dim b As Boolean = ProcessDialogKey(If(horizontal, Keys.Left, Keys.Up))
             ElseIf e.Delta < 0 Then
-                Dim b As Boolean = ProcessDialogKey(Keys.Down)
+                Dim b As Boolean = ProcessDialogKey(If(horizontal, Keys.Right, Keys.Down))
             End If
         End Sub
 

@@ -50,7 +50,7 @@ Friend Class ExplorerBarMessageFilter
             Dim f As Form = _Bar.FindForm()
             ' The wheel is redirected only when the bar's form is the foreground window.
             If f IsNot Nothing AndAlso f.Visible AndAlso f.Handle = GetForegroundWindow() Then
-                Dim rect As New Rectangle(_Bar.Location, _Bar.Size)
+                Dim rect As New Rectangle(Point.Empty, _Bar.Size)
                 rect = _Bar.RectangleToScreen(rect)
                 If (rect.Contains(Cursor.Position)) Then
                     ' SendMessage runs the bar's handler synchronously. Returning True stops

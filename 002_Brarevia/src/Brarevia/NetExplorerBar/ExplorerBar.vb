@@ -98,7 +98,7 @@ Partial Public Class ExplorerBar
         If m_Focused Is Nothing Then
             Dim o As Object = m_Controls(oObj)
             If TypeOf o Is ExplorerBarItem Then
-                oNext = GetNextItem(Me.Focused, bShift)
+                oNext = GetNextItem(o, bShift)
             Else
                 oNext = GetNextItem(bShift)
             End If
@@ -364,7 +364,7 @@ Partial Public Class ExplorerBar
 
     Private Function IsKeyPressed(ByVal sKey As Keys) As Boolean
         Dim i As Integer = GetAsyncKeyState(sKey)
-        Return (i <> 0)
+        Return ((i And &H8000) <> 0)
     End Function
 
     Private Function CreateMeasureItemParams(ByVal oGraphics As Graphics) As MeasureItemParams
@@ -426,6 +426,7 @@ Partial Public Class ExplorerBar
                         Exit For
                     End If
                 Next
+                If bHandled = True Then Exit For
             End If
         Next
 
@@ -487,7 +488,7 @@ Partial Public Class ExplorerBar
     End Property
 
     Private Sub DrawBackground(ByVal oGraphics As Graphics, ByVal oRect As Rectangle)
-        If Me.BackgroundImage Is Nothing Then
+        If Me.BackgroundImage Is Nothing AndAlso oRect.Width > 0 Then
             Dim oColor1 As Color = Me.BackColor
             Dim oColor2 As Color
             If m_GradientEnabled Then
@@ -895,6 +896,7 @@ Partial Public Class ExplorerBar
     End Sub
 
     Protected Overrides Sub OnBackColorChanged(ByVal e As System.EventArgs)
+        MyBase.OnBackColorChanged(e)
         VerticalScrollBar.BackColor = ControlPaint.Light(ControlPaint.LightLight(Me.BackColor))
         Me.Invalidate()
     End Sub
@@ -905,6 +907,7 @@ Partial Public Class ExplorerBar
     End Sub
 
     Protected Overrides Sub OnFontChanged(ByVal e As System.EventArgs)
+        MyBase.OnFontChanged(e)
         OnSizeChanged(EventArgs.Empty)
     End Sub
 
@@ -944,8 +947,8 @@ Partial Public Class ExplorerBar
         Dim oPanel As ItemPanel = Nothing
         If oOldControl IsNot Nothing Then
             If m_Controls2.ContainsKey(oOldControl) Then
-                m_Controls.Remove(oItem)
                 oPanel = CType(m_Controls2(oOldControl), ItemPanel)
+                m_Controls.Remove(oPanel)
                 Me.Controls.Remove(oPanel)
                 m_Controls2.Remove(oOldControl)
                 oPanel.Dispose()
@@ -1107,7 +1110,7 @@ Partial Public Class ExplorerBar
                     End If
                     iHeight = iHeight + m_iGroupsVerticalMargin
                 Next
-                DrawGroupsFrame(e.Graphics, oRect, oParams.Top, iHeight, m_iGroupsVerticalMargin)
+                DrawGroupsFrame(e.Graphics, oRect, oParams.Top, iHeight, m_iGroupsHorizontalMargin)
             End If
             iTop = oParams.Top
             For iIndex = 0 To m_Groupes.Count - 1
@@ -1220,6 +1223,7 @@ Partial Public Class ExplorerBar
         Set(ByVal value As Boolean)
             m_bDrawGroupsBackground = value
             UpdateGroupsBackgroundImages()
+            RecalculateLayout()
         End Set
     End Property
 

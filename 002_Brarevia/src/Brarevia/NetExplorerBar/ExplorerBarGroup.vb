@@ -185,13 +185,13 @@ Public Class ExplorerBarGroup
         NewGroup.AnimateGroup = Me.m_AnimateGroup
         NewGroup.BackColor = Me.m_BackColor
         NewGroup.BorderColor = Me.m_BorderColor
-        ' Images and the font are cloned so each group disposes its own copies. Tag is shared by
-        ' reference.
+        ' Images and the font are cloned, the font and title image by their setters, so each group
+        ' disposes its own copies. Tag is shared by reference.
         If Me.m_BackgroundImage IsNot Nothing Then NewGroup.BackgroundImage = CType(Me.m_BackgroundImage.Clone, Image)
         NewGroup.BackgroundImageTile = Me.m_BackgroundImageTile
         NewGroup.BackgroundImageTransparent = Me.m_BackgroundImageTransparent
         NewGroup.Expanded = Me.m_Expanded
-        If Me.m_Font IsNot Nothing Then NewGroup.Font = CType(Me.m_Font.Clone, Font)
+        If Me.m_Font IsNot Nothing Then NewGroup.Font = Me.m_Font
         NewGroup.Key = Me.m_Key
         NewGroup.GradientColor = Me.m_GradientColor
         NewGroup.GradientEnabled = Me.m_GradientEnabled
@@ -199,7 +199,7 @@ Public Class ExplorerBarGroup
         NewGroup.Tag = m_Tag
         NewGroup.Key = Me.m_Key
         NewGroup.Text = Me.m_Text
-        If Me.m_TitleImage IsNot Nothing Then NewGroup.TitleImage = CType(Me.m_TitleImage.Clone, Image)
+        If Me.m_TitleImage IsNot Nothing Then NewGroup.TitleImage = Me.m_TitleImage
         NewGroup.TitleBackColor = Me.m_TitleBackColor
         NewGroup.TitleForeColor = Me.m_TitleForeColor
         NewGroup.TitleForeColorLight = Me.m_TitleForeColorLight
@@ -359,10 +359,10 @@ Public Class ExplorerBarGroup
             Finally
                 If Brush IsNot Nothing Then Brush.Dispose()
             End Try
-            StringFormat.Dispose()
-            ' Only a fallback font created above is disposed. m_Font belongs to the group.
-            If OldFont = True Then NewFont.Dispose()
         End If
+        StringFormat.Dispose()
+        ' Only a fallback font created above is disposed. m_Font belongs to the group.
+        If OldFont = True Then NewFont.Dispose()
 
         ' Only the width and X of r change above, so this is the full title height.
         Return r.Height
@@ -964,7 +964,7 @@ Public Class ExplorerBarGroup
 
                 ' The title is measured a second time, with the width shifted by the difference
                 ' between the two widths, for the scroll-bar-showing height.
-                nWidth -= e.WidthWithScroll - e.WidthWithoutScroll
+                nWidth -= e.WidthWithoutScroll - e.WidthWithScroll
                 oSize = e.Graphics.MeasureString(m_Text, NewFont, nWidth)
 
                 hGroupHeightWithScroll = CInt(oSize.Height) + PaddingY * 2
@@ -1172,8 +1172,8 @@ Public Class ExplorerBarGroup
         End Get
         Set(ByVal value As Image)
             ' The group takes ownership of the assigned image. It isn't cloned, the previous one
-            ' is disposed, and ReleaseManagedResources disposes it.
-            If (m_BackgroundImage IsNot Nothing) Then
+            ' is disposed unless it is assigned again, and ReleaseManagedResources disposes it.
+            If (m_BackgroundImage IsNot Nothing) AndAlso m_BackgroundImage IsNot value Then
                 m_BackgroundImage.Dispose()
                 m_BackgroundImage = Nothing
             End If
@@ -1389,14 +1389,14 @@ Public Class ExplorerBarGroup
             Return m_Font
         End Get
         Set(ByVal value As Font)
-            ' kill the old font, if there is one.
-            If (m_Font IsNot Nothing) Then
+            ' kill the old font, if there is one and it is not assigned again.
+            If (m_Font IsNot Nothing) AndAlso m_Font IsNot value Then
                 m_Font.Dispose()
                 m_Font = Nothing
             End If
 
             ' A clone is stored, so the caller keeps ownership of its own font.
-            If value IsNot Nothing Then m_Font = CType(value.Clone(), Font)
+            If value IsNot Nothing AndAlso m_Font IsNot value Then m_Font = CType(value.Clone(), Font)
             RequestLayout()
         End Set
     End Property
@@ -1577,10 +1577,9 @@ Public Class ExplorerBarGroup
             Return m_Text
         End Get
         Set(ByVal Value As String)
-            ' Value must not be Nothing, because InitMnemonic reads m_Text.IndexOf immediately
-            ' after.
+            ' Nothing is stored as "", because InitMnemonic reads m_Text.IndexOf immediately after.
             If m_Text.Equals(Value) = False Then
-                m_Text = Value
+                m_Text = If(Value, "")
                 InitMnemonic()
                 RequestLayout()
             End If

@@ -72,9 +72,10 @@ Namespace Brarevia.NetExplorerBar
 
 	Public Function Clone() As Object Implements ICloneable.Clone
 		Dim item As ExplorerBarItem = New ExplorerBarItem
+		item.ItemType = Me.m_ItemType
 
 		' The hosted control and Tag are shared by reference with the clone. Font and image are
-		' copied.
+		' copied by their setters.
 		item.Control = Me.m_Control
 		item.Tag = Me.Tag
 		item.ToolTipText = Me.m_ToolTipText
@@ -82,13 +83,13 @@ Namespace Brarevia.NetExplorerBar
 		item.Bold = Me.m_Bold
 
 		If (Not Me.m_Font Is Nothing) Then
-			item.Font = CType(Me.m_Font.Clone, Font)
+			item.Font = Me.m_Font
 		End If
 
 		item.Key = Me.m_Key
 
 		If (Not Me.m_Image Is Nothing) Then
-			item.Image = CType(Me.m_Image.Clone, Image)
+			item.Image = Me.m_Image
 		End If
 
 		' ImageSize is read-only, so the field is copied directly.
@@ -829,8 +830,8 @@ Namespace Brarevia.NetExplorerBar
 
 			Me.RequestRedraw()
 
-			' A control item hands real keyboard focus to its hosted control.
-			If (Me.m_ItemType = ExplorerBarItemTypeEnum.Control) AndAlso (Not Me.m_Control Is Nothing) AndAlso (Me.m_Control.CanFocus) Then
+			' A control item gaining focus hands real keyboard focus to its hosted control.
+			If Me.mv_Focused AndAlso (Me.m_ItemType = ExplorerBarItemTypeEnum.Control) AndAlso (Not Me.m_Control Is Nothing) AndAlso (Me.m_Control.CanFocus) Then
 				Me.m_Control.Focus()
 			End If
 		End Set
@@ -842,13 +843,14 @@ Namespace Brarevia.NetExplorerBar
 		End Get
 		Set(ByVal Value As Font)
 			' The item owns its font. The previous one is disposed and a clone of the caller's
-			' font is kept, so the caller still owns what it passed in.
-			If (Not Me.m_Font Is Nothing) Then
+			' font is kept, so the caller still owns what it passed in. The stored font assigned
+			' again is kept.
+			If (Not Me.m_Font Is Nothing) AndAlso Not Me.m_Font Is Value Then
 				Me.m_Font.Dispose()
 				Me.m_Font = Nothing
 			End If
 
-			If (Not Value Is Nothing) Then
+			If (Not Value Is Nothing) AndAlso Not Me.m_Font Is Value Then
 				Me.m_Font = CType(Value.Clone, Font)
 			End If
 			Me.RequestLayout()
@@ -902,17 +904,18 @@ Namespace Brarevia.NetExplorerBar
 			Return Me.m_Image
 		End Get
 		Set(ByVal Value As Image)
-			If (Not Me.m_Image Is Nothing) Then
+			If (Not Me.m_Image Is Nothing) AndAlso Not Me.m_Image Is Value Then
 				Me.m_Image.Dispose()
 				Me.m_Image = Nothing
 			End If
 
-			' Separators never hold an image. The previous image is disposed in every case.
-			If (Not Value Is Nothing) AndAlso (Me.m_ItemType <> ExplorerBarItemTypeEnum.Separator) Then
+			' Separators never hold an image. The previous image is disposed unless it is assigned
+			' again.
+			If (Not Value Is Nothing) AndAlso (Me.m_ItemType <> ExplorerBarItemTypeEnum.Separator) AndAlso Not Me.m_Image Is Value Then
 				Me.m_Image = CType(Value.Clone, Image)
 			End If
 
-			Me.RequestRedraw()
+			Me.RequestLayout()
 		End Set
 	End Property
 
@@ -1032,7 +1035,7 @@ Namespace Brarevia.NetExplorerBar
 			Return Me.m_Text
 		End Get
 		Set(ByVal Value As String)
-			Dim t As String = Value
+			Dim t As String = If(Value, "")
 			Dim change As Boolean = (Not Me.m_Text.Equals(t))
 			If (Me.m_ItemType = ExplorerBarItemTypeEnum.Separator) Then
 				t = ""

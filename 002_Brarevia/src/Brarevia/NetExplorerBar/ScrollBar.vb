@@ -985,11 +985,13 @@ Namespace Brarevia.NetExplorerBar
 
             MyBase.OnMouseWheel(e)
 
-            ' ProcessDialogKey is called once per event, whatever the size of Delta.
+            ' ProcessDialogKey is called once per event, whatever the size of Delta, with the key
+            ' pair of the orientation.
+            Dim horizontal As Boolean = (Me.m_Orientation = Orientation.Horizontal)
             If (e.Delta > 0) Then
-                Dim result As Boolean = ProcessDialogKey(Keys.Up)
+                Dim result As Boolean = ProcessDialogKey(If(horizontal, Keys.Left, Keys.Up))
             ElseIf (e.Delta < 0) Then
-                ProcessDialogKey(Keys.Down)
+                ProcessDialogKey(If(horizontal, Keys.Right, Keys.Down))
             End If
 
         End Sub
@@ -1388,7 +1390,7 @@ Namespace Brarevia.NetExplorerBar
         ''' </summary>
         <ComponentModel.Description("Gets or sets the orientation."), _
          ComponentModel.Category("NetScrollBar"), _
-         ComponentModel.DefaultValue(GetType(System.Windows.Forms.Orientation), "Vertcal")> _
+         ComponentModel.DefaultValue(GetType(System.Windows.Forms.Orientation), "Vertical")> _
         Overloads Public Property Orientation() As Orientation
             Get
                 Return Me.m_Orientation
@@ -1545,8 +1547,9 @@ Namespace Brarevia.NetExplorerBar
         ''' </summary>
         Private Sub HandleDPI()
 
-            ' Each call scales the value already held in m_HeightWidth, not the default 19. Both
-            ' the constructor and OnHandleCreated call this method.
+            ' Both the constructor and OnHandleCreated call this method. Once scaled, the thickness
+            ' is in the monitor's DPI, which becomes the baseline, so a later call scales it only by
+            ' a change.
             Dim intMonitor_DPI As Integer = GetDeviceDPI()
 
             If intMonitor_DPI = 0 Then
@@ -1568,6 +1571,7 @@ Namespace Brarevia.NetExplorerBar
 
                 ' The Int16 conversion rounds to the nearest whole number. It does not truncate.
                 Me.m_HeightWidth = CType(dblScrollBarOffset, Int16)
+                m_DefaultDPI = intMonitor_DPI
 
             End If
 
