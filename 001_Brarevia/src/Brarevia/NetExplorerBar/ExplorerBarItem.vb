@@ -141,7 +141,8 @@ Namespace Brarevia.NetExplorerBar
 
         End Function
         Public Function Clone() As Object Implements System.ICloneable.Clone
-            Dim ret As New ExplorerBarItem(Me.m_ItemType)
+            Dim ret As New ExplorerBarItem()
+            ret.ItemType = Me.m_ItemType
 
             ' The clone refers to the same hosted control object. Font and image are cloned by
             ' their setters so that each item owns and disposes its own copy.
