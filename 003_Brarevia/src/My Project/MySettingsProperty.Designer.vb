@@ -2,10 +2,10 @@ Option Strict On
 Option Explicit On
 
 
-Namespace ShapeTools
+Namespace My
 <Global.Microsoft.VisualBasic.HideModuleNameAttribute(),  _
  Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
-Friend Module AppSettings
+Friend Module MySettingsProperty
     
     <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")>  _
     Friend ReadOnly Property Settings() As My.MySettings
