@@ -33,7 +33,7 @@ Namespace Brarevia.NetResize
         Friend OriginalItemSize As Size
         Friend OriginalLeft As Integer
         Friend OriginalPadding As Point
-        Friend OriginalShapes As List(Of ControlShape)
+        Friend OriginalShapes As List(Of ControlBounds)
         Friend OriginalTop As Integer
         Friend OriginalWidth As Integer
         Friend PreviousSize As Size = Size.Empty
@@ -113,9 +113,9 @@ Namespace Brarevia.NetResize
         ''' <summary>
         ''' Matches by reference. Returns Nothing when no shapes are stored or none match.
         ''' </summary>
-        Public Function FindShape(ByVal oShape As Object) As ControlShape
+        Public Function FindShape(ByVal oShape As Object) As ControlBounds
             If Not Me.OriginalShapes Is Nothing Then
-                For Each obj As ControlShape In Me.OriginalShapes
+                For Each obj As ControlBounds In Me.OriginalShapes
                     If obj.Shape Is oShape Then
                         Return obj
                     End If
@@ -296,11 +296,11 @@ Namespace Brarevia.NetResize
                             If Not Me.OriginalShapes Is Nothing Then
                                 Me.OriginalShapes.Clear()
                             Else
-                                Me.OriginalShapes = New List(Of ControlShape)
+                                Me.OriginalShapes = New List(Of ControlBounds)
                             End If
                             Dim oContainer As Object = oControl
                             For i As Integer = 0 To oContainer.Shapes.Count - 1
-                                Me.OriginalShapes.Add(New ControlShape(oContainer.Shapes.Item(i)))
+                                Me.OriginalShapes.Add(New ControlBounds(oContainer.Shapes.Item(i)))
                             Next
                             ' The container itself is not resized. Its shapes are handled through
                             ' OriginalShapes.
