@@ -256,11 +256,11 @@ Partial Friend Class AutoCompleteTextBox
         End Get
     End Property
 
-    Private Function ConvertPointToScreen(ByVal Handle As IntPtr, ByVal X As Integer, ByVal Y As Integer) As Point
+    Private Function ConvertPointToScreen(ByVal hWnd As IntPtr, ByVal X As Integer, ByVal Y As Integer) As Point
         Dim pt As New Point(X, Y)
         ' A nonzero result means the conversion succeeded; on failure the client point is returned
         ' unchanged.
-        If (NativeMethods.ClientToScreen(Handle, pt) <> 0) Then
+        If (NativeMethods.ClientToScreen(hWnd, pt) <> 0) Then
             Return New Point(pt.X, pt.Y)
         End If
         Return New Point(X, Y)
@@ -364,10 +364,10 @@ Partial Friend Class AutoCompleteTextBox
                 ' Example: typed "C:\Wi" (length 5), first match "C:\Windows". The text becomes
                 ' the full match with "ndows" selected, so the next keystroke replaces the
                 ' suggestion.
-                Dim i As Integer = Me.m_TextBox.Text.Length
+                Dim iTypedLength As Integer = Me.m_TextBox.Text.Length
                 Me.m_TextBox.Text = GetItemString(Me.m_Matches(0))
-                Me.m_TextBox.SelectionStart = i
-                Me.m_TextBox.SelectionLength = (Me.m_TextBox.Text.Length - i)
+                Me.m_TextBox.SelectionStart = iTypedLength
+                Me.m_TextBox.SelectionLength = (Me.m_TextBox.Text.Length - iTypedLength)
             End If
 
         End If
@@ -483,35 +483,35 @@ Partial Friend Class AutoCompleteTextBox
     End Function
 
     Private Function GetRegistryList(ByVal sPath As String) As String()
-        Dim sValues As String() = GetValueNames(sPath)
+        Dim sValueNames As String() = GetValueNames(sPath)
         ' With no value names this declares 0 To -1, an empty array.
-        Dim sVarList(0 To sValues.Length - 1) As String
-        For i As Integer = 0 To (sValues.Length - 1)
-            sVarList(i) = GetValue(sPath, sValues(i))
+        Dim sValues(0 To sValueNames.Length - 1) As String
+        For i As Integer = 0 To (sValueNames.Length - 1)
+            sValues(i) = GetValue(sPath, sValueNames(i))
         Next
-        Return sVarList
+        Return sValues
     End Function
 
     Private Function GetValue(ByVal sPath As String, ByVal sValueName As String) As String
         Dim sValue As String = String.Empty
         Dim currentUser As RegistryKey = Nothing
-        Dim regKeyAppRoot As RegistryKey = Nothing
+        Dim subKey As RegistryKey = Nothing
         Try
             currentUser = Registry.CurrentUser
             If (currentUser IsNot Nothing) Then
-                regKeyAppRoot = currentUser.OpenSubKey(sPath, False)
+                subKey = currentUser.OpenSubKey(sPath, False)
                 ' https://support.microsoft.com/en-us/kb/324988
-                If (regKeyAppRoot IsNot Nothing) Then
+                If (subKey IsNot Nothing) Then
                     ' A missing value yields String.Empty.
-                    sValue = CStr(regKeyAppRoot.GetValue(sValueName, String.Empty))
+                    sValue = CStr(subKey.GetValue(sValueName, String.Empty))
                     Return sValue
                 End If
             End If
         Catch ex As Exception
         Finally
-            If (regKeyAppRoot IsNot Nothing) Then
-                regKeyAppRoot.Close()
-                regKeyAppRoot = Nothing
+            If (subKey IsNot Nothing) Then
+                subKey.Close()
+                subKey = Nothing
             End If
             If (currentUser IsNot Nothing) Then
                 currentUser.Close()
@@ -523,20 +523,20 @@ Partial Friend Class AutoCompleteTextBox
 
     Private Function GetValueNames(ByVal sPath As String) As String()
         Dim currentUser As RegistryKey = Nothing
-        Dim regKeyAppRoot As RegistryKey = Nothing
+        Dim subKey As RegistryKey = Nothing
         Dim sValueNames As String() = New String() {}
         Try
             currentUser = Registry.CurrentUser
-            regKeyAppRoot = currentUser.OpenSubKey(sPath, False)
-            If (regKeyAppRoot IsNot Nothing) Then
-                sValueNames = regKeyAppRoot.GetValueNames
+            subKey = currentUser.OpenSubKey(sPath, False)
+            If (subKey IsNot Nothing) Then
+                sValueNames = subKey.GetValueNames
             End If
             Return sValueNames
         Catch ex As Exception
         Finally
-            If (regKeyAppRoot IsNot Nothing) Then
-                regKeyAppRoot.Close()
-                regKeyAppRoot = Nothing
+            If (subKey IsNot Nothing) Then
+                subKey.Close()
+                subKey = Nothing
             End If
             If (currentUser IsNot Nothing) Then
                 currentUser.Close()
@@ -600,41 +600,41 @@ Partial Friend Class AutoCompleteTextBox
 
     Private Sub FormPosition()
         ' The text box bounds are mapped to screen coordinates through its parent.
-        Dim rt As Rectangle = Me.m_TextBox.Parent.RectangleToScreen(Me.m_TextBox.Bounds)
-        Dim oScreen As Screen = Screen.FromPoint(rt.Location)
+        Dim rcTextBox As Rectangle = Me.m_TextBox.Parent.RectangleToScreen(Me.m_TextBox.Bounds)
+        Dim oScreen As Screen = Screen.FromPoint(rcTextBox.Location)
         If (oScreen Is Nothing) Then oScreen = Screen.PrimaryScreen
-        Dim rs As Rectangle = oScreen.Bounds
-        Dim iHeight As Integer = GetFormHeight(rs, True, rt)
+        Dim rcScreen As Rectangle = oScreen.Bounds
+        Dim iHeight As Integer = GetFormHeight(rcScreen, True, rcTextBox)
         ' Left is set before the width is computed because GetListBoxWidth clips against Me.Left.
-        Me.Left = rt.Left
-        Me.Width = GetListBoxWidth(rs)
+        Me.Left = rcTextBox.Left
+        Me.Width = GetListBoxWidth(rcScreen)
         ' The list opens below if there is more room below than above, or if the clipped height
         ' still shows at least three items (39 px with ItemHeight 13); otherwise it opens above.
-        If (((rs.Bottom - rt.Bottom) > (rt.Top - rs.Top)) OrElse (iHeight >= GetListBoxItemsHeight(MinVisibleItems))) Then
-            Me.Top = (rt.Top + rt.Height)
+        If (((rcScreen.Bottom - rcTextBox.Bottom) > (rcTextBox.Top - rcScreen.Top)) OrElse (iHeight >= GetListBoxItemsHeight(MinVisibleItems))) Then
+            Me.Top = (rcTextBox.Top + rcTextBox.Height)
             Me.Height = iHeight
         Else
-            iHeight = GetFormHeight(rs, False, rt)
-            Me.Top = (rt.Top - iHeight)
+            iHeight = GetFormHeight(rcScreen, False, rcTextBox)
+            Me.Top = (rcTextBox.Top - iHeight)
             Me.Height = iHeight
         End If
     End Sub
 
-    Private Function GetFormHeight(ByVal rs As Rectangle, ByVal bBottom As Boolean, ByVal rt As Rectangle) As Integer
+    Private Function GetFormHeight(ByVal rcScreen As Rectangle, ByVal bBottom As Boolean, ByVal rcTextBox As Rectangle) As Integer
         ' Up to 15 rows plus top and bottom borders. Example: 20 matches, ItemHeight 13, border 1
         ' gives 15 * 13 + 2 = 197, then clipped at the screen edge.
         Dim iHeight As Integer = (GetListBoxItemsHeight(Math.Min(MaxVisibleItems, Me.Lst.Items.Count)) + (GetLitBoxBorderSize.Height * 2))
         If bBottom Then
-            Dim iScreenBottom As Integer = rs.Bottom
-            If ((rt.Bottom + iHeight) > iScreenBottom) Then iHeight = (iScreenBottom - rt.Bottom)
+            Dim iScreenBottom As Integer = rcScreen.Bottom
+            If ((rcTextBox.Bottom + iHeight) > iScreenBottom) Then iHeight = (iScreenBottom - rcTextBox.Bottom)
         Else
-            Dim iScreenTop As Integer = rs.Top
-            If ((rt.Top - iHeight) < iScreenTop) Then iHeight = (rt.Top - iScreenTop)
+            Dim iScreenTop As Integer = rcScreen.Top
+            If ((rcTextBox.Top - iHeight) < iScreenTop) Then iHeight = (rcTextBox.Top - iScreenTop)
         End If
         Return iHeight
     End Function
 
-    Private Function GetListBoxWidth(ByVal rs As Rectangle) As Integer
+    Private Function GetListBoxWidth(ByVal rcScreen As Rectangle) As Integer
         Dim iLstWidth As Integer = 0
         Dim iBorderX2 As Integer = (GetLitBoxBorderSize.Width * 2)
         Using g As Graphics = Me.Lst.CreateGraphics
@@ -647,7 +647,7 @@ Partial Friend Class AutoCompleteTextBox
         If (iLstWidth < iTxtWidth) Then iLstWidth = iTxtWidth
         ' The list is at least as wide as the text box and stops 3 px short of the screen's right
         ' edge.
-        Dim iScreenRight As Integer = (rs.Right - 3)
+        Dim iScreenRight As Integer = (rcScreen.Right - 3)
         If ((Me.Left + iLstWidth) > iScreenRight) Then iLstWidth = (iScreenRight - Me.Left)
         Return iLstWidth
     End Function
@@ -707,7 +707,7 @@ Partial Friend Class AutoCompleteTextBox
         Return s
     End Function
 
-    Private Sub FrmAutoComplete_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+    Private Sub AutoCompleteTextBox_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
         ' From here on every handler returns early and the text box is no longer referenced.
         Me.m_Closing = True
         If (Not Me.m_TextBox Is Nothing) Then
