@@ -51,7 +51,7 @@ Namespace Brarevia.NetResize
         End Sub
 
         Private Sub CmdUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdUp.Click
-            ScaleValue += 1
+            ScaleValue += ScaleStep
             ' Clamps at 100 so that holding the button down keeps the value at the limit instead
             ' of going past it.
             If ScaleValue > ScaleMax Then ScaleValue = ScaleMax
@@ -59,7 +59,7 @@ Namespace Brarevia.NetResize
         End Sub
 
         Private Sub CmdDw_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdDw.Click
-            ScaleValue -= 1
+            ScaleValue -= ScaleStep
             If ScaleValue < ScaleMin Then ScaleValue = ScaleMin
             UpdateForm(True)
         End Sub
