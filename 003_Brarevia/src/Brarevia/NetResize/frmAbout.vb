@@ -10,7 +10,7 @@ Friend Class frmAbout
         Me.Close()
     End Sub
 
-    Private Sub frmTrial_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmAbout_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         LabVersion.Text = "Version " & GetAssemblyVersion()
         ' Sizes the dialog from the OK button plus a 20 px margin. At design size the button's
         ' Right is 156+96=252, so Width becomes 272.
