@@ -623,7 +623,7 @@ Partial Friend Class AutoCompleteTextBox
     Private Function GetFormHeight(ByVal rcScreen As Rectangle, ByVal bBottom As Boolean, ByVal rcTextBox As Rectangle) As Integer
         ' Up to 15 rows plus top and bottom borders. Example: 20 matches, ItemHeight 13, border 1
         ' gives 15 * 13 + 2 = 197, then clipped at the screen edge.
-        Dim iHeight As Integer = (GetListBoxItemsHeight(Math.Min(MaxVisibleItems, Me.Lst.Items.Count)) + (GetLitBoxBorderSize.Height * 2))
+        Dim iHeight As Integer = (GetListBoxItemsHeight(Math.Min(MaxVisibleItems, Me.Lst.Items.Count)) + (GetListBoxBorderSize.Height * 2))
         If bBottom Then
             Dim iScreenBottom As Integer = rcScreen.Bottom
             If ((rcTextBox.Bottom + iHeight) > iScreenBottom) Then iHeight = (iScreenBottom - rcTextBox.Bottom)
@@ -636,7 +636,7 @@ Partial Friend Class AutoCompleteTextBox
 
     Private Function GetListBoxWidth(ByVal rcScreen As Rectangle) As Integer
         Dim iLstWidth As Integer = 0
-        Dim iBorderX2 As Integer = (GetLitBoxBorderSize.Width * 2)
+        Dim iBorderX2 As Integer = (GetListBoxBorderSize.Width * 2)
         Using g As Graphics = Me.Lst.CreateGraphics
             For i As Integer = 0 To (Me.Lst.Items.Count - 1)
                 ' One extra character is measured to leave room past the longest item.
@@ -652,7 +652,7 @@ Partial Friend Class AutoCompleteTextBox
         Return iLstWidth
     End Function
 
-    Public Function GetLitBoxBorderSize() As Size
+    Public Function GetListBoxBorderSize() As Size
         Return SystemInformation.BorderSize
     End Function
 
