@@ -14,34 +14,34 @@ Public Class ExplorerBar
 
     Private _animateGroups As Boolean = True
     Private _buffer As Bitmap = Nothing
-    Private _dgb As Boolean = True
+    Private _drawGroupsBackground As Boolean = True
     ''' <summary>
-    ''' Two maps kept in step. _groupCacheScroolar maps a host control to its hidden panel, and
-    ''' _groupCacheParent maps that panel back to its owner, either this control or an item. Each
+    ''' Two maps kept in step. _hostPanels maps a host control to its hidden panel, and
+    ''' _panelOwners maps that panel back to its owner, either this control or an item. Each
     ''' entry is added and removed in both maps together.
     ''' </summary>
-    Private _groupCacheParent As Hashtable = New Hashtable
-    Private _groupCacheScroolar As Hashtable = New Hashtable
+    Private _panelOwners As Hashtable = New Hashtable
+    Private _hostPanels As Hashtable = New Hashtable
     Private _keyItem As Object = Nothing
     Private _focusSource As FocusSource = FocusSource.None
     Private _autoScroller As App.Toggles.ExplorerBarMessageFilter
-    Private _lgColor As Color = Color.FromKnownColor(KnownColor.ControlLightLight)
-    Private _lgEnable As Boolean = False
-    Private _lgMode As LinearGradientMode = LinearGradientMode.Horizontal
-    Private _mainContainer As ExplorerBarGroups = Nothing
+    Private _gradientColor As Color = Color.FromKnownColor(KnownColor.ControlLightLight)
+    Private _gradientEnabled As Boolean = False
+    Private _gradientMode As LinearGradientMode = LinearGradientMode.Horizontal
+    Private _groups As ExplorerBarGroups = Nothing
     ''' <summary>
     ''' These initial values must match the DefaultValue attributes on their properties, or the
     ''' designer will serialize or reset them wrongly.
     ''' </summary>
-    Private _mg2 As Integer = 4
-    Private _mg3 As Integer = 4
-    Private _mg4 As Integer = 8
-    Private _mg5 As Integer = 0
-    Private _ms As Point
-    Private _mSel As Object = Nothing
-    Private _mUnder As Object = Nothing
+    Private _groupsHorizontalMargin As Integer = 4
+    Private _groupsVerticalMargin As Integer = 4
+    Private _itemsHorizontalMargin As Integer = 8
+    Private _itemsVerticalMargin As Integer = 0
+    Private _lastCursorPosition As Point
+    Private _pressedElement As Object = Nothing
+    Private _hoveredElement As Object = Nothing
     Private _multiline As Boolean = True
-    Private _scrollBarTooltipText As String = ""
+    Private _toolTipText As String = ""
 
 
     <System.Diagnostics.DebuggerNonUserCode()> _
@@ -71,7 +71,7 @@ Public Class ExplorerBar
         _autoScroller = New App.Toggles.ExplorerBarMessageFilter(Me)
 
         ' Add any initialization after the InitializeComponent() call
-        _mainContainer = New ExplorerBarGroups(Me)
+        _groups = New ExplorerBarGroups(Me)
 
         ' The panel is a child control placed fully outside the client area at twice its own size.
         ' It is never seen but stays part of the control tree.
@@ -81,8 +81,8 @@ Public Class ExplorerBar
         Me.Controls.Add(sc)
         ' The control itself is registered as the owner. HandleHostClick ignores panels whose
         ' owner is Me.
-        _groupCacheScroolar.Add(Me, sc)
-        _groupCacheParent.Add(sc, Me)
+        _hostPanels.Add(Me, sc)
+        _panelOwners.Add(sc, Me)
     End Sub
 
 #End Region
@@ -99,155 +99,154 @@ Public Class ExplorerBar
     ''' Tab entry point for a host panel. When a keyboard target exists, navigation continues from
     ''' it.
     ''' </summary>
-    Private Function FirstItem(ByVal panel As ExplorerBarPanel, ByVal CheckFocus As Boolean) As Object
-        Dim xo As Object = Nothing
+    Private Function GetTabTarget(ByVal panel As ExplorerBarPanel, ByVal backward As Boolean) As Object
+        Dim result As Object = Nothing
         If _keyItem Is Nothing Then
-            Dim oeg As Object = _groupCacheParent.Item(panel)
-            If TypeOf oeg Is ExplorerBarItem Then
-                Dim foc As Object = oeg
-                xo = Me.FirstItem(foc, CheckFocus)
+            Dim owner As Object = _panelOwners.Item(panel)
+            If TypeOf owner Is ExplorerBarItem Then
+                result = Me.GetTabNeighbour(owner, backward)
             Else
-                xo = Me.FirstItem(CheckFocus)
+                result = Me.GetTabStart(backward)
             End If
         Else
-            xo = Me.FirstItem(_keyItem, CheckFocus)
+            result = Me.GetTabNeighbour(_keyItem, backward)
         End If
-        Return xo
+        Return result
     End Function
 
     ''' <summary>
-    ''' Start point for Tab navigation when nothing has keyboard focus. Backward (CheckFocus True)
+    ''' Start point for Tab navigation when nothing has keyboard focus. Backward
     ''' gives the last group's last item if that group is expanded, otherwise the last group itself.
     ''' Forward gives the first group. With no groups, both return Nothing.
     ''' </summary>
-    Private Function FirstItem(ByVal CheckFocus As Boolean) As Object
-        Dim xo As Object = Nothing
-        If CheckFocus Then
-            Dim t As Integer = _mainContainer.Count - 1
+    Private Function GetTabStart(ByVal backward As Boolean) As Object
+        Dim result As Object = Nothing
+        If backward Then
+            Dim t As Integer = _groups.Count - 1
             Do While t >= 0
-                If _mainContainer.Item(t).Expanded Then
-                    xo = _mainContainer.Item(t).Items.GetLastItem()
+                If _groups.Item(t).Expanded Then
+                    result = _groups.Item(t).Items.GetLastItem()
                 End If
-                If xo Is Nothing Then xo = _mainContainer.Item(t)
+                If result Is Nothing Then result = _groups.Item(t)
                 t = t - 1
-                ' The loop stops after the last group, because xo always falls back to that group.
-                If Not xo Is Nothing Then Exit Do
+                ' The loop stops after the last group, because result always falls back to that group.
+                If Not result Is Nothing Then Exit Do
             Loop
         Else
             Dim t As Integer = 0
-            Do While xo Is Nothing AndAlso t < _mainContainer.Count
-                xo = _mainContainer.Item(t)
+            Do While result Is Nothing AndAlso t < _groups.Count
+                result = _groups.Item(t)
                 t = t + 1
             Loop
         End If
-        Return xo
+        Return result
     End Function
 
     ''' <summary>
-    ''' Finds the Tab neighbour of an item or a group. CheckFocus True means backward, as with
-    ''' Shift+Tab. Any other object type returns Nothing.
+    ''' Finds the Tab neighbour of an item or a group, going backward (as with Shift+Tab) when
+    ''' backward is True. Any other object type returns Nothing.
     ''' </summary>
-    Private Function FirstItem(ByVal ee As Object, ByVal CheckFocus As Boolean) As Object
-        Dim xo As Object = Nothing
-        If TypeOf (ee) Is ExplorerBarItem Then
-            Dim f As Boolean
-            Dim p As ExplorerBarGroup
-            Dim eei As ExplorerBarItem = ee
-            p = eei.Group()
-            f = False
-            ' ContainerOK accepts every group. So from an item, backward returns the item's own
+    Private Function GetTabNeighbour(ByVal target As Object, ByVal backward As Boolean) As Object
+        Dim result As Object = Nothing
+        If TypeOf (target) Is ExplorerBarItem Then
+            Dim done As Boolean
+            Dim group As ExplorerBarGroup
+            Dim item As ExplorerBarItem = target
+            group = item.Group()
+            done = False
+            ' CanHaveAFocus accepts every group. So from an item, backward returns the item's own
             ' group and forward returns the next group, or Nothing after the last one.
-            If CheckFocus Then
-                Do While xo Is Nothing AndAlso f = False
-                    xo = p
-                    If Not Me.ContainerOK(xo) Then
-                        xo = p.Items.GetLastItem()
-                        If xo Is Nothing Then
-                            p = _mainContainer.GetPreviousGroup(p)
-                            f = (p Is Nothing)
+            If backward Then
+                Do While result Is Nothing AndAlso done = False
+                    result = group
+                    If Not Me.CanHaveAFocus(result) Then
+                        result = group.Items.GetLastItem()
+                        If result Is Nothing Then
+                            group = _groups.GetPreviousGroup(group)
+                            done = (group Is Nothing)
                         Else
-                            f = True
+                            done = True
                         End If
                     Else
-                        f = True
+                        done = True
                     End If
                 Loop
             Else
-                Do While xo Is Nothing AndAlso f = False
-                    xo = _mainContainer.GetNextGroup(p)
-                    If Not xo Is Nothing Then
-                        If Not Me.ContainerOK(xo) Then
-                            p = xo
-                            xo = Nothing
-                            xo = p.Items.GetFirstItem()
-                            If xo Is Nothing Then
-                                p = _mainContainer.GetNextGroup(p)
-                                f = (p Is Nothing)
+                Do While result Is Nothing AndAlso done = False
+                    result = _groups.GetNextGroup(group)
+                    If Not result Is Nothing Then
+                        If Not Me.CanHaveAFocus(result) Then
+                            group = result
+                            result = Nothing
+                            result = group.Items.GetFirstItem()
+                            If result Is Nothing Then
+                                group = _groups.GetNextGroup(group)
+                                done = (group Is Nothing)
                             Else
-                                f = True
+                                done = True
                             End If
                         Else
-                            f = True
+                            done = True
                         End If
                     Else
-                        f = True
+                        done = True
                     End If
                 Loop
             End If
-        ElseIf TypeOf (ee) Is ExplorerBarGroup Then
+        ElseIf TypeOf (target) Is ExplorerBarGroup Then
             ' From a group, backward returns the previous group's last item if that group is
             ' expanded, otherwise the previous group. Forward returns this group's first item if
             ' it is expanded, otherwise the next group. At either end the result is Nothing.
-            Dim et As ExplorerBarGroup = ee
-            If CheckFocus Then
-                et = _mainContainer.GetPreviousGroup(et)
-                If Not et Is Nothing Then
-                    If et.Expanded Then xo = et.Items.GetLastItem()
-                    If xo Is Nothing Then xo = et
+            Dim group As ExplorerBarGroup = target
+            If backward Then
+                group = _groups.GetPreviousGroup(group)
+                If Not group Is Nothing Then
+                    If group.Expanded Then result = group.Items.GetLastItem()
+                    If result Is Nothing Then result = group
                 End If
             Else
-                If et.Expanded Then xo = et.Items.GetFirstItem()
-                If xo Is Nothing Then xo = _mainContainer.GetNextGroup(et)
+                If group.Expanded Then result = group.Items.GetFirstItem()
+                If result Is Nothing Then result = _groups.GetNextGroup(group)
             End If
         End If
-        Return xo
+        Return result
     End Function
 
     Friend Function GroupFromItem(ByVal ei As ExplorerBarItem) As ExplorerBarGroup
-        Return _mainContainer.FindGroupByItem(ei)
+        Return _groups.FindGroupByItem(ei)
     End Function
 
-    Private Function GroupFromControl(ByVal panel As ExplorerBarPanel) As Object
-        Dim xo As Object = _groupCacheScroolar.Item(panel)
-        If Me.IsGroupOrGroupItem(xo) Then Return xo
+    Private Function GetLinkedElement(ByVal panel As ExplorerBarPanel) As Object
+        Dim element As Object = _hostPanels.Item(panel)
+        If Me.IsGroupOrGroupItem(element) Then Return element
         Return Nothing
     End Function
 
     ''' <summary>
-    ''' Arrow-key neighbour. Up (CheckFocus True) inside an expanded group moves to the previous
+    ''' Arrow-key neighbour. Up (up True) inside an expanded group moves to the previous
     ''' item, and from the first item it moves to the group title. Down moves to the next item, then
     ''' to the next group.
     ''' </summary>
-    Private Function NextAfterItem(ByVal ee As Object, ByVal CheckFocus As Boolean) As Object
-        Dim x As Object = Nothing
+    Private Function GetAdjacentItem(ByVal target As Object, ByVal up As Boolean) As Object
+        Dim result As Object = Nothing
         ' With no keyboard target yet, both directions start at the first group.
         If _keyItem Is Nothing Then
-            x = Me.FirstItem(False)
-        ElseIf TypeOf (ee) Is ExplorerBarItem Then
-            Dim xo As ExplorerBarGroup
-            Dim eei As ExplorerBarItem = ee
-            xo = eei.Group()
-            If CheckFocus Then
-                If xo.Expanded Then x = xo.Items.GetPreviousItem(eei)
-                If x Is Nothing Then x = xo
+            result = Me.GetTabStart(False)
+        ElseIf TypeOf (target) Is ExplorerBarItem Then
+            Dim group As ExplorerBarGroup
+            Dim item As ExplorerBarItem = target
+            group = item.Group()
+            If up Then
+                If group.Expanded Then result = group.Items.GetPreviousItem(item)
+                If result Is Nothing Then result = group
             Else
-                If xo.Expanded Then x = eei.Group().Items.GetNextItem(eei)
-                If x Is Nothing Then x = _mainContainer.GetNextGroup(xo)
+                If group.Expanded Then result = item.Group().Items.GetNextItem(item)
+                If result Is Nothing Then result = _groups.GetNextGroup(group)
             End If
         Else
-            x = Me.FirstItem(ee, CheckFocus)
+            result = Me.GetTabNeighbour(target, up)
         End If
-        Return x
+        Return result
     End Function
 
     Private Function IsGroupOrGroupItem(ByVal target As Object) As Boolean
@@ -263,7 +262,7 @@ Public Class ExplorerBar
     ''' <summary>
     ''' Decides what counts as clickable: every group, and only toggle or link items.
     ''' </summary>
-    Private Function ContainerOK(ByVal target As Object) As Boolean
+    Private Function CanHaveAFocus(ByVal target As Object) As Boolean
         If Not target Is Nothing Then
             If TypeOf target Is ExplorerBarGroup Then
                 Return True
@@ -278,7 +277,7 @@ Public Class ExplorerBar
     ''' <summary>
     ''' Mouse hit test. For a group only its title counts; for an item, its own bounds.
     ''' </summary>
-    Private Function ContainerOK(ByVal target As Object, ByVal pt As Point) As Boolean
+    Private Function HitTestElement(ByVal target As Object, ByVal pt As Point) As Boolean
         If Not target Is Nothing Then
             If TypeOf target Is ExplorerBarGroup Then
                 Return CType(target, ExplorerBarGroup).IsPointInTitle(pt)
@@ -293,7 +292,7 @@ Public Class ExplorerBar
     Private Function GroupFromPoint(ByVal pt As Point) As ExplorerBarGroup
         Dim eg As ExplorerBarGroup
         Dim result As ExplorerBarGroup = Nothing
-        For Each eg In _mainContainer
+        For Each eg In _groups
             If eg.IsPointInTitle(pt) Then
                 result = eg
                 Exit For
@@ -304,7 +303,7 @@ Public Class ExplorerBar
 
     Private Function ItemFromPoint(ByVal pt As Point) As ExplorerBarItem
         Dim result As ExplorerBarItem = Nothing
-        For Each eg As ExplorerBarGroup In _mainContainer
+        For Each eg As ExplorerBarGroup In _groups
             For Each ei As ExplorerBarItem In eg.Items
                 ' Items in collapsed groups are skipped even though they are still in the
                 ' collection.
@@ -324,26 +323,26 @@ Public Class ExplorerBar
     ''' </summary>
     Friend Function ProcessNavigationKey(ByVal panel As ExplorerBarPanel, ByVal vKeys As System.Windows.Forms.Keys) As Boolean
         _focusSource = FocusSource.Keyboard
-        Dim dKO As Boolean = False
+        Dim handled As Boolean = False
         If vKeys = Keys.Tab OrElse vKeys = (Keys.Tab Or Keys.Shift) Then
-            Dim oe As Object = Me.FirstItem(panel, (vKeys And Keys.Shift) = Keys.Shift)
-            If Not oe Is Nothing Then
-                Me.CheckItemFocus(oe, True)
-                dKO = True
+            Dim target As Object = Me.GetTabTarget(panel, (vKeys And Keys.Shift) = Keys.Shift)
+            If Not target Is Nothing Then
+                Me.ShowFocusFor(target, True)
+                handled = True
             ElseIf Not _keyItem Is Nothing Then
-                Me.CheckItemFocus(_keyItem, False)
+                Me.ShowFocusFor(_keyItem, False)
             End If
             If _focusSource <> FocusSource.Keyboard Then
                 _focusSource = FocusSource.Keyboard
                 Invalidate()
             End If
         Else
-            If Not _keyItem Is Nothing AndAlso Me.ContainerOK(_keyItem) Then
+            If Not _keyItem Is Nothing AndAlso Me.CanHaveAFocus(_keyItem) Then
                 Me.PerformItemClick()
-                dKO = True
+                handled = True
             End If
         End If
-        Return dKO
+        Return handled
     End Function
 
     ''' <summary>
@@ -351,14 +350,14 @@ Public Class ExplorerBar
     ''' KeyDown instead of the form using them to move focus.
     ''' </summary>
     Protected Overrides Function IsInputKey(ByVal keyData As System.Windows.Forms.Keys) As Boolean
-        Dim ScholNothing As Boolean = False
+        Dim result As Boolean = False
         Select Case keyData
             Case Keys.Tab, Keys.Return, Keys.Left, Keys.Up, Keys.Right, Keys.Down
-                ScholNothing = True
+                result = True
             Case Else
-                ScholNothing = MyBase.IsInputKey(keyData)
+                result = MyBase.IsInputKey(keyData)
         End Select
-        Return ScholNothing
+        Return result
     End Function
 
     ''' <summary>
@@ -374,15 +373,15 @@ Public Class ExplorerBar
     ''' not depend on whether the scrollbar is shown.
     ''' </summary>
     Private Function CreateMeasureParams(ByVal g As System.Drawing.Graphics) As MeasureItemParams
-        Dim t As Integer = Me.Size.Width
-        Dim d As Integer = Me.Size.Width - VScrollBar.Width
-        Return New MeasureItemParams(g, Me.Font, t, d, _dgb)
+        Dim widthWithoutScroll As Integer = Me.Size.Width
+        Dim widthWithScroll As Integer = Me.Size.Width - VScrollBar.Width
+        Return New MeasureItemParams(g, Me.Font, widthWithoutScroll, widthWithScroll, _drawGroupsBackground)
     End Function
 
 
-    Friend ReadOnly Property HoveredItem() As Object
+    Friend ReadOnly Property HoveredElement() As Object
         Get
-            Return _mUnder
+            Return _hoveredElement
         End Get
     End Property
 
@@ -404,30 +403,30 @@ Public Class ExplorerBar
     ''' and raises its click with no button and the current cursor position.
     ''' </summary>
     Protected Overrides Function ProcessMnemonic(ByVal charCode As Char) As Boolean
-        Dim xx As Boolean = False
-        For Each eb As ExplorerBarGroup In _mainContainer
-            If eb.ContainsMnemonic(charCode) Then
-                eb.Focused = True
-                Using e As New GroupClickEventArgs(eb, MouseButtons.None, Me.PointToClient(Cursor.Position))
+        Dim handled As Boolean = False
+        For Each group As ExplorerBarGroup In _groups
+            If group.ContainsMnemonic(charCode) Then
+                group.Focused = True
+                Using e As New GroupClickEventArgs(group, MouseButtons.None, Me.PointToClient(Cursor.Position))
                     Call OnGroupClick(e)
                 End Using
-                xx = True
+                handled = True
                 Exit For
             End If
-            For Each it As ExplorerBarItem In eb.Items
-                If it.ContainsMnemonic(charCode) Then
-                    it.Focused = True
-                    Using e As New ItemClickEventArgs(it, MouseButtons.None, Me.PointToClient(Cursor.Position))
+            For Each item As ExplorerBarItem In group.Items
+                If item.ContainsMnemonic(charCode) Then
+                    item.Focused = True
+                    Using e As New ItemClickEventArgs(item, MouseButtons.None, Me.PointToClient(Cursor.Position))
                         Call OnItemClick(e)
                     End Using
-                    xx = True
+                    handled = True
                     Exit For
                 End If
             Next
-            If xx Then Exit For
+            If handled Then Exit For
         Next
 
-        If xx Then
+        If handled Then
             Return True
         End If
 
@@ -451,22 +450,22 @@ Public Class ExplorerBar
     ''' Groups toggle only on a left click or a keyboard click (None). Other buttons still raise
     ''' GroupClick without toggling. Items raise ItemClick only when they are toggle or link items.
     ''' </summary>
-    Private Sub PerformItemClick(ByVal b As System.Windows.Forms.MouseButtons, ByVal ps As Point)
+    Private Sub PerformItemClick(ByVal button As System.Windows.Forms.MouseButtons, ByVal clickPoint As Point)
         If Not _keyItem Is Nothing Then
-            If Me.ContainerOK(_keyItem) Then
+            If Me.CanHaveAFocus(_keyItem) Then
                 If TypeOf _keyItem Is ExplorerBarGroup Then
-                    If b = MouseButtons.None OrElse b = MouseButtons.Left Then
-                        If Me.ContainerOK((_keyItem)) Then
-                            Dim ei As ExplorerBarGroup = _keyItem
-                            Call Me.AnimateGroupToggle(ei)
+                    If button = MouseButtons.None OrElse button = MouseButtons.Left Then
+                        If Me.CanHaveAFocus((_keyItem)) Then
+                            Dim group As ExplorerBarGroup = _keyItem
+                            Call Me.AnimateGroupToggle(group)
                         End If
                     End If
-                    Using Ew As New GroupClickEventArgs(_keyItem, b, ps)
-                        Call OnGroupClick(Ew)
+                    Using args As New GroupClickEventArgs(_keyItem, button, clickPoint)
+                        Call OnGroupClick(args)
                     End Using
                 Else
-                    Using ee As New ItemClickEventArgs(_keyItem, b, ps)
-                        Call OnItemClick(ee)
+                    Using args As New ItemClickEventArgs(_keyItem, button, clickPoint)
+                        Call OnItemClick(args)
                     End Using
                 End If
             End If
@@ -486,12 +485,12 @@ Public Class ExplorerBar
     ''' </summary>
     Private Sub PaintCommonBackground(ByVal g As System.Drawing.Graphics, ByVal r As System.Drawing.Rectangle)
         If Me.BackgroundImage Is Nothing AndAlso r.Width > 0 Then
-            Dim s As Color = Me.BackColor
+            Dim startColor As Color = Me.BackColor
             ' With the gradient off, both colours equal BackColor, so the brush paints a solid
             ' fill.
-            Dim sp As Color = IIf(_lgEnable, _lgColor, Me.BackColor)
-            Using wFrom As New LinearGradientBrush(r, s, sp, _lgMode)
-                g.FillRectangle(wFrom, r)
+            Dim endColor As Color = IIf(_gradientEnabled, _gradientColor, Me.BackColor)
+            Using brush As New LinearGradientBrush(r, startColor, endColor, _gradientMode)
+                g.FillRectangle(brush, r)
             End Using
         End If
     End Sub
@@ -500,33 +499,33 @@ Public Class ExplorerBar
     ''' Draws a rounded outline one pixel outside a transparent fill. Example: width 200 and margin
     ''' 4 give a fill over x 4 to 195 and an outline from x 3 to x 196, with 2-pixel corners.
     ''' </summary>
-    Private Sub PaintGroupBorder(ByVal g As Graphics, ByVal r As Rectangle, ByVal top As Integer, ByVal height As Integer, ByVal mrg As Integer)
-        Dim hh As Integer = height
-        If hh > r.Height Then hh = r.Height
-        Dim t As New Rectangle(mrg, top, r.Width - mrg * 2, height)
-        Using eee As Brush = New SolidBrush(Color.Transparent)
-            g.FillRectangle(eee, t)
+    Private Sub PaintGroupBorder(ByVal g As Graphics, ByVal r As Rectangle, ByVal top As Integer, ByVal height As Integer, ByVal sideMargin As Integer)
+        Dim visibleHeight As Integer = height
+        If visibleHeight > r.Height Then visibleHeight = r.Height
+        Dim fill As New Rectangle(sideMargin, top, r.Width - sideMargin * 2, height)
+        Using brush As Brush = New SolidBrush(Color.Transparent)
+            g.FillRectangle(brush, fill)
         End Using
-        Dim ww As Integer = mrg - 1
-        Dim top1 As Integer = top - 1
-        Dim hh1 As Integer = ww + r.Width - mrg * 2 + 1
-        Dim h2 As Integer = top1 + height + 1
-        Using gPanel As New GraphicsPath
-            gPanel.AddLine(ww, top1 + 2, ww + 2, top1)
-            gPanel.AddLine(ww + 2, top1, hh1 - 2, top1)
-            gPanel.AddLine(hh1 - 2, top1, hh1, top1 + 2)
-            gPanel.AddLine(hh1, top1 + 2, hh1, h2 - 2)
-            gPanel.AddLine(hh1, h2 - 2, hh1 - 2, h2)
-            gPanel.AddLine(hh1 - 2, h2, ww + 2, h2)
-            gPanel.AddLine(ww + 2, h2, ww, h2 - 2)
-            gPanel.CloseFigure()
-            g.DrawPath(Pens.White, gPanel)
+        Dim lineLeft As Integer = sideMargin - 1
+        Dim lineTop As Integer = top - 1
+        Dim lineRight As Integer = lineLeft + r.Width - sideMargin * 2 + 1
+        Dim lineBottom As Integer = lineTop + height + 1
+        Using path As New GraphicsPath
+            path.AddLine(lineLeft, lineTop + 2, lineLeft + 2, lineTop)
+            path.AddLine(lineLeft + 2, lineTop, lineRight - 2, lineTop)
+            path.AddLine(lineRight - 2, lineTop, lineRight, lineTop + 2)
+            path.AddLine(lineRight, lineTop + 2, lineRight, lineBottom - 2)
+            path.AddLine(lineRight, lineBottom - 2, lineRight - 2, lineBottom)
+            path.AddLine(lineRight - 2, lineBottom, lineLeft + 2, lineBottom)
+            path.AddLine(lineLeft + 2, lineBottom, lineLeft, lineBottom - 2)
+            path.CloseFigure()
+            g.DrawPath(Pens.White, path)
         End Using
     End Sub
 
 
     Private Sub ReloadAllGroupsBackgroundImage()
-        For Each ei As ExplorerBarGroup In _mainContainer
+        For Each ei As ExplorerBarGroup In _groups
             If Not ei.BackgroundImage Is Nothing Then
                 Call ProcessGroupBackgroundImage(ei)
             End If
@@ -534,85 +533,85 @@ Public Class ExplorerBar
         Invalidate()
     End Sub
 
-    Private Sub CheckItemFocus(ByVal target As Object, ByVal value As Boolean)
+    Private Sub ShowFocusFor(ByVal target As Object, ByVal value As Boolean)
         If Not target Is Nothing Then
             If TypeOf target Is ExplorerBarGroup Then
-                Dim eie As ExplorerBarGroup = target
-                eie.Focused = value
+                Dim group As ExplorerBarGroup = target
+                group.Focused = value
             ElseIf TypeOf target Is ExplorerBarItem Then
-                Dim eie As ExplorerBarItem = target
-                eie.Focused = value
+                Dim item As ExplorerBarItem = target
+                item.Focused = value
             End If
         End If
     End Sub
 
-    Private Sub CheckItemMouseDown(ByVal target As Object, ByVal value As Boolean)
+    Private Sub ShowMouseDownFor(ByVal target As Object, ByVal value As Boolean)
         If Not (target Is Nothing) Then
             If TypeOf target Is ExplorerBarGroup Then
-                Dim eie As ExplorerBarGroup = target
-                eie.MouseDown = value
+                Dim group As ExplorerBarGroup = target
+                group.MouseDown = value
             ElseIf TypeOf target Is ExplorerBarItem Then
-                Dim eie As ExplorerBarItem = target
-                eie.MouseDown = value
+                Dim item As ExplorerBarItem = target
+                item.MouseDown = value
             End If
         End If
     End Sub
 
-    Private Sub CheckItemMouseOver(ByVal target As Object, ByVal value As Boolean)
+    Private Sub ShowMouseOverFor(ByVal target As Object, ByVal value As Boolean)
         If Not target Is Nothing Then
             If TypeOf target Is ExplorerBarGroup Then
-                Dim eie As ExplorerBarGroup = target
-                eie.MouseOver = value
+                Dim group As ExplorerBarGroup = target
+                group.MouseOver = value
             ElseIf TypeOf target Is ExplorerBarItem Then
-                Dim eie As ExplorerBarItem = target
-                eie.MouseOver = value
+                Dim item As ExplorerBarItem = target
+                item.MouseOver = value
             End If
         End If
     End Sub
 
 
     ''' <summary>
-    ''' Animates an expand or collapse in place. so is the starting height and py the target height,
-    ''' both taken for the current scrollbar state. The loop repaints synchronously on the UI
-    ''' thread, so input waits until the animation ends.
+    ''' Animates an expand or collapse in place. startHeight is the starting height and endHeight
+    ''' the target height, both taken for the current scrollbar state. The loop repaints
+    ''' synchronously on the UI thread, so input waits until the animation ends.
     ''' </summary>
     Friend Sub AnimateGroupToggle(ByVal group As ExplorerBarGroup)
         If Me.Disposing Then Exit Sub
-        Dim sbv As Boolean = VScrollBar.Visible
-        Dim fy As Double = 0
-        Dim so As Integer = 0
-        Dim py As Integer = 0
+        Dim scrollBarShown As Boolean = VScrollBar.Visible
+        Dim acceleration As Double = 0
+        Dim startHeight As Integer = 0
+        Dim endHeight As Integer = 0
         ' The full height is always read while the group is still expanded. When collapsing, both
         ' heights are read before the flag is cleared; when expanding, the collapsed height is
         ' read first and the full height after the flag is set.
         If group.Expanded Then
-            If sbv Then
-                so = group.GetHeightWithScroll()
+            If scrollBarShown Then
+                startHeight = group.GetHeightWithScroll()
             Else
-                so = group.GetHeightWithoutScroll()
+                startHeight = group.GetHeightWithoutScroll()
             End If
-            If sbv Then
-                py = group.GetCollapsedHeightWithScroll()
+            If scrollBarShown Then
+                endHeight = group.GetCollapsedHeightWithScroll()
             Else
-                py = group.GetCollapsedHeight()
+                endHeight = group.GetCollapsedHeight()
             End If
             group.SetExpandedState(False)
         Else
-            If sbv Then
-                so = group.GetCollapsedHeightWithScroll()
+            If scrollBarShown Then
+                startHeight = group.GetCollapsedHeightWithScroll()
             Else
-                so = group.GetCollapsedHeight()
+                startHeight = group.GetCollapsedHeight()
             End If
             group.SetExpandedState(True)
-            If sbv Then
-                py = group.GetHeightWithScroll()
+            If scrollBarShown Then
+                endHeight = group.GetHeightWithScroll()
             Else
-                py = group.GetHeightWithoutScroll()
+                endHeight = group.GetHeightWithoutScroll()
             End If
         End If
-        ' fy is +1 when growing, -1 when shrinking and 0 when both heights match. At 0 the step
-        ' stays 0 and the loop never runs, because s already equals py.
-        fy = Math.Sign(py - so)
+        ' acceleration is +1 when growing, -1 when shrinking and 0 when both heights match. At 0
+        ' the step stays 0 and the loop never runs, because currentHeight already equals endHeight.
+        acceleration = Math.Sign(endHeight - startHeight)
 
         ' The virtual size is updated to the final height before any frame is drawn, so the
         ' scrollbar is already correct during the animation.
@@ -625,52 +624,53 @@ Public Class ExplorerBar
                 End If
                 ' The frame buffer is as tall as the larger of the two heights. OnPaint receives
                 ' it through DrawParams. Outside an animation it is Nothing.
-                If (so > py) Then
-                    _buffer = New Bitmap(ClientRectangle.Width, so, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+                If (startHeight > endHeight) Then
+                    _buffer = New Bitmap(ClientRectangle.Width, startHeight, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
                 Else
-                    _buffer = New Bitmap(Me.ClientRectangle.Width, py, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+                    _buffer = New Bitmap(Me.ClientRectangle.Width, endHeight, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
                 End If
-                group.SetAnimationState(fy > 0, fy < 0)
+                group.SetAnimationState(acceleration > 0, acceleration < 0)
 
-                Dim f, c, s As Integer
-                s = so
-                c = CInt(fy)
+                Dim alpha, stepSize, currentHeight As Integer
+                currentHeight = startHeight
+                stepSize = CInt(acceleration)
                 ' The first step is one pixel per two items, and never less than 1. For example, 6
                 ' items give a first step of 3 and 0 or 1 items give 1.
-                c = c * Math.Max(1, group.Items.Count \ 2)
-                f = 255
-                ' Worked example for expanding from 20 to 100 with 6 items: s goes 23, 27, 32, and
-                ' so on. Alpha goes 255*3\80 = 9, then 255*7\80 = 22. The offset s - py climbs
-                ' from -77 toward 0.
-                Do While s <> py
-                    s = s + c
-                    If (fy > 0) Then
-                        f = 255 * (s - so) \ (py - so)
-                        group.SetPositionAndAlpha(s - py, f)
+                stepSize = stepSize * Math.Max(1, group.Items.Count \ 2)
+                alpha = 255
+                ' Worked example for expanding from 20 to 100 with 6 items: currentHeight goes 23, 27,
+                ' 32, and so on. Alpha goes 255*3\80 = 9, then 255*7\80 = 22. The offset
+                ' currentHeight - endHeight climbs from -77 toward 0.
+                Do While currentHeight <> endHeight
+                    currentHeight = currentHeight + stepSize
+                    If (acceleration > 0) Then
+                        alpha = 255 * (currentHeight - startHeight) \ (endHeight - startHeight)
+                        group.SetPositionAndAlpha(currentHeight - endHeight, alpha)
                     Else
-                        ' When collapsing, alpha falls toward 0 and the offset s - so falls from 0
-                        ' to -(so - py).
-                        f = 255 * (s - py) \ (so - py)
-                        group.SetPositionAndAlpha(s - so, f)
+                        ' When collapsing, alpha falls toward 0 and the offset
+                        ' currentHeight - startHeight falls from 0 to -(startHeight - endHeight).
+                        alpha = 255 * (currentHeight - endHeight) \ (startHeight - endHeight)
+                        group.SetPositionAndAlpha(currentHeight - startHeight, alpha)
                     End If
                     ' Update forces the paint now instead of waiting for the message loop, so
                     ' every frame becomes visible.
                     Invalidate()
                     Update()
-                    ' The step grows by the rounded value of fy, and fy is multiplied by 1.25 each
-                    ' frame, so the motion speeds up.
-                    c = c + CInt(fy)
+                    ' The step grows by the rounded value of acceleration, and acceleration is
+                    ' multiplied by 1.25 each frame, so the motion speeds up.
+                    stepSize = stepSize + CInt(acceleration)
                     'Acceleration of animation.
-                    fy = fy * 1.25
-                    ' The step is clipped so that s lands exactly on py. Without this, the s <> py
-                    ' test could be stepped over and the loop would never end.
-                    If fy > 0 Then
-                        If s + c > py Then
-                            c = py - s
+                    acceleration = acceleration * 1.25
+                    ' The step is clipped so that currentHeight lands exactly on endHeight. Without
+                    ' this, the currentHeight <> endHeight test could be stepped over and the loop
+                    ' would never end.
+                    If acceleration > 0 Then
+                        If currentHeight + stepSize > endHeight Then
+                            stepSize = endHeight - currentHeight
                         End If
                     Else
-                        If s + c < py Then
-                            c = py - s
+                        If currentHeight + stepSize < endHeight Then
+                            stepSize = endHeight - currentHeight
                         End If
                     End If
                     'End of animation acceleration.
@@ -703,20 +703,20 @@ Public Class ExplorerBar
     ''' touches is left Nothing.
     ''' </summary>
     Private Sub CleanResource()
-        If Not (_groupCacheParent Is Nothing) Then
-            _groupCacheParent.Clear()
-            _groupCacheParent = Nothing
+        If Not (_panelOwners Is Nothing) Then
+            _panelOwners.Clear()
+            _panelOwners = Nothing
         End If
-        If Not (_groupCacheScroolar Is Nothing) Then
-            _groupCacheScroolar.Clear()
-            _groupCacheScroolar = Nothing
+        If Not (_hostPanels Is Nothing) Then
+            _hostPanels.Clear()
+            _hostPanels = Nothing
         End If
         If Not (_keyItem Is Nothing) Then _keyItem = Nothing
-        If Not (_mUnder Is Nothing) Then _mUnder = Nothing
-        If Not (_mSel Is Nothing) Then _mSel = Nothing
-        If Not (_mainContainer Is Nothing) Then
-            _mainContainer.Dispose()
-            _mainContainer = Nothing
+        If Not (_hoveredElement Is Nothing) Then _hoveredElement = Nothing
+        If Not (_pressedElement Is Nothing) Then _pressedElement = Nothing
+        If Not (_groups Is Nothing) Then
+            _groups.Dispose()
+            _groups = Nothing
         End If
         If Not (_buffer Is Nothing) Then
             _buffer.Dispose()
@@ -745,7 +745,7 @@ Public Class ExplorerBar
         ' are. Group.Top is compared in content coordinates.
         If sb <> 0 AndAlso group.Top <> Integer.MinValue Then
             If group.Top < VScrollBar.Position Then
-                VScrollBar.Position = group.Top - _mg3
+                VScrollBar.Position = group.Top - _groupsVerticalMargin
                 Invalidate()
             ElseIf group.Top + group.GetHeightWithScroll() > Me.ClientRectangle.Height + VScrollBar.Position Then
                 ' Example: Top 300, height 150, client 208, position 50. Since 450 > 258 and 150 <
@@ -755,7 +755,7 @@ Public Class ExplorerBar
                     VScrollBar.Position = (group.Top + group.GetHeightWithScroll()) - Me.ClientRectangle.Height
                     Invalidate()
                 Else
-                    VScrollBar.Position = group.Top - _mg3
+                    VScrollBar.Position = group.Top - _groupsVerticalMargin
                     Invalidate()
                 End If
             End If
@@ -768,9 +768,9 @@ Public Class ExplorerBar
         ' scrollbar verticale.
         If Me.Disposing Then Exit Sub
 
-        Dim sbv As Boolean = VScrollBar.Visible
+        Dim scrollBarShown As Boolean = VScrollBar.Visible
         Dim sb As Integer = 0
-        If sbv AndAlso Not item Is Nothing Then sb = sb Or 1
+        If scrollBarShown AndAlso Not item Is Nothing Then sb = sb Or 1
 
         ' Item.Top is relative to the viewport. For example, Top -30 at position 100 scrolls to
         ' 70.
@@ -793,23 +793,23 @@ Public Class ExplorerBar
     Friend Sub HandleHostClick(ByVal panel As ExplorerBarPanel)
         If Me.Disposing Then Exit Sub
         Dim nextTarget As Object = Nothing
-        Dim z As Object = _groupCacheParent.Item(panel)
-        If Not z Is Nothing Then
-            If Not z Is Me Then
-                If Me.IsGroupOrGroupItem(z) Then
+        Dim owner As Object = _panelOwners.Item(panel)
+        If Not owner Is Nothing Then
+            If Not owner Is Me Then
+                If Me.IsGroupOrGroupItem(owner) Then
                     If Not _keyItem Is Nothing Then
                         ' The old target loses its focus flag before the new one is chosen, so two
                         ' elements are never focused at once.
-                        Call CheckItemFocus(_keyItem, False)
+                        Call ShowFocusFor(_keyItem, False)
                         _keyItem = Nothing
                     End If
-                    nextTarget = Me.FirstItem(Me.IsKeyPressed(Keys.ShiftKey))
+                    nextTarget = Me.GetTabStart(Me.IsKeyPressed(Keys.ShiftKey))
                 Else
-                    nextTarget = Me.NextAfterItem(z, Me.IsKeyPressed(Keys.ShiftKey))
+                    nextTarget = Me.GetAdjacentItem(owner, Me.IsKeyPressed(Keys.ShiftKey))
                 End If
                 If Not nextTarget Is Nothing Then
                     _keyItem = nextTarget
-                    Call CheckItemFocus(_keyItem, True)
+                    Call ShowFocusFor(_keyItem, True)
                 End If
             End If
         End If
@@ -818,16 +818,16 @@ Public Class ExplorerBar
     ''' <summary>
     ''' Moves the keyboard target with Up and Down. Other keys are ignored.
     ''' </summary>
-    Friend Sub HandleHostKeyDown(ByVal sender As Object, ByVal ee As System.Windows.Forms.KeyEventArgs)
-        Dim eo As Object = Nothing
-        Select Case ee.KeyCode
+    Friend Sub HandleHostKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+        Dim target As Object = Nothing
+        Select Case e.KeyCode
             Case Keys.Up
-                eo = Me.NextAfterItem(_keyItem, True)
+                target = Me.GetAdjacentItem(_keyItem, True)
             Case Keys.Down
-                eo = Me.NextAfterItem(_keyItem, False)
+                target = Me.GetAdjacentItem(_keyItem, False)
         End Select
-        If Not eo Is Nothing Then
-            Call CheckItemFocus(eo, True)
+        If Not target Is Nothing Then
+            Call ShowFocusFor(target, True)
         End If
     End Sub
 
@@ -857,11 +857,11 @@ Public Class ExplorerBar
     ''' </summary>
     Friend Sub ClearGroupReferences(ByVal group As ExplorerBarGroup)
         If Me.Disposing Then Exit Sub
-        If _mUnder Is group Then
-            _mUnder = Nothing
+        If _hoveredElement Is group Then
+            _hoveredElement = Nothing
         End If
-        If _mSel Is group Then
-            _mSel = Nothing
+        If _pressedElement Is group Then
+            _pressedElement = Nothing
         End If
         If _keyItem Is group Then
             _keyItem = Nothing
@@ -874,12 +874,12 @@ Public Class ExplorerBar
     ''' previous measurements.
     ''' </summary>
     Friend Sub RecalculateLayout()
-        If Not _mainContainer Is Nothing Then
-            Using rc As System.Drawing.Graphics = NewGraphics()
-                If Not rc Is Nothing Then
-                    Using pr As MeasureItemParams = CreateMeasureParams(rc)
-                        For Each ce As ExplorerBarGroup In _mainContainer
-                            ce.Measure(pr)
+        If Not _groups Is Nothing Then
+            Using g As System.Drawing.Graphics = NewGraphics()
+                If Not g Is Nothing Then
+                    Using measureParams As MeasureItemParams = CreateMeasureParams(g)
+                        For Each group As ExplorerBarGroup In _groups
+                            group.Measure(measureParams)
                         Next
                     End Using
                 End If
@@ -893,12 +893,12 @@ Public Class ExplorerBar
     ''' group or no Graphics is available.
     ''' </summary>
     Friend Sub UpdateItemLayout(ByVal item As ExplorerBarItem)
-        Using rc As System.Drawing.Graphics = NewGraphics()
-            If Not rc Is Nothing Then
-                Dim gg As ExplorerBarGroup = _mainContainer.FindGroupByItem(item)
-                If Not gg Is Nothing Then
-                    Using pr As MeasureItemParams = CreateMeasureParams(rc)
-                        gg.Measure(pr)
+        Using g As System.Drawing.Graphics = NewGraphics()
+            If Not g Is Nothing Then
+                Dim group As ExplorerBarGroup = _groups.FindGroupByItem(item)
+                If Not group Is Nothing Then
+                    Using measureParams As MeasureItemParams = CreateMeasureParams(g)
+                        group.Measure(measureParams)
                     End Using
                     CalculateVirtualSize()
                 End If
@@ -914,7 +914,7 @@ Public Class ExplorerBar
         If Not Me.Disposing Then
             If Not _keyItem Is Nothing Then
                 If _keyItem IsNot target Then
-                    Me.CheckItemFocus(_keyItem, False)
+                    Me.ShowFocusFor(_keyItem, False)
                 End If
             End If
             _keyItem = target
@@ -926,10 +926,10 @@ Public Class ExplorerBar
     ''' </summary>
     Friend Sub SetPressedTarget(ByVal target As Object)
         If Not Me.Disposing Then
-            If (Not _mSel Is Nothing) AndAlso (_mSel IsNot target) Then
-                Me.CheckItemMouseDown(_mSel, False)
+            If (Not _pressedElement Is Nothing) AndAlso (_pressedElement IsNot target) Then
+                Me.ShowMouseDownFor(_pressedElement, False)
             End If
-            _mSel = target
+            _pressedElement = target
         End If
     End Sub
 
@@ -938,12 +938,12 @@ Public Class ExplorerBar
     ''' </summary>
     Friend Sub SetHoveredTarget(ByVal target As Object)
         If Me.Disposing Then Exit Sub
-        If Not _mUnder Is Nothing Then
-            If _mUnder IsNot target Then
-                Me.CheckItemMouseOver(_mUnder, False)
+        If Not _hoveredElement Is Nothing Then
+            If _hoveredElement IsNot target Then
+                Me.ShowMouseOverFor(_hoveredElement, False)
             End If
         End If
-        _mUnder = target
+        _hoveredElement = target
     End Sub
 
     Friend Sub InvalidateItem(ByVal item As ExplorerBarItem)
@@ -954,11 +954,11 @@ Public Class ExplorerBar
     Friend Sub ClearItemReferences(ByVal item As ExplorerBarItem)
         If Me.Disposing Then Exit Sub
 
-        If _mUnder Is item Then
-            _mUnder = Nothing
+        If _hoveredElement Is item Then
+            _hoveredElement = Nothing
         End If
-        If _mSel Is item Then
-            _mSel = Nothing
+        If _pressedElement Is item Then
+            _pressedElement = Nothing
         End If
         If _keyItem Is item Then
             _keyItem = Nothing
@@ -998,7 +998,7 @@ Public Class ExplorerBar
         Else
             _focusSource = FocusSource.None
         End If
-        If _mainContainer.Count > 0 Then
+        If _groups.Count > 0 Then
             ' Si conincide la creazione del control
             ' con un Tab verso indietro allora lo stato
             ' viene impostato sul ultimo item attivato
@@ -1007,9 +1007,9 @@ Public Class ExplorerBar
             If Me.IsKeyPressed(Keys.ShiftKey) Then
                 ' Shift+Tab entry focuses the last group; any other entry focuses the first. With
                 ' no groups, nothing is focused.
-                _mainContainer.Item(_mainContainer.Count - 1).Focused = True
+                _groups.Item(_groups.Count - 1).Focused = True
             Else
-                _mainContainer.Item(0).Focused = True
+                _groups.Item(0).Focused = True
             End If
         End If
     End Sub
@@ -1040,15 +1040,15 @@ Public Class ExplorerBar
     ''' not already a child.
     ''' </summary>
     Friend Sub ReplaceItemHost(ByVal item As ExplorerBarItem, ByVal oldHost As System.Windows.Forms.Control, ByVal newHost As System.Windows.Forms.Control)
-        Dim vv As ExplorerBarPanel = Nothing
+        Dim panel As ExplorerBarPanel = Nothing
         If Not oldHost Is Nothing Then
-            If _groupCacheScroolar.ContainsKey(oldHost) Then
-                vv = CType(_groupCacheScroolar.Item(oldHost), ExplorerBarPanel)
-                _groupCacheParent.Remove(vv)
-                Controls.Remove(vv)
-                _groupCacheScroolar.Remove(oldHost)
-                vv.Dispose()
-                vv = Nothing
+            If _hostPanels.ContainsKey(oldHost) Then
+                panel = CType(_hostPanels.Item(oldHost), ExplorerBarPanel)
+                _panelOwners.Remove(panel)
+                Controls.Remove(panel)
+                _hostPanels.Remove(oldHost)
+                panel.Dispose()
+                panel = Nothing
             End If
             oldHost.Visible = False
         End If
@@ -1056,13 +1056,13 @@ Public Class ExplorerBar
         If Not newHost Is Nothing Then
             If Not Me.Controls.Contains(newHost) Then
                 Controls.Add(newHost)
-                vv = New ExplorerBarPanel(Me)
+                panel = New ExplorerBarPanel(Me)
                 ' Same off-screen placement as in the constructor.
-                vv.Left = -(vv.Width * 2)
-                vv.Top = -(vv.Height * 2)
-                _groupCacheScroolar.Add(newHost, vv)
-                _groupCacheParent.Add(vv, item)
-                Controls.Add(vv)
+                panel.Left = -(panel.Width * 2)
+                panel.Top = -(panel.Height * 2)
+                _hostPanels.Add(newHost, panel)
+                _panelOwners.Add(panel, item)
+                Controls.Add(panel)
             End If
         End If
     End Sub
@@ -1070,22 +1070,22 @@ Public Class ExplorerBar
 
     Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
         MyBase.OnMouseDown(e)
-        Dim slMouse As New Point(e.X, e.Y)
+        Dim mousePoint As New Point(e.X, e.Y)
         ' Group titles are hit-tested before items.
-        Dim e1 As ExplorerBarGroup = Me.GroupFromPoint(slMouse)
-        If Not e1 Is Nothing Then
-            e1.MouseOver = True
-            e1.MouseDown = True
+        Dim group As ExplorerBarGroup = Me.GroupFromPoint(mousePoint)
+        If Not group Is Nothing Then
+            group.MouseOver = True
+            group.MouseDown = True
         Else
-            Dim ei As ExplorerBarItem = Me.ItemFromPoint(slMouse)
-            If Not ei Is Nothing Then
-                ei.MouseOver = True
-                ei.MouseDown = True
-            ElseIf Not (_mUnder Is Nothing) Then
-                If TypeOf _mUnder Is ExplorerBarGroup Then
-                    CType(_mUnder, ExplorerBarGroup).MouseOver = False
-                ElseIf TypeOf _mUnder Is ExplorerBarItem Then
-                    CType(_mUnder, ExplorerBarItem).MouseOver = False
+            Dim item As ExplorerBarItem = Me.ItemFromPoint(mousePoint)
+            If Not item Is Nothing Then
+                item.MouseOver = True
+                item.MouseDown = True
+            ElseIf Not (_hoveredElement Is Nothing) Then
+                If TypeOf _hoveredElement Is ExplorerBarGroup Then
+                    CType(_hoveredElement, ExplorerBarGroup).MouseOver = False
+                ElseIf TypeOf _hoveredElement Is ExplorerBarItem Then
+                    CType(_hoveredElement, ExplorerBarItem).MouseOver = False
                 End If
             End If
         End If
@@ -1093,13 +1093,13 @@ Public Class ExplorerBar
 
     Protected Overrides Sub OnMouseLeave(ByVal e As System.EventArgs)
         MyBase.OnMouseLeave(e)
-        If Not (_mUnder Is Nothing) Then
-            If TypeOf _mUnder Is ExplorerBarGroup Then
-                CType(_mUnder, ExplorerBarGroup).MouseOver = False
-            ElseIf TypeOf _mUnder Is ExplorerBarItem Then
-                CType(_mUnder, ExplorerBarItem).MouseOver = False
+        If Not (_hoveredElement Is Nothing) Then
+            If TypeOf _hoveredElement Is ExplorerBarGroup Then
+                CType(_hoveredElement, ExplorerBarGroup).MouseOver = False
+            ElseIf TypeOf _hoveredElement Is ExplorerBarItem Then
+                CType(_hoveredElement, ExplorerBarItem).MouseOver = False
             End If
-            _mUnder = Nothing
+            _hoveredElement = Nothing
         End If
     End Sub
 
@@ -1108,17 +1108,17 @@ Public Class ExplorerBar
         ' Hover tracking runs only while no button is held.
         If e.Button = MouseButtons.None Then
             ' Skips hit testing when the screen cursor has not moved since the last event.
-            If Cursor.Position <> _ms Then
-                Dim slMouse As New Point(e.X, e.Y)
-                Dim ee As ExplorerBarGroup = Me.GroupFromPoint(slMouse)
-                If Not (ee Is Nothing) Then
-                    ee.MouseOver = True
-                    Me.SetToolTip(ee.ToolTipText)
+            If Cursor.Position <> _lastCursorPosition Then
+                Dim mousePoint As New Point(e.X, e.Y)
+                Dim group As ExplorerBarGroup = Me.GroupFromPoint(mousePoint)
+                If Not (group Is Nothing) Then
+                    group.MouseOver = True
+                    Me.SetToolTip(group.ToolTipText)
                 Else
-                    Dim eu As ExplorerBarItem = Me.ItemFromPoint(slMouse)
-                    If Not eu Is Nothing Then
-                        eu.MouseOver = True
-                        Me.SetToolTip(eu.ToolTipText)
+                    Dim item As ExplorerBarItem = Me.ItemFromPoint(mousePoint)
+                    If Not item Is Nothing Then
+                        item.MouseOver = True
+                        Me.SetToolTip(item.ToolTipText)
                     Else
                         Call SetHoveredTarget(Nothing)
                         Me.SetToolTip("")
@@ -1126,35 +1126,35 @@ Public Class ExplorerBar
                 End If
             End If
             ' The hand cursor shows only over clickable elements.
-            If Not _mUnder Is Nothing AndAlso Me.ContainerOK(_mUnder) Then
+            If Not _hoveredElement Is Nothing AndAlso Me.CanHaveAFocus(_hoveredElement) Then
                 Cursor = Cursors.Hand
             Else
                 Cursor = Cursors.Default
             End If
-            _ms = Cursor.Position
+            _lastCursorPosition = Cursor.Position
         End If
     End Sub
 
     Protected Overrides Sub OnMouseWheel(ByVal e As MouseEventArgs)
         MyBase.OnMouseWheel(e)
         If VScrollBar.Visible Then
-            Dim newvalue As Integer = 0
+            Dim delta As Integer = 0
             ' Each wheel event scrolls one LargeChange, whatever the Delta size. A positive Delta
             ' scrolls up.
             If e.Delta > 0 Then
-                newvalue = VScrollBar.LargeChange
+                delta = VScrollBar.LargeChange
             Else
-                newvalue = VScrollBar.LargeChange * (-1)
+                delta = VScrollBar.LargeChange * (-1)
             End If
-            If newvalue <> 0 Then
+            If delta <> 0 Then
                 ' The position is clamped to Minimum and Maximum.
-                Dim i As Integer = VScrollBar.Position - newvalue
-                If i < VScrollBar.Minimum Then
-                    i = VScrollBar.Minimum
-                ElseIf i >= VScrollBar.Maximum Then
-                    i = VScrollBar.Maximum
+                Dim position As Integer = VScrollBar.Position - delta
+                If position < VScrollBar.Minimum Then
+                    position = VScrollBar.Minimum
+                ElseIf position >= VScrollBar.Maximum Then
+                    position = VScrollBar.Maximum
                 End If
-                VScrollBar.Position = i
+                VScrollBar.Position = position
             End If
         End If
     End Sub
@@ -1162,81 +1162,81 @@ Public Class ExplorerBar
     Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Forms.MouseEventArgs)
         MyBase.OnMouseUp(e)
 
-        Dim slMouse As New Point(e.X, e.Y)
-        Dim f As Boolean = False
-        If Not _mSel Is Nothing Then
+        Dim mousePoint As New Point(e.X, e.Y)
+        Dim clicked As Boolean = False
+        If Not _pressedElement Is Nothing Then
             ' The click fires only if the button is released over the same element that was
             ' pressed. Otherwise the plain control Click is raised.
-            If Me.ContainerOK(_mSel, slMouse) Then
-                Call CheckItemFocus(_mSel, True)
-                Call PerformItemClick(e.Button, slMouse)
-                f = True
+            If Me.HitTestElement(_pressedElement, mousePoint) Then
+                Call ShowFocusFor(_pressedElement, True)
+                Call PerformItemClick(e.Button, mousePoint)
+                clicked = True
             End If
         End If
-        If Not f Then
+        If Not clicked Then
             MyBase.OnClick(EventArgs.Empty)
         End If
         ' Pressed state is cleared on every release, whether or not a click happened.
-        If Not (_mSel Is Nothing) Then
-            Call CheckItemMouseDown(_mSel, False)
-            _mSel = Nothing
+        If Not (_pressedElement Is Nothing) Then
+            Call ShowMouseDownFor(_pressedElement, False)
+            _pressedElement = Nothing
         End If
     End Sub
 
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
-        Dim sf As Boolean
+        Dim scrollShowing As Boolean
         e.Graphics.SmoothingMode = SmoothingMode.AntiAlias
-        Dim w As Rectangle = Me.ClientRectangle
-        If VScrollBar.Visible Then w.Width = w.Width - VScrollBar.Width
-        Call PaintCommonBackground(e.Graphics, w)
-        Dim ww As Integer = w.Width
-        Dim lft As Integer = 0
-        sf = False
+        Dim clientArea As Rectangle = Me.ClientRectangle
+        If VScrollBar.Visible Then clientArea.Width = clientArea.Width - VScrollBar.Width
+        Call PaintCommonBackground(e.Graphics, clientArea)
+        Dim drawWidth As Integer = clientArea.Width
+        Dim scrollLeft As Integer = 0
+        scrollShowing = False
         If VScrollBar.Visible Then
-            lft = ww
-            ww = ww + VScrollBar.Width
-            sf = True
+            scrollLeft = drawWidth
+            drawWidth = drawWidth + VScrollBar.Width
+            scrollShowing = True
         Else
-            lft = ww - VScrollBar.Width
+            scrollLeft = drawWidth - VScrollBar.Width
         End If
         ' Groups are laid out in content coordinates, shifted up by the scroll position.
-        Dim top As Integer = _mg3 - VScrollBar.Position
-        Using pvt As New DrawParams(e.Graphics, Me.Font, ww, lft, sf, _dgb, Me.RightToLeft = System.Windows.Forms.RightToLeft.Yes, top, _buffer, Me.ShowFocusCues, Me.ShowKeyboardCues)
-            Dim f, c As Integer
-            c = 0
-            top = pvt.Top
+        Dim top As Integer = _groupsVerticalMargin - VScrollBar.Position
+        Using paintParams As New DrawParams(e.Graphics, Me.Font, drawWidth, scrollLeft, scrollShowing, _drawGroupsBackground, Me.RightToLeft = System.Windows.Forms.RightToLeft.Yes, top, _buffer, Me.ShowFocusCues, Me.ShowKeyboardCues)
+            Dim index, groupHeight As Integer
+            groupHeight = 0
+            top = paintParams.Top
             ' Without group backgrounds, one rounded border is drawn around the total height of
             ' all groups and their margins.
-            If Not _dgb Then
-                For Each eb As ExplorerBarGroup In _mainContainer
-                    If pvt.ScrollShowing Then
-                        c = c + eb.GetHeightWithScroll()
+            If Not _drawGroupsBackground Then
+                For Each group As ExplorerBarGroup In _groups
+                    If paintParams.ScrollShowing Then
+                        groupHeight = groupHeight + group.GetHeightWithScroll()
                     Else
-                        c = c + eb.GetHeightWithoutScroll()
+                        groupHeight = groupHeight + group.GetHeightWithoutScroll()
                     End If
-                    c = c + _mg3
+                    groupHeight = groupHeight + _groupsVerticalMargin
                 Next
-                Call PaintGroupBorder(e.Graphics, w, pvt.Top, c, _mg2)
+                Call PaintGroupBorder(e.Graphics, clientArea, paintParams.Top, groupHeight, _groupsHorizontalMargin)
             End If
-            top = pvt.Top
-            For f = 0 To _mainContainer.Count - 1
-                Dim vg As ExplorerBarGroup = _mainContainer.Item(f)
-                If pvt.ScrollShowing Then
-                    c = vg.GetHeightWithScroll()
+            top = paintParams.Top
+            For index = 0 To _groups.Count - 1
+                Dim group As ExplorerBarGroup = _groups.Item(index)
+                If paintParams.ScrollShowing Then
+                    groupHeight = group.GetHeightWithScroll()
                 Else
-                    c = vg.GetHeightWithoutScroll()
+                    groupHeight = group.GetHeightWithoutScroll()
                 End If
                 ' Groups entirely outside the viewport are not drawn, and their items are marked
                 ' not visible.
-                If top < w.Height AndAlso top + c >= 0 Then
-                    vg.Draw(pvt)
+                If top < clientArea.Height AndAlso top + groupHeight >= 0 Then
+                    group.Draw(paintParams)
                 Else
-                    vg.SetItemsVisible(False)
+                    group.SetItemsVisible(False)
                 End If
-                top = top + c
-                top = top + _mg3
-                pvt.Top = top
+                top = top + groupHeight
+                top = top + _groupsVerticalMargin
+                paintParams.Top = top
             Next
         End Using
     End Sub
@@ -1265,40 +1265,40 @@ Public Class ExplorerBar
     ''' heights without the scrollbar; the range uses heights with the scrollbar.
     ''' </summary>
     Private Sub CalculateVirtualSize()
-        Dim sh As Integer
-        Dim fi As Integer = _mg3
-        If Not _mainContainer Is Nothing AndAlso _mainContainer.Count > 0 Then
-            fi = fi + _mainContainer.Count * _mg3
+        Dim heightWithoutScroll As Integer
+        Dim heightWithScroll As Integer = _groupsVerticalMargin
+        If Not _groups Is Nothing AndAlso _groups.Count > 0 Then
+            heightWithScroll = heightWithScroll + _groups.Count * _groupsVerticalMargin
         End If
-        If Not _dgb Then
-            fi = fi + _mg3
+        If Not _drawGroupsBackground Then
+            heightWithScroll = heightWithScroll + _groupsVerticalMargin
         End If
-        sh = fi
-        If Not _mainContainer Is Nothing AndAlso _mainContainer.Count > 0 Then
-            Dim ex As ExplorerBarGroup
-            For Each ex In _mainContainer
-                If ex.Expanded Then
-                    fi = fi + ex.GetHeightWithScroll()
-                    sh = sh + ex.GetHeightWithoutScroll()
+        heightWithoutScroll = heightWithScroll
+        If Not _groups Is Nothing AndAlso _groups.Count > 0 Then
+            Dim group As ExplorerBarGroup
+            For Each group In _groups
+                If group.Expanded Then
+                    heightWithScroll = heightWithScroll + group.GetHeightWithScroll()
+                    heightWithoutScroll = heightWithoutScroll + group.GetHeightWithoutScroll()
                 Else
-                    fi = fi + ex.GetCollapsedHeightWithScroll()
-                    sh = sh + ex.GetCollapsedHeight()
+                    heightWithScroll = heightWithScroll + group.GetCollapsedHeightWithScroll()
+                    heightWithoutScroll = heightWithoutScroll + group.GetCollapsedHeight()
                 End If
             Next
         End If
 
-        If sh > ClientRectangle.Height Then
+        If heightWithoutScroll > ClientRectangle.Height Then
             VScrollBar.Visible = True
-            ' Worked example: 3 groups, margin 4, each 100 high, client height 208. fi = 16 + 300
-            ' = 316, so Maximum = 108.
-            VScrollBar.Maximum = fi - ClientRectangle.Height
-            Dim t As Double = fi / ClientRectangle.Height
-            If t > 0 Then
-                ' Continuing the example: t = 316/208 ≈ 1.52, so LargeChange = CInt(108/1.52) = 71
+            ' Worked example: 3 groups, margin 4, each 100 high, client height 208.
+            ' heightWithScroll = 16 + 300 = 316, so Maximum = 108.
+            VScrollBar.Maximum = heightWithScroll - ClientRectangle.Height
+            Dim ratio As Double = heightWithScroll / ClientRectangle.Height
+            If ratio > 0 Then
+                ' Continuing the example: ratio = 316/208 ≈ 1.52, so LargeChange = CInt(108/1.52) = 71
                 ' and SmallChange is capped at 24.
-                Dim jjk As Double = VScrollBar.Maximum / t
+                Dim largeChange As Double = VScrollBar.Maximum / ratio
 
-                VScrollBar.LargeChange = CInt(jjk)
+                VScrollBar.LargeChange = CInt(largeChange)
             Else
                 VScrollBar.LargeChange = 1
             End If
@@ -1320,8 +1320,8 @@ Public Class ExplorerBar
 
 #Region " Properties method"
 
-    Private Sub SetToolTip(ByVal t As String)
-        If Not ToolTipComponent Is Nothing Then ToolTipComponent.SetToolTip(Me, t)
+    Private Sub SetToolTip(ByVal tipText As String)
+        If Not ToolTipComponent Is Nothing Then ToolTipComponent.SetToolTip(Me, tipText)
     End Sub
 
     <Description("Gets/sets whether groups state changes are animated or not."), DefaultValue(True), Category("ExplorerBar")> _
@@ -1337,12 +1337,12 @@ Public Class ExplorerBar
     <Description("Gets/Sets if background title's group must be drawn. If False only Text and Button of groups will be displayed."), DefaultValue(True), Category("ExplorerBar")> _
     Public Property DrawGroupsBackground() As Boolean
         Get
-            Return _dgb
+            Return _drawGroupsBackground
         End Get
         Set(ByVal Value As Boolean)
             ' Group background images are processed again because their appearance depends on this
             ' flag.
-            _dgb = Value
+            _drawGroupsBackground = Value
             ReloadAllGroupsBackgroundImage()
             RecalculateLayout()
         End Set
@@ -1351,11 +1351,11 @@ Public Class ExplorerBar
     <Description("Gets/sets the gradient background colour. Used only if GradientEnabled property is sets to True."), Category("ExplorerBar"), DefaultValue(GetType(System.Drawing.Color), "ControlLightLight")> _
     Public Property GradientColor() As Color
         Get
-            Return _lgColor
+            Return _gradientColor
         End Get
         Set(ByVal Value As Color)
-            If Not _lgColor.Equals(Value) Then
-                _lgColor = Value
+            If Not _gradientColor.Equals(Value) Then
+                _gradientColor = Value
                 Invalidate()
             End If
         End Set
@@ -1364,11 +1364,11 @@ Public Class ExplorerBar
     <Category("ExplorerBar"), DefaultValue(False), Description("Enable/Disable use of background gradient colours.")> _
     Public Property GradientEnabled() As Boolean
         Get
-            Return _lgEnable
+            Return _gradientEnabled
         End Get
         Set(ByVal newValue As Boolean)
-            If _lgEnable <> newValue Then
-                _lgEnable = newValue
+            If _gradientEnabled <> newValue Then
+                _gradientEnabled = newValue
                 VScrollBar.GradientEnabled = newValue
                 Invalidate()
             End If
@@ -1378,11 +1378,11 @@ Public Class ExplorerBar
     <Description("Gets/sets the gradient mode used to draw control background. Used only if GradientEnabled property is sets to True."), DefaultValue(GetType(LinearGradientMode), "Horizontal"), Category("ExplorerBar")> _
     Public Property GradientMode() As LinearGradientMode
         Get
-            Return _lgMode
+            Return _gradientMode
         End Get
         Set(ByVal newValue As LinearGradientMode)
-            If _lgMode <> newValue Then
-                _lgMode = newValue
+            If _gradientMode <> newValue Then
+                _gradientMode = newValue
                 Invalidate()
             End If
         End Set
@@ -1391,18 +1391,18 @@ Public Class ExplorerBar
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Content), Category("ExplorerBar"), Description("Gets the collection of groups associated with this control.")> _
     Public ReadOnly Property Groups() As ExplorerBarGroups
         Get
-            Return _mainContainer
+            Return _groups
         End Get
     End Property
 
     <Category("ExplorerBar"), DefaultValue(4), Description("Gets/Seta the margin between control border and groups.")> _
     Public Property GroupsHorizontalMargin() As Integer
         Get
-            Return _mg2
+            Return _groupsHorizontalMargin
         End Get
         Set(ByVal Value As Integer)
-            If _mg2 <> Value Then
-                _mg2 = Value
+            If _groupsHorizontalMargin <> Value Then
+                _groupsHorizontalMargin = Value
                 Call RecalculateLayout()
             End If
         End Set
@@ -1411,11 +1411,11 @@ Public Class ExplorerBar
     <Category("ExplorerBar"), DefaultValue(4), Description("Gets/Seta the vertical margin between control border and groups.")> _
     Public Property GroupsVerticalMargin() As Integer
         Get
-            Return _mg3
+            Return _groupsVerticalMargin
         End Get
         Set(ByVal Value As Integer)
-            If _mg3 <> Value Then
-                _mg3 = Value
+            If _groupsVerticalMargin <> Value Then
+                _groupsVerticalMargin = Value
                 Call RecalculateLayout()
             End If
         End Set
@@ -1424,11 +1424,11 @@ Public Class ExplorerBar
     <Category("ExplorerBar"), DefaultValue(8), Description("Gets/Sets the internal margin from border of group where item will start to draw.")> _
     Public Property ItemsHorizontalMargin() As Integer
         Get
-            Return _mg4
+            Return _itemsHorizontalMargin
         End Get
         Set(ByVal Value As Integer)
-            If _mg4 <> Value Then
-                _mg4 = Value
+            If _itemsHorizontalMargin <> Value Then
+                _itemsHorizontalMargin = Value
                 Call RequestLayoutUpdate()
             End If
         End Set
@@ -1437,11 +1437,11 @@ Public Class ExplorerBar
     <Category("ExplorerBar"), DefaultValue(0), Description("Gets/Sets the vertical spacing between each item of groups")> _
     Public Property ItemsVerticalMargin() As Integer
         Get
-            Return _mg5
+            Return _itemsVerticalMargin
         End Get
         Set(ByVal Value As Integer)
-            If _mg5 <> Value Then
-                _mg5 = Value
+            If _itemsVerticalMargin <> Value Then
+                _itemsVerticalMargin = Value
                 Call RecalculateLayout()
             End If
         End Set
@@ -1470,10 +1470,10 @@ Public Class ExplorerBar
     <Description("Gets/Sets the text of tooltip associate with the control."), DefaultValue(""), Category("ExplorerBar")> _
     Public Property ToolTipText() As String
         Get
-            Return _scrollBarTooltipText
+            Return _toolTipText
         End Get
         Set(ByVal Value As String)
-            _scrollBarTooltipText = Value
+            _toolTipText = Value
         End Set
     End Property
 
@@ -1481,7 +1481,7 @@ Public Class ExplorerBar
 
 #Region " Event handler method"
 
-    Private Sub ParentStructureChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
+    Private Sub HandleDisposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
         Call CleanResource()
     End Sub
 
