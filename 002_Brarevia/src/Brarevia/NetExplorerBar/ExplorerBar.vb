@@ -16,14 +16,14 @@ Partial Public Class ExplorerBar
 
     Private m_bDrawGroupsBackground As Boolean = True
 
-    Private m_Controls As Hashtable = New Hashtable
-    Private m_Controls2 As Hashtable = New Hashtable
+    Private m_PanelOwners As Hashtable = New Hashtable
+    Private m_HostPanels As Hashtable = New Hashtable
     Private m_Focused As Object = Nothing
 
-    Private m_eScrollState As ToggleState = ToggleState.Second
+    Private m_eFocusSource As ToggleState = ToggleState.Second
     Private m_oMessageFilter As ExplorerBarMessageFilter
 
-    Private m_BackColor As Color = Color.FromKnownColor(KnownColor.ControlLightLight)
+    Private m_GradientColor As Color = Color.FromKnownColor(KnownColor.ControlLightLight)
     Private m_GradientEnabled As Boolean = False
     Private m_GradientMode As LinearGradientMode = LinearGradientMode.Horizontal
     Private m_Groupes As ExplorerBarGroups = Nothing
@@ -33,9 +33,9 @@ Partial Public Class ExplorerBar
     Private m_iItemsHorizontalMargin As Integer = 8
     Private m_iItemsVerticalMargin As Integer = 0
 
-    Private m_oMDItem As Point
-    Private m_oMDOwner As Object = Nothing
-    Private m_oMOObject As Object = Nothing
+    Private m_oLastCursorPosition As Point
+    Private m_oPressedElement As Object = Nothing
+    Private m_oHoveredElement As Object = Nothing
     Private m_bMultiline As Boolean = True
 
     Private m_sToolTipText As String = ""
@@ -87,29 +87,29 @@ Partial Public Class ExplorerBar
         oPanel.Left = -oPanel.Width * 2
         oPanel.Top = -oPanel.Height * 2
         Me.Controls.Add(oPanel)
-        m_Controls2.Add(Me, oPanel)
-        m_Controls.Add(oPanel, Me)
+        m_HostPanels.Add(Me, oPanel)
+        m_PanelOwners.Add(oPanel, Me)
     End Sub
 
 #Region " Tab key options."
-    Private Function GetNextItem(ByVal oObj As ItemPanel, ByVal bShift As Boolean) As Object
+    Private Function GetTabTarget(ByVal oObj As ItemPanel, ByVal bShift As Boolean) As Object
         Dim oNext As Object = Nothing
 
         If m_Focused Is Nothing Then
-            Dim o As Object = m_Controls(oObj)
+            Dim o As Object = m_PanelOwners(oObj)
             If TypeOf o Is ExplorerBarItem Then
-                oNext = GetNextItem(o, bShift)
+                oNext = GetTabNeighbour(o, bShift)
             Else
-                oNext = GetNextItem(bShift)
+                oNext = GetTabStart(bShift)
             End If
         Else
-            oNext = GetNextItem(m_Focused, bShift)
+            oNext = GetTabNeighbour(m_Focused, bShift)
         End If
 
         Return oNext
     End Function
 
-    Private Function GetNextItem(ByVal bShift As Boolean) As Object
+    Private Function GetTabStart(ByVal bShift As Boolean) As Object
         Dim oNext As Object = Nothing
 
         If bShift = True Then
@@ -132,7 +132,7 @@ Partial Public Class ExplorerBar
         Return oNext
     End Function
 
-    Private Function GetNextItem(ByVal oObj As Object, ByVal bShift As Boolean) As Object
+    Private Function GetTabNeighbour(ByVal oObj As Object, ByVal bShift As Boolean) As Object
         Dim oNext As Object = Nothing
 
         If TypeOf oObj Is ExplorerBarItem Then
@@ -212,7 +212,7 @@ Partial Public Class ExplorerBar
     End Function
 
     Private Function GetLinkedElement(ByVal oPanel As ItemPanel) As Object
-        Dim oObj As Object = m_Controls2(oPanel)
+        Dim oObj As Object = m_HostPanels(oPanel)
         If IsExplorerElement(oObj) Then
             Return oObj
         End If
@@ -223,7 +223,7 @@ Partial Public Class ExplorerBar
         Dim oNext As Object = Nothing
 
         If m_Focused Is Nothing Then
-            oNext = GetNextItem(False)
+            oNext = GetTabStart(False)
         ElseIf TypeOf oObj Is ExplorerBarItem Then
             Dim oGroup As ExplorerBarGroup
             Dim oItem As ExplorerBarItem = oObj
@@ -244,7 +244,7 @@ Partial Public Class ExplorerBar
                 End If
             End If
         Else
-            oNext = GetNextItem(oObj, bUp)
+            oNext = GetTabNeighbour(oObj, bUp)
         End If
 
         Return oNext
@@ -322,10 +322,10 @@ Partial Public Class ExplorerBar
         'Manage the tab key selection
         Dim bProcessed As Boolean
 
-        m_eScrollState = ToggleState.First
+        m_eFocusSource = ToggleState.First
         bProcessed = False
         If (sKey = Keys.Tab) OrElse (sKey = (Keys.Shift Or Keys.Tab)) Then
-            Dim oNext As Object = GetNextItem(oObj, (sKey And Keys.Shift) = Keys.Shift)
+            Dim oNext As Object = GetTabTarget(oObj, (sKey And Keys.Shift) = Keys.Shift)
             If oNext IsNot Nothing Then
                 ShowFocusFor(oNext, True)
                 bProcessed = True
@@ -334,8 +334,8 @@ Partial Public Class ExplorerBar
                     ShowFocusFor(m_Focused, False)
                 End If
             End If
-            If m_eScrollState <> ToggleState.First Then
-                m_eScrollState = ToggleState.First
+            If m_eFocusSource <> ToggleState.First Then
+                m_eFocusSource = ToggleState.First
                 Me.Invalidate()
             End If
         Else
@@ -375,7 +375,7 @@ Partial Public Class ExplorerBar
 
     Friend ReadOnly Property HoveredElement() As Object
         Get
-            Return m_oMOObject
+            Return m_oHoveredElement
         End Get
     End Property
 
@@ -438,7 +438,7 @@ Partial Public Class ExplorerBar
     End Function
 
     Friend Function IsKeyboardFocusActive() As Boolean
-        Return m_eScrollState = ToggleState.First
+        Return m_eFocusSource = ToggleState.First
     End Function
 #End Region
 
@@ -492,7 +492,7 @@ Partial Public Class ExplorerBar
             Dim oColor1 As Color = Me.BackColor
             Dim oColor2 As Color
             If m_GradientEnabled Then
-                oColor2 = m_BackColor
+                oColor2 = m_GradientColor
             Else
                 oColor2 = Me.BackColor
             End If
@@ -666,23 +666,23 @@ Partial Public Class ExplorerBar
 
     Private Sub ClearObjects()
         'Clear containers
-        If m_Controls IsNot Nothing Then
-            m_Controls.Clear()
-            m_Controls = Nothing
+        If m_PanelOwners IsNot Nothing Then
+            m_PanelOwners.Clear()
+            m_PanelOwners = Nothing
         End If
-        If m_Controls2 IsNot Nothing Then
-            m_Controls2.Clear()
-            m_Controls2 = Nothing
+        If m_HostPanels IsNot Nothing Then
+            m_HostPanels.Clear()
+            m_HostPanels = Nothing
         End If
 
         If m_Focused IsNot Nothing Then
             m_Focused = Nothing
         End If
-        If m_oMOObject IsNot Nothing Then
-            m_oMOObject = Nothing
+        If m_oHoveredElement IsNot Nothing Then
+            m_oHoveredElement = Nothing
         End If
-        If m_oMDOwner IsNot Nothing Then
-            m_oMDOwner = Nothing
+        If m_oPressedElement IsNot Nothing Then
+            m_oPressedElement = Nothing
         End If
 
         If m_Groupes IsNot Nothing Then
@@ -738,7 +738,7 @@ Partial Public Class ExplorerBar
     Friend Sub ProcessPanelSelection(ByVal oPanel As ItemPanel)
         If (Me.Disposing = False) Then
             Dim oNext As Object = Nothing
-            Dim oOwner As Object = m_Controls(oPanel)
+            Dim oOwner As Object = m_PanelOwners(oPanel)
             If oOwner IsNot Nothing Then
                 If oOwner Is Me Then
                     Return
@@ -748,7 +748,7 @@ Partial Public Class ExplorerBar
                         ShowFocusFor(m_Focused, False)
                         m_Focused = Nothing
                     End If
-                    oNext = GetNextItem(IsKeyPressed(Keys.ShiftKey))
+                    oNext = GetTabStart(IsKeyPressed(Keys.ShiftKey))
                 Else
                     oNext = GetAdjacentItem(oOwner, IsKeyPressed(Keys.ShiftKey))
                 End If
@@ -795,11 +795,11 @@ Partial Public Class ExplorerBar
 
     Friend Sub ClearGroupReferences(ByVal oGrp As ExplorerBarGroup)
         If (Me.Disposing = False) Then
-            If m_oMOObject Is oGrp Then
-                m_oMOObject = Nothing
+            If m_oHoveredElement Is oGrp Then
+                m_oHoveredElement = Nothing
             End If
-            If m_oMDOwner Is oGrp Then
-                m_oMDOwner = Nothing
+            If m_oPressedElement Is oGrp Then
+                m_oPressedElement = Nothing
             End If
             If m_Focused Is oGrp Then
                 m_Focused = Nothing
@@ -848,19 +848,19 @@ Partial Public Class ExplorerBar
 
     Friend Sub SetPressedElement(ByVal oObj As Object)
         If (Me.Disposing = False) Then
-            If m_oMDOwner IsNot Nothing AndAlso m_oMDOwner IsNot oObj Then
-                ShowMouseDownFor(m_oMDOwner, False)
+            If m_oPressedElement IsNot Nothing AndAlso m_oPressedElement IsNot oObj Then
+                ShowMouseDownFor(m_oPressedElement, False)
             End If
-            m_oMDOwner = oObj
+            m_oPressedElement = oObj
         End If
     End Sub
 
     Friend Sub SetHoveredElement(ByVal oObj As Object)
         If (Me.Disposing = False) Then
-            If m_oMOObject IsNot Nothing AndAlso m_oMOObject IsNot oObj Then
-                ShowMouseOverFor(m_oMOObject, False)
+            If m_oHoveredElement IsNot Nothing AndAlso m_oHoveredElement IsNot oObj Then
+                ShowMouseOverFor(m_oHoveredElement, False)
             End If
-            m_oMOObject = oObj
+            m_oHoveredElement = oObj
         End If
     End Sub
 
@@ -873,12 +873,12 @@ Partial Public Class ExplorerBar
     Friend Sub ClearItemReferences(ByVal oItem As ExplorerBarItem)
         If (Me.Disposing = False) Then
             ' Remove the mouse over reference to the item
-            If m_oMOObject Is oItem Then
-                m_oMOObject = Nothing
+            If m_oHoveredElement Is oItem Then
+                m_oHoveredElement = Nothing
             End If
 
-            If m_oMDOwner Is oItem Then
-                m_oMDOwner = Nothing
+            If m_oPressedElement Is oItem Then
+                m_oPressedElement = Nothing
             End If
 
             If m_Focused Is oItem Then
@@ -914,9 +914,9 @@ Partial Public Class ExplorerBar
     Protected Overrides Sub OnGotFocus(ByVal e As System.EventArgs)
         MyBase.OnGotFocus(e)
         If IsKeyPressed(Keys.Tab) Then
-            m_eScrollState = ToggleState.First
+            m_eFocusSource = ToggleState.First
         Else
-            m_eScrollState = ToggleState.Second
+            m_eFocusSource = ToggleState.Second
         End If
         If m_Groupes.Count > 0 Then
             If IsKeyPressed(Keys.ShiftKey) Then
@@ -946,11 +946,11 @@ Partial Public Class ExplorerBar
     Friend Sub ReplaceItemPanel(ByVal oItem As ExplorerBarItem, ByVal oOldControl As Control, ByVal oNewControl As Control)
         Dim oPanel As ItemPanel = Nothing
         If oOldControl IsNot Nothing Then
-            If m_Controls2.ContainsKey(oOldControl) Then
-                oPanel = CType(m_Controls2(oOldControl), ItemPanel)
-                m_Controls.Remove(oPanel)
+            If m_HostPanels.ContainsKey(oOldControl) Then
+                oPanel = CType(m_HostPanels(oOldControl), ItemPanel)
+                m_PanelOwners.Remove(oPanel)
                 Me.Controls.Remove(oPanel)
-                m_Controls2.Remove(oOldControl)
+                m_HostPanels.Remove(oOldControl)
                 oPanel.Dispose()
                 oPanel = Nothing
             End If
@@ -962,8 +962,8 @@ Partial Public Class ExplorerBar
                 oPanel = New ItemPanel(Me)
                 oPanel.Left = -oPanel.Width * 2
                 oPanel.Top = -oPanel.Height * 2
-                m_Controls2.Add(oNewControl, oPanel)
-                m_Controls.Add(oPanel, oItem)
+                m_HostPanels.Add(oNewControl, oPanel)
+                m_PanelOwners.Add(oPanel, oItem)
                 Me.Controls.Add(oPanel)
             End If
         End If
@@ -982,11 +982,11 @@ Partial Public Class ExplorerBar
             If oIt IsNot Nothing Then
                 oIt.MouseOver = True
                 oIt.MouseDown = True
-            ElseIf m_oMOObject IsNot Nothing Then
-                If TypeOf m_oMOObject Is ExplorerBarGroup Then
-                    CType(m_oMOObject, ExplorerBarGroup).MouseOver = False
-                ElseIf TypeOf m_oMOObject Is ExplorerBarItem Then
-                    CType(m_oMOObject, ExplorerBarItem).MouseOver = False
+            ElseIf m_oHoveredElement IsNot Nothing Then
+                If TypeOf m_oHoveredElement Is ExplorerBarGroup Then
+                    CType(m_oHoveredElement, ExplorerBarGroup).MouseOver = False
+                ElseIf TypeOf m_oHoveredElement Is ExplorerBarItem Then
+                    CType(m_oHoveredElement, ExplorerBarItem).MouseOver = False
                 End If
             End If
         End If
@@ -994,20 +994,20 @@ Partial Public Class ExplorerBar
 
     Protected Overrides Sub OnMouseLeave(ByVal e As System.EventArgs)
         MyBase.OnMouseLeave(e)
-        If m_oMOObject IsNot Nothing Then
-            If TypeOf m_oMOObject Is ExplorerBarGroup Then
-                CType(m_oMOObject, ExplorerBarGroup).MouseOver = False
-            ElseIf TypeOf m_oMOObject Is ExplorerBarItem Then
-                CType(m_oMOObject, ExplorerBarItem).MouseOver = False
+        If m_oHoveredElement IsNot Nothing Then
+            If TypeOf m_oHoveredElement Is ExplorerBarGroup Then
+                CType(m_oHoveredElement, ExplorerBarGroup).MouseOver = False
+            ElseIf TypeOf m_oHoveredElement Is ExplorerBarItem Then
+                CType(m_oHoveredElement, ExplorerBarItem).MouseOver = False
             End If
-            m_oMOObject = Nothing
+            m_oHoveredElement = Nothing
         End If
     End Sub
 
     Protected Overrides Sub OnMouseMove(ByVal e As System.Windows.Forms.MouseEventArgs)
         MyBase.OnMouseMove(e)
         If e.Button = MouseButtons.None Then
-            If System.Windows.Forms.Cursor.Position <> m_oMDItem Then
+            If System.Windows.Forms.Cursor.Position <> m_oLastCursorPosition Then
                 Dim oGrp As ExplorerBarGroup
                 Dim oPoint As New Point(e.X, e.Y)
                 oGrp = FindGroupByPoint(oPoint)
@@ -1025,12 +1025,12 @@ Partial Public Class ExplorerBar
                     End If
                 End If
             End If
-            If m_oMOObject IsNot Nothing AndAlso CanHaveAFocus(m_oMOObject) Then
+            If m_oHoveredElement IsNot Nothing AndAlso CanHaveAFocus(m_oHoveredElement) Then
                 Me.Cursor = Cursors.Hand
             Else
                 Me.Cursor = Cursors.Default
             End If
-            m_oMDItem = System.Windows.Forms.Cursor.Position
+            m_oLastCursorPosition = System.Windows.Forms.Cursor.Position
         End If
     End Sub
 
@@ -1060,9 +1060,9 @@ Partial Public Class ExplorerBar
         Dim bClicked As Boolean
         Dim oPoint As New Point(e.X, e.Y)
         bClicked = False
-        If m_oMDOwner IsNot Nothing Then
-            If HitTestElement(m_oMDOwner, oPoint) Then
-                ShowFocusFor(m_oMDOwner, True)
+        If m_oPressedElement IsNot Nothing Then
+            If HitTestElement(m_oPressedElement, oPoint) Then
+                ShowFocusFor(m_oPressedElement, True)
                 PerformFocusedClick(e.Button, oPoint)
                 bClicked = True
             End If
@@ -1070,9 +1070,9 @@ Partial Public Class ExplorerBar
         If Not bClicked Then
             MyBase.OnClick(EventArgs.Empty)
         End If
-        If m_oMDOwner IsNot Nothing Then
-            ShowMouseDownFor(m_oMDOwner, False)
-            m_oMDOwner = Nothing
+        If m_oPressedElement IsNot Nothing Then
+            ShowMouseDownFor(m_oPressedElement, False)
+            m_oPressedElement = Nothing
         End If
     End Sub
 
@@ -1230,11 +1230,11 @@ Partial Public Class ExplorerBar
     <Description("Gets/sets the gradient background colour. Used only if GradientEnabled property is sets to True."), Category("ExplorerBar"), DefaultValue(GetType(Color), "ControlLightLight")> _
     Public Property GradientColor() As Color
         Get
-            Return m_BackColor
+            Return m_GradientColor
         End Get
         Set(ByVal value As Color)
-            If Not m_BackColor.Equals(value) Then
-                m_BackColor = value
+            If Not m_GradientColor.Equals(value) Then
+                m_GradientColor = value
                 Me.Invalidate()
             End If
         End Set
