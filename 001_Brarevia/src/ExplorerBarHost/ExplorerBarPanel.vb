@@ -82,7 +82,7 @@ Partial Friend Class ExplorerBarPanel
 
     If Me.m_oExplorerBar Is Nothing = False Then
       ' Gaining focus is reported to the bar as a click on this host.
-      Me.m_oExplorerBar.HandleHostClick(Me)
+      Me.m_oExplorerBar.HandleHostFocus(Me)
     End If
 
   End Sub

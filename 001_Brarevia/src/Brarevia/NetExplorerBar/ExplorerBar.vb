@@ -75,14 +75,14 @@ Public Class ExplorerBar
 
         ' The panel is a child control placed fully outside the client area at twice its own size.
         ' It is never seen but stays part of the control tree.
-        Dim sc As New ExplorerBarPanel(Me)
-        sc.Left = -(sc.Width * 2)
-        sc.Top = -(sc.Height * 2)
-        Me.Controls.Add(sc)
-        ' The control itself is registered as the owner. HandleHostClick ignores panels whose
+        Dim panel As New ExplorerBarPanel(Me)
+        panel.Left = -(panel.Width * 2)
+        panel.Top = -(panel.Height * 2)
+        Me.Controls.Add(panel)
+        ' The control itself is registered as the owner. HandleHostFocus ignores panels whose
         ' owner is Me.
-        _hostPanels.Add(Me, sc)
-        _panelOwners.Add(sc, Me)
+        _hostPanels.Add(Me, panel)
+        _panelOwners.Add(panel, Me)
     End Sub
 
 #End Region
@@ -525,9 +525,9 @@ Public Class ExplorerBar
 
 
     Private Sub ReloadAllGroupsBackgroundImage()
-        For Each ei As ExplorerBarGroup In _groups
-            If Not ei.BackgroundImage Is Nothing Then
-                Call ProcessGroupBackgroundImage(ei)
+        For Each group As ExplorerBarGroup In _groups
+            If Not group.BackgroundImage Is Nothing Then
+                Call ProcessGroupBackgroundImage(group)
             End If
         Next
         Invalidate()
@@ -786,11 +786,11 @@ Public Class ExplorerBar
     End Sub
 
     ''' <summary>
-    ''' Called when a hidden host panel is clicked. Shift, read from the live keyboard state,
+    ''' Called when a hidden host panel gets focus. Shift, read from the live keyboard state,
     ''' chooses backward movement. A group or item owner restarts navigation from the first or last
     ''' element.
     ''' </summary>
-    Friend Sub HandleHostClick(ByVal panel As ExplorerBarPanel)
+    Friend Sub HandleHostFocus(ByVal panel As ExplorerBarPanel)
         If Me.Disposing Then Exit Sub
         Dim nextTarget As Object = Nothing
         Dim owner As Object = _panelOwners.Item(panel)
