@@ -124,8 +124,8 @@ Namespace Brarevia.NetExplorerBar
         Private cFarTrackPressed As Boolean
         Private cFarArrowState As ArrowState = ArrowState.Default
         Private cTrackRect As Rectangle
-        Private cNearOutRect As Rectangle
-        Private cThumbGradient As Boolean = True
+        Private cPressedTrackRect As Rectangle
+        Private cGradientEnabled As Boolean = True
         Private SmTrackBarLargeChange As Integer = 10
         Private SmTrackBarMax As Integer = 100
         Private SmTrackBarMin As Integer = 0
@@ -136,7 +136,7 @@ Namespace Brarevia.NetExplorerBar
         Private cThumbBottom As Integer
         Private cDragging As Boolean
         Private cThumbHeight As Integer
-        Private cThumbMove As Integer
+        Private cThumbDragOffset As Integer
         Private cThumbRect As Rectangle
         Private cThumbState As ThumbState = ThumbState.Normal
         Private cThumbTop As Integer
@@ -146,8 +146,8 @@ Namespace Brarevia.NetExplorerBar
         Private cNearArrowRect As Rectangle
         Private cNearTrackPressed As Boolean
         Private cNearArrowState As ArrowState = ArrowState.Normal
-        Private cThreadPoint As Integer
-        Private cThumbPos As Integer
+        Private cMouseDownPosition As Integer
+        Private cValue As Integer
         Private cHeightWidth As Short = 19
         Private m_DPI As Integer = 96
 #End Region
@@ -270,7 +270,7 @@ Namespace Brarevia.NetExplorerBar
             ' An empty range (Maximum = Minimum) leaves the factor at 0, so the thumb sits at the
             ' near end instead of dividing by zero.
             If lenScrollRange <> 0 Then
-                sngScalingFactor = (CSng(cThumbPos) - CSng(SmTrackBarMin)) / lenScrollRange
+                sngScalingFactor = (CSng(cValue) - CSng(SmTrackBarMin)) / lenScrollRange
             End If
 
             Return Math.Max(cThumbTop, Math.Min(cThumbBottom, _
@@ -312,7 +312,7 @@ Namespace Brarevia.NetExplorerBar
         Private Function ValueFromThumbPos(ByVal useSmallChange As Boolean, ByVal bSubstract As Boolean) As Integer
             If bSubstract Then
                 Dim temp As Integer
-                temp = cThumbPos - (If(useSmallChange, SmTrackBarSmallChange, SmTrackBarLargeChange))
+                temp = cValue - (If(useSmallChange, SmTrackBarSmallChange, SmTrackBarLargeChange))
 
                 If temp < SmTrackBarMin Then
                     Return SmTrackBarMin
@@ -321,7 +321,7 @@ Namespace Brarevia.NetExplorerBar
                 End If
             Else
                 Dim temp As Integer
-                temp = cThumbPos + (If(useSmallChange, SmTrackBarSmallChange, SmTrackBarLargeChange))
+                temp = cValue + (If(useSmallChange, SmTrackBarSmallChange, SmTrackBarLargeChange))
 
                 If temp > SmTrackBarMax Then
                     Return SmTrackBarMax
@@ -409,7 +409,7 @@ Namespace Brarevia.NetExplorerBar
                 Position = ValueFromThumbPos(False, True)
                 Return True
             ElseIf keyData = Keys.Next Then
-                If cThumbPos + SmTrackBarLargeChange > SmTrackBarMax Then
+                If cValue + SmTrackBarLargeChange > SmTrackBarMax Then
                     Position = SmTrackBarMax
                 Else
                     Position = Position + SmTrackBarLargeChange
@@ -471,15 +471,15 @@ Namespace Brarevia.NetExplorerBar
                 cFarArrowRect = New Rectangle(0, far, thickness, button)
                 cTrackRect = New Rectangle(0, button, thickness, track)
                 cThumbRect = New Rectangle(1, thumbPos, cross, thumb)
-                cNearOutRect.X = 1
-                cNearOutRect.Width = cross
+                cPressedTrackRect.X = 1
+                cPressedTrackRect.Width = cross
             Else
                 cNearArrowRect = New Rectangle(0, 0, button, thickness)
                 cFarArrowRect = New Rectangle(far, 0, button, thickness)
                 cTrackRect = New Rectangle(button, 0, track, thickness)
                 cThumbRect = New Rectangle(thumbPos, 1, thumb, cross)
-                cNearOutRect.Y = 1
-                cNearOutRect.Height = cross
+                cPressedTrackRect.Y = 1
+                cPressedTrackRect.Height = cross
             End If
 
             Me.Invalidate()
@@ -543,7 +543,7 @@ Namespace Brarevia.NetExplorerBar
 
             Dim rect As Rectangle = rectNearOut
 
-            If cThumbGradient Then
+            If cGradientEnabled Then
                 If Me.SmTrackBarOrientation = Orientation.Vertical Then
                     Using brush As New LinearGradientBrush(rect, ControlPaint.LightLight(Me.BackColor), Me.BackColor, LinearGradientMode.Horizontal)
                         g.FillRectangle(brush, rect)
@@ -620,7 +620,7 @@ Namespace Brarevia.NetExplorerBar
 
             Dim predominantGradientMode As LinearGradientMode
 
-            If cThumbGradient Then
+            If cGradientEnabled Then
                 If Me.Orientation = Orientation.Horizontal Then
                     predominantGradientMode = LinearGradientMode.Vertical
                 Else
@@ -730,7 +730,7 @@ Namespace Brarevia.NetExplorerBar
                 If cThumbRect.Contains(ptmouse) Then
                     cDragging = True
                     ' Offset of the grab point inside the thumb, kept for the whole drag.
-                    cThumbMove = If(SmTrackBarOrientation = Orientation.Vertical, _
+                    cThumbDragOffset = If(SmTrackBarOrientation = Orientation.Vertical, _
                         ptmouse.Y - cThumbRect.Y, _
                         ptmouse.X - cThumbRect.X)
                     cThumbState = ThumbState.Pressed
@@ -746,13 +746,13 @@ Namespace Brarevia.NetExplorerBar
                     Me.Invalidate(cFarArrowRect)
                     Me.PerformScroll(True)
                 Else
-                    cThreadPoint = If(SmTrackBarOrientation = Orientation.Vertical, _
+                    cMouseDownPosition = If(SmTrackBarOrientation = Orientation.Vertical, _
                         ptmouse.Y, _
                         ptmouse.X)
 
                     ' A click in the track pages toward the side of the thumb it falls on.
-                    ' cThreadPoint is the target that paging stops at.
-                    If cThreadPoint < If(SmTrackBarOrientation = Orientation.Vertical, cThumbRect.Y, cThumbRect.X) Then
+                    ' cMouseDownPosition is the target that paging stops at.
+                    If cMouseDownPosition < If(SmTrackBarOrientation = Orientation.Vertical, cThumbRect.Y, cThumbRect.X) Then
                         cNearTrackPressed = True
                     Else
                         cFarTrackPressed = True
@@ -761,7 +761,7 @@ Namespace Brarevia.NetExplorerBar
                 End If
 
             ElseIf e.Button = MouseButtons.Right Then
-                cThreadPoint = If(SmTrackBarOrientation = Orientation.Vertical, e.Y, e.X)
+                cMouseDownPosition = If(SmTrackBarOrientation = Orientation.Vertical, e.Y, e.X)
             End If
         End Sub
 
@@ -791,7 +791,7 @@ Namespace Brarevia.NetExplorerBar
             MyBase.OnMouseMove(e)
             If e.Button = MouseButtons.Left Then
                 If cDragging Then
-                    Dim cThumbPosOld As Integer = cThumbPos
+                    Dim cThumbPosOld As Integer = cValue
                     Dim cThumbXY As Integer
 
                     cNearArrowState = ArrowState.Hover
@@ -800,14 +800,14 @@ Namespace Brarevia.NetExplorerBar
                         e.Location.Y, _
                         e.Location.X)
 
-                    If cThumbXY <= cThumbTop + cThumbMove Then
+                    If cThumbXY <= cThumbTop + cThumbDragOffset Then
                         SetThumbPos(cThumbTop)
-                        cThumbPos = SmTrackBarMin
-                    ElseIf cThumbXY >= cThumbBottom + cThumbMove Then
+                        cValue = SmTrackBarMin
+                    ElseIf cThumbXY >= cThumbBottom + cThumbDragOffset Then
                         SetThumbPos(cThumbBottom)
-                        cThumbPos = SmTrackBarMax
+                        cValue = SmTrackBarMax
                     Else
-                        SetThumbPos(cThumbXY - cThumbMove)
+                        SetThumbPos(cThumbXY - cThumbDragOffset)
                         Dim lenPixels As Integer
                         Dim ctlLen As Integer
                         Dim startPos As Integer
@@ -827,14 +827,14 @@ Namespace Brarevia.NetExplorerBar
                         ' Inverse of ThumbPosFromScrollPos. For example, with 146 px of travel, a
                         ' thumb at Y 90 and 17 px buttons: (90 - 17) / 146 = 0.5, which gives 50
                         ' on a 0..100 range. A zero travel length yields Minimum.
-                        cThumbPos = CInt(floatTravelRatio * (SmTrackBarMax - SmTrackBarMin) + SmTrackBarMin)
+                        cValue = CInt(floatTravelRatio * (SmTrackBarMax - SmTrackBarMin) + SmTrackBarMin)
                     End If
 
                     ' ThumbTrack is raised only when the integer value actually changes, not on
                     ' every pixel moved.
-                    If cThumbPosOld <> cThumbPos Then
+                    If cThumbPosOld <> cValue Then
                         ' fire scroll event if the new thumb position is different
-                        OnScroll(New ScrollEventArgs(ScrollEventType.ThumbTrack, cThumbPosOld, cThumbPos, SmTrackBarScrollOrientation))
+                        OnScroll(New ScrollEventArgs(ScrollEventType.ThumbTrack, cThumbPosOld, cValue, SmTrackBarScrollOrientation))
                         Me.Refresh()
                     End If
                 End If
@@ -869,7 +869,7 @@ Namespace Brarevia.NetExplorerBar
                 If cDragging Then
                     cDragging = False
                     cThumbState = ThumbState.Normal
-                    OnScroll(New ScrollEventArgs(ScrollEventType.EndScroll, -1, cThumbPos, SmTrackBarScrollOrientation))
+                    OnScroll(New ScrollEventArgs(ScrollEventType.EndScroll, -1, cValue, SmTrackBarScrollOrientation))
                 ElseIf cNearArrowPressed Then
                     cNearArrowPressed = False
                     cNearArrowState = ArrowState.Normal
@@ -933,22 +933,22 @@ Namespace Brarevia.NetExplorerBar
             ' highlights the span from just past the thumb to cTrackBottom.
             If cNearTrackPressed Then
                 If SmTrackBarOrientation = Orientation.Vertical Then
-                    cNearOutRect.Y = cThumbTop
-                    cNearOutRect.Height = cThumbRect.Y - cThumbTop
+                    cPressedTrackRect.Y = cThumbTop
+                    cPressedTrackRect.Height = cThumbRect.Y - cThumbTop
                 Else
-                    cNearOutRect.X = cThumbTop
-                    cNearOutRect.Width = cThumbRect.X - cThumbTop
+                    cPressedTrackRect.X = cThumbTop
+                    cPressedTrackRect.Width = cThumbRect.X - cThumbTop
                 End If
-                DrawThumbOrNearOut(e.Graphics, cNearOutRect, ThumbState.Pressed)
+                DrawThumbOrNearOut(e.Graphics, cPressedTrackRect, ThumbState.Pressed)
             ElseIf cFarTrackPressed Then
                 If SmTrackBarOrientation = Orientation.Vertical Then
-                    cNearOutRect.Y = cThumbRect.Bottom + 1
-                    cNearOutRect.Height = cTrackBottom - cNearOutRect.Y + 1
+                    cPressedTrackRect.Y = cThumbRect.Bottom + 1
+                    cPressedTrackRect.Height = cTrackBottom - cPressedTrackRect.Y + 1
                 Else
-                    cNearOutRect.X = cThumbRect.Right + 1
-                    cNearOutRect.Width = cTrackBottom - cNearOutRect.X + 1
+                    cPressedTrackRect.X = cThumbRect.Right + 1
+                    cPressedTrackRect.Width = cTrackBottom - cPressedTrackRect.X + 1
                 End If
-                DrawThumbOrNearOut(e.Graphics, cNearOutRect, ThumbState.Pressed)
+                DrawThumbOrNearOut(e.Graphics, cPressedTrackRect, ThumbState.Pressed)
             End If
         End Sub
 
@@ -980,7 +980,7 @@ Namespace Brarevia.NetExplorerBar
         ''' clicked. Once it gets there, the else branch cancels the press and stops the repeat.
         ''' </summary>
         Private Sub PerformScroll(ByVal startTimer As Boolean)
-            Dim oldValue As Integer = cThumbPos
+            Dim oldValue As Integer = cValue
             Dim sct As ScrollEventType = ScrollEventType.First
 
             Dim cTrackBarHeightWidth As Integer
@@ -996,24 +996,24 @@ Namespace Brarevia.NetExplorerBar
 
             ' For far paging, the thumb's trailing edge must still be before the click point; for
             ' near paging, its leading edge must still be after it.
-            If cFarArrowPressed OrElse (cFarTrackPressed AndAlso pos + cTrackBarHeightWidth < cThreadPoint) Then
+            If cFarArrowPressed OrElse (cFarTrackPressed AndAlso pos + cTrackBarHeightWidth < cMouseDownPosition) Then
                 sct = If(cFarArrowPressed, ScrollEventType.SmallIncrement, ScrollEventType.LargeIncrement)
-                cThumbPos = ValueFromThumbPos(cFarArrowPressed, False)
+                cValue = ValueFromThumbPos(cFarArrowPressed, False)
                 ' Reaching Maximum snaps the thumb exactly to cThumbBottom and reports Last. This
                 ' avoids a rounded pixel position leaving a gap at the end.
-                If cThumbPos = SmTrackBarMax Then
+                If cValue = SmTrackBarMax Then
                     SetThumbPos(cThumbBottom)
                     sct = ScrollEventType.Last
                 Else
                     SetThumbPos(Math.Min(cThumbBottom, ThumbPosFromScrollPos()))
                 End If
 
-            ElseIf cNearArrowPressed OrElse (cNearTrackPressed AndAlso pos > cThreadPoint) Then
+            ElseIf cNearArrowPressed OrElse (cNearTrackPressed AndAlso pos > cMouseDownPosition) Then
                 sct = If(cNearArrowPressed, ScrollEventType.SmallDecrement, ScrollEventType.LargeDecrement)
-                cThumbPos = ValueFromThumbPos(cNearArrowPressed, True)
+                cValue = ValueFromThumbPos(cNearArrowPressed, True)
 
                 ' Reaching Minimum snaps the thumb to cThumbTop and reports First.
-                If cThumbPos = SmTrackBarMin Then
+                If cValue = SmTrackBarMin Then
                     SetThumbPos(cThumbTop)
                     sct = ScrollEventType.First
                 Else
@@ -1026,8 +1026,8 @@ Namespace Brarevia.NetExplorerBar
             End If
 
             ' If the thumb position has changed since the last test, report the change:
-            If oldValue <> cThumbPos Then
-                OnScroll(New ScrollEventArgs(sct, oldValue, cThumbPos, SmTrackBarScrollOrientation))
+            If oldValue <> cValue Then
+                OnScroll(New ScrollEventArgs(sct, oldValue, cValue, SmTrackBarScrollOrientation))
                 Me.Invalidate(cTrackRect)
                 If startTimer Then Me.ButtonTimer()
             Else
@@ -1036,7 +1036,7 @@ Namespace Brarevia.NetExplorerBar
                 ElseIf cFarArrowPressed Then
                     sct = ScrollEventType.SmallIncrement
                 End If
-                OnScroll(New ScrollEventArgs(sct, cThumbPos))
+                OnScroll(New ScrollEventArgs(sct, cValue))
             End If
         End Sub
 
@@ -1126,12 +1126,12 @@ Namespace Brarevia.NetExplorerBar
         <DefaultValue(True), Description("Enable/Disable gradient effects."), Category("NetScrollBar")> _
         Public Property GradientEnabled() As Boolean
             Get
-                Return cThumbGradient
+                Return cGradientEnabled
             End Get
             Set(ByVal value As Boolean)
 
-                If cThumbGradient <> value Then
-                    cThumbGradient = value
+                If cGradientEnabled <> value Then
+                    cGradientEnabled = value
                     Me.Invalidate()
                 End If
 
@@ -1191,7 +1191,7 @@ Namespace Brarevia.NetExplorerBar
                         ' If the current value falls outside the new range, it is moved through
                         ' Position, which raises Scroll. Otherwise only the thumb is repositioned
                         ' and no event is raised.
-                        If cThumbPos > Value Then
+                        If cValue > Value Then
                             Position = SmTrackBarMax
                         Else
                             SetThumbPos(ThumbPosFromScrollPos)
@@ -1220,8 +1220,8 @@ Namespace Brarevia.NetExplorerBar
                     Else
                         SmTrackBarMin = Value
 
-                        If cThumbPos < Value Then
-                            cThumbPos = Value
+                        If cValue < Value Then
+                            cValue = Value
                         End If
 
                         If SmTrackBarLargeChange > SmTrackBarMax - SmTrackBarMin Then
@@ -1230,7 +1230,7 @@ Namespace Brarevia.NetExplorerBar
 
                         ReCalc()
 
-                        If cThumbPos < Value Then
+                        If cValue < Value Then
                             Position = Value
                         Else
                             SetThumbPos(ThumbPosFromScrollPos)
@@ -1292,21 +1292,21 @@ Namespace Brarevia.NetExplorerBar
         <Category("NetScrollBar"), DefaultValue(0), Description("Gets or sets the current value.")> _
         Public Property Position() As Integer
             Get
-                Return cThumbPos
+                Return cValue
             End Get
             Set(ByVal Value As Integer)
 
                 ' Out-of-range values are ignored rather than clamped. A change raises
                 ' ThumbPosition with -1 as the old value.
-                If cThumbPos <> Value Then
+                If cValue <> Value Then
                     If Value < SmTrackBarMin Then
                         Exit Property
                     ElseIf Value > SmTrackBarMax Then
                         Exit Property
                     Else
-                        cThumbPos = Value
+                        cValue = Value
                         SetThumbPos(ThumbPosFromScrollPos)
-                        OnScroll(New ScrollEventArgs(ScrollEventType.ThumbPosition, -1, cThumbPos, SmTrackBarScrollOrientation))
+                        OnScroll(New ScrollEventArgs(ScrollEventType.ThumbPosition, -1, cValue, SmTrackBarScrollOrientation))
                         Refresh()
                     End If
                 End If
