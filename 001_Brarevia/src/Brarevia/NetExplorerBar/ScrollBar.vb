@@ -106,8 +106,8 @@ Namespace Brarevia.NetExplorerBar
             ' Selectable lets the bar take focus and receive keys. ResizeRedraw repaints on every
             ' size change.
             SetStyle(ControlStyles.OptimizedDoubleBuffer Or ControlStyles.ResizeRedraw Or ControlStyles.Selectable Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.UserPaint, True)
-            CalculateButtonSize()
-            ' Sets a usable default length; thickness comes from CalculateButtonSize.
+            ScaleThicknessToDpi()
+            ' Sets a usable default length; thickness comes from ScaleThicknessToDpi.
             Me.Height = 200 'Change default height as minimum for the control
             ReCalc()
             m_Timer = New System.Windows.Forms.Timer
@@ -180,14 +180,14 @@ Namespace Brarevia.NetExplorerBar
         ''' only Pressed/PressedNext as pressed, so Hover, Active, Normal and Default all draw
         ''' alike. The caller disposes the result.
         ''' </summary>
-        Private Function TrackBarArrow(ByVal type As ArrowState) As Image
+        Private Function TrackBarArrow(ByVal state As ArrowState) As Image
             Dim rect As New Rectangle(0, 0, cTotalButtonWidth, cTotalButtonHeight)
             Dim clicked As Boolean
             Dim hot As Boolean
             Dim back As New Bitmap(rect.Width, rect.Height)
 
-            hot = (type = ArrowState.HoverFirst OrElse type = ArrowState.HoverNext)
-            clicked = (type = ArrowState.Pressed OrElse type = ArrowState.PressedNext)
+            hot = (state = ArrowState.HoverFirst OrElse state = ArrowState.HoverNext)
+            clicked = (state = ArrowState.Pressed OrElse state = ArrowState.PressedNext)
 
             Using g As Graphics = Graphics.FromImage(back)
                 g.SmoothingMode = SmoothingMode.AntiAlias
@@ -226,18 +226,18 @@ Namespace Brarevia.NetExplorerBar
                     g.DrawRectangle(brushBorder, inner)
                 End Using
 
-                Dim Arrow As Color = ControlPaint.Dark(background)
+                Dim arrowColor As Color = ControlPaint.Dark(background)
 
                 ' Disabled arrows are drawn lighter than the background, while enabled arrows are
                 ' drawn darker.
-                If type = ArrowState.DisabledNext OrElse type = ArrowState.Disabled Then
-                    Arrow = ControlPaint.Light(background)
+                If state = ArrowState.DisabledNext OrElse state = ArrowState.Disabled Then
+                    arrowColor = ControlPaint.Light(background)
                 End If
 
-                Using Image As Bitmap = ScrollbarArrowImage(App.Toggles.ImageResources.ScrollBarArrow, Color.White, background, Color.Black, Arrow)
-                    Dim xImage As Integer = (rect.Width \ 2) - (Image.Width \ 2)
-                    Dim yImage As Integer = (rect.Height \ 2) - (Image.Height \ 2)
-                    g.DrawImage(Image, xImage, yImage)
+                Using arrowImage As Bitmap = ChangeColor(App.Toggles.ImageResources.ScrollBarArrow, Color.White, background, Color.Black, arrowColor)
+                    Dim xImage As Integer = (rect.Width \ 2) - (arrowImage.Width \ 2)
+                    Dim yImage As Integer = (rect.Height \ 2) - (arrowImage.Height \ 2)
+                    g.DrawImage(arrowImage, xImage, yImage)
                 End Using
             End Using
 
@@ -252,16 +252,16 @@ Namespace Brarevia.NetExplorerBar
         ''' </summary>
         Private Function ThumbPosFromScrollPos() As Integer
             Dim sngScalingFactor As Single
-            Dim lenControl As Integer
-            Dim minus As Integer
+            Dim lenTravel As Integer
+            Dim offset As Integer
             Dim lenScrollRange As Integer
 
             If SmTrackBarOrientation = Orientation.Vertical Then
-                lenControl = Me.Height - (2 * cTotalButtonHeight) - cThumbHeight
-                minus = cTotalButtonHeight
+                lenTravel = Me.Height - (2 * cTotalButtonHeight) - cThumbHeight
+                offset = cTotalButtonHeight
             Else
-                lenControl = Me.Width - (2 * cTotalButtonWidth) - cThumbWidth
-                minus = cTotalButtonWidth
+                lenTravel = Me.Width - (2 * cTotalButtonWidth) - cThumbWidth
+                offset = cTotalButtonWidth
             End If
 
             lenScrollRange = SmTrackBarMax - SmTrackBarMin
@@ -274,7 +274,7 @@ Namespace Brarevia.NetExplorerBar
             End If
 
             Return Math.Max(cThumbTop, Math.Min(cThumbBottom, _
-                Convert.ToInt32(sngScalingFactor * lenControl + minus)))
+                Convert.ToInt32(sngScalingFactor * lenTravel + offset)))
         End Function
 
         ''' <summary>
@@ -309,8 +309,8 @@ Namespace Brarevia.NetExplorerBar
         ''' Returns the value one SmallChange or one LargeChange away from the current value,
         ''' clamped to Minimum..Maximum. It does not read any pixel position.
         ''' </summary>
-        Private Function ValueFromThumbPos(ByVal useSmallChange As Boolean, ByVal bSubstract As Boolean) As Integer
-            If bSubstract Then
+        Private Function GetNewValue(ByVal useSmallChange As Boolean, ByVal bSubtract As Boolean) As Integer
+            If bSubtract Then
                 Dim temp As Integer
                 temp = cValue - (If(useSmallChange, SmTrackBarSmallChange, SmTrackBarLargeChange))
 
@@ -336,30 +336,30 @@ Namespace Brarevia.NetExplorerBar
         ''' Recolours a copy, so the shared resource bitmap is never altered. The caller owns and
         ''' disposes the returned bitmap.
         ''' </summary>
-        Private Function ScrollbarArrowImage(ByVal image As Bitmap, ByVal newBorder As Color, ByVal newFill As Color, ByVal arrowBorder As Color, ByVal newArrow As Color) As Bitmap
-            Dim _Image As Bitmap = CType(image.Clone, Bitmap)
+        Private Function ChangeColor(ByVal image As Bitmap, ByVal oldColor1 As Color, ByVal newColor1 As Color, ByVal oldColor2 As Color, ByVal newColor2 As Color) As Bitmap
+            Dim copy As Bitmap = CType(image.Clone, Bitmap)
 
-            Using g As Graphics = Graphics.FromImage(_Image)
+            Using g As Graphics = Graphics.FromImage(copy)
                 Using Atts As New ImageAttributes()
                     Dim CMap As New ColorMap
-                    CMap.OldColor = newBorder
-                    CMap.NewColor = newFill
+                    CMap.OldColor = oldColor1
+                    CMap.NewColor = newColor1
                     Atts.SetRemapTable(New ColorMap() {CMap})
-                    g.DrawImage(_Image, New Rectangle(0, 0, _Image.Width, _Image.Height), 0, 0, _Image.Width, _Image.Height, GraphicsUnit.Pixel, Atts)
+                    g.DrawImage(copy, New Rectangle(0, 0, copy.Width, copy.Height), 0, 0, copy.Width, copy.Height, GraphicsUnit.Pixel, Atts)
                 End Using
 
                 ' This second remap runs on the output of the first. Any pixel the first pass
-                ' turned into arrowBorder is recoloured again here.
+                ' turned into oldColor2 is recoloured again here.
                 Using Atts2 As New ImageAttributes()
                     Dim C2Map As New ColorMap
-                    C2Map.OldColor = arrowBorder
-                    C2Map.NewColor = newArrow
+                    C2Map.OldColor = oldColor2
+                    C2Map.NewColor = newColor2
                     Atts2.SetRemapTable(New ColorMap() {C2Map})
-                    g.DrawImage(_Image, New Rectangle(0, 0, _Image.Width, _Image.Height), 0, 0, _Image.Width, _Image.Height, GraphicsUnit.Pixel, Atts2)
+                    g.DrawImage(copy, New Rectangle(0, 0, copy.Width, copy.Height), 0, 0, copy.Width, copy.Height, GraphicsUnit.Pixel, Atts2)
                 End Using
             End Using
 
-            Return _Image
+            Return copy
         End Function
 
         ''' <summary>
@@ -367,16 +367,16 @@ Namespace Brarevia.NetExplorerBar
         ''' smaller value, so every channel stays within 0..255. For example, 200 and 100 give 50 +
         ''' 100 = 150. 201 and 100 also give 150, because \ truncates.
         ''' </summary>
-        Private Function BlendColor(ByVal standargColor As Color, ByVal mixColor As Color) As Color
-            Dim red As Integer = CInt(mixColor.R) - standargColor.R
-            Dim green As Integer = CInt(mixColor.G) - standargColor.G
-            Dim blue As Integer = CInt(mixColor.B) - standargColor.B
-            Dim alpha As Integer = CInt(mixColor.A) - standargColor.A
+        Private Function BlendColor(ByVal standardColor As Color, ByVal mixColor As Color) As Color
+            Dim red As Integer = CInt(mixColor.R) - standardColor.R
+            Dim green As Integer = CInt(mixColor.G) - standardColor.G
+            Dim blue As Integer = CInt(mixColor.B) - standardColor.B
+            Dim alpha As Integer = CInt(mixColor.A) - standardColor.A
 
-            alpha = Math.Abs(alpha) \ 2 + Math.Min(mixColor.A, standargColor.A)
-            red = Math.Abs(red) \ 2 + Math.Min(mixColor.R, standargColor.R)
-            green = Math.Abs(green) \ 2 + Math.Min(mixColor.G, standargColor.G)
-            blue = Math.Abs(blue) \ 2 + Math.Min(mixColor.B, standargColor.B)
+            alpha = Math.Abs(alpha) \ 2 + Math.Min(mixColor.A, standardColor.A)
+            red = Math.Abs(red) \ 2 + Math.Min(mixColor.R, standardColor.R)
+            green = Math.Abs(green) \ 2 + Math.Min(mixColor.G, standardColor.G)
+            blue = Math.Abs(blue) \ 2 + Math.Min(mixColor.B, standardColor.B)
 
             Return Color.FromArgb(alpha, red, green, blue)
         End Function
@@ -406,7 +406,7 @@ Namespace Brarevia.NetExplorerBar
                 Position = Position + SmTrackBarSmallChange
                 Return True
             ElseIf keyData = Keys.Prior Then
-                Position = ValueFromThumbPos(False, True)
+                Position = GetNewValue(False, True)
                 Return True
             ElseIf keyData = Keys.Next Then
                 If cValue + SmTrackBarLargeChange > SmTrackBarMax Then
@@ -428,12 +428,12 @@ Namespace Brarevia.NetExplorerBar
 
 #Region "Helper Member"
 
-        Private Sub SetThumbPos(ByVal number As Integer)
+        Private Sub SetThumbPos(ByVal pos As Integer)
 
             If SmTrackBarOrientation = Orientation.Vertical Then
-                cThumbRect.Y = number
+                cThumbRect.Y = pos
             Else
-                cThumbRect.X = number
+                cThumbRect.X = pos
             End If
         End Sub
 
@@ -490,7 +490,7 @@ Namespace Brarevia.NetExplorerBar
         ''' near arrow is the same image turned 180°. For a horizontal bar, the image is turned 90°
         ''' or 270°.
         ''' </summary>
-        Private Sub DrawImage(ByVal g As Graphics, ByVal rect As Rectangle, ByVal state As ArrowState, ByVal FlipXY As Boolean)
+        Private Sub DrawArrow(ByVal g As Graphics, ByVal rect As Rectangle, ByVal state As ArrowState, ByVal nearArrow As Boolean)
             If rect.IsEmpty Then
                 Return
             ElseIf rect.Height = 0 Then
@@ -507,12 +507,12 @@ Namespace Brarevia.NetExplorerBar
             ' affect any other arrow.
             Using img As Image = TrackBarArrow(state)
                 If SmTrackBarOrientation = Orientation.Vertical Then
-                    If FlipXY Then
+                    If nearArrow Then
                         img.RotateFlip(RotateFlipType.Rotate180FlipNone)
                     End If
                     g.DrawImage(img, rect)
                 Else
-                    If FlipXY Then
+                    If nearArrow Then
                         img.RotateFlip(RotateFlipType.Rotate90FlipNone)
                     Else
                         img.RotateFlip(RotateFlipType.Rotate270FlipNone)
@@ -526,22 +526,22 @@ Namespace Brarevia.NetExplorerBar
         ''' Paints the whole track background. A gradient runs across the bar's thickness, so it is
         ''' horizontal for a vertical bar and vertical for a horizontal one.
         ''' </summary>
-        Private Sub DrawNearOut(ByVal g As Graphics, ByVal rectNearOut As Rectangle)
-            If rectNearOut.IsEmpty Then
+        Private Sub DrawBackground(ByVal g As Graphics, ByVal bounds As Rectangle)
+            If bounds.IsEmpty Then
                 Return
-            ElseIf rectNearOut.Height = 0 Then
+            ElseIf bounds.Height = 0 Then
                 Return
-            ElseIf rectNearOut.Width = 0 Then
+            ElseIf bounds.Width = 0 Then
                 Return
             ElseIf g.IsVisibleClipEmpty Then
                 Return
-            ElseIf g.VisibleClipBounds.IntersectsWith(rectNearOut) = False Then
+            ElseIf g.VisibleClipBounds.IntersectsWith(bounds) = False Then
                 Return
             End If
 
             g.SmoothingMode = SmoothingMode.AntiAlias
 
-            Dim rect As Rectangle = rectNearOut
+            Dim rect As Rectangle = bounds
 
             If cGradientEnabled Then
                 If Me.SmTrackBarOrientation = Orientation.Vertical Then
@@ -564,10 +564,10 @@ Namespace Brarevia.NetExplorerBar
                 ' The rectangle is a copy, so shrinking it here only affects the border.
                 ' DrawRectangle covers one pixel beyond Width and Height, so reducing both by 1
                 ' keeps the border inside the control.
-                rectNearOut.Width -= 1
-                rectNearOut.Height -= 1
+                bounds.Width -= 1
+                bounds.Height -= 1
 
-                g.DrawRectangle(brushBorder, rectNearOut)
+                g.DrawRectangle(brushBorder, bounds)
             End Using
         End Sub
 
@@ -575,19 +575,19 @@ Namespace Brarevia.NetExplorerBar
         ''' Only the Pressed state paints anything. It fills the paged span with the plain
         ''' background colour so that span stands out against the track gradient.
         ''' </summary>
-        Private Sub DrawThumbOrNearOut(ByVal g As Graphics, ByVal rectThumb As Rectangle, ByVal state As ThumbState)
-            If (rectThumb.Width <= 0) OrElse (rectThumb.Height <= 0) Then
+        Private Sub DrawPressedTrack(ByVal g As Graphics, ByVal rect As Rectangle, ByVal state As ThumbState)
+            If (rect.Width <= 0) OrElse (rect.Height <= 0) Then
                 Return
             ElseIf g.IsVisibleClipEmpty Then
                 Return
-            ElseIf g.VisibleClipBounds.IntersectsWith(rectThumb) = False Then
+            ElseIf g.VisibleClipBounds.IntersectsWith(rect) = False Then
                 Return
             End If
 
             If state = ThumbState.Pressed Then
                 g.SmoothingMode = SmoothingMode.AntiAlias
                 Using backSolid As New SolidBrush(Me.BackColor)
-                    g.FillRectangle(backSolid, rectThumb)
+                    g.FillRectangle(backSolid, rect)
                 End Using
             End If
         End Sub
@@ -596,7 +596,7 @@ Namespace Brarevia.NetExplorerBar
         ''' Paints the thumb: a gradient or solid fill, a rounded border, and a centred grip. Hover
         ''' and Pressed darken it by half toward Dark. A disabled thumb is not drawn at all.
         ''' </summary>
-        Private Sub DrawFarOut(ByVal g As Graphics, ByVal rect As Rectangle, ByVal state As ThumbState)
+        Private Sub DrawThumb(ByVal g As Graphics, ByVal rect As Rectangle, ByVal state As ThumbState)
             If rect.IsEmpty Then
                 Return
             ElseIf rect.Height = 0 Then
@@ -651,7 +651,7 @@ Namespace Brarevia.NetExplorerBar
             End Using
 
             If Me.Enabled Then
-                Using img As Image = ScrollbarArrowImage(App.Toggles.ImageResources.ScrollBarGrip, Color.White, ControlPaint.LightLight(baseColor), Color.Black, ControlPaint.Dark(baseColor))
+                Using img As Image = ChangeColor(App.Toggles.ImageResources.ScrollBarGrip, Color.White, ControlPaint.LightLight(baseColor), Color.Black, ControlPaint.Dark(baseColor))
                     Dim r As Rectangle = rect
 
                     If SmTrackBarOrientation = Orientation.Horizontal Then
@@ -673,7 +673,7 @@ Namespace Brarevia.NetExplorerBar
         ''' Gives keyboard-like auto-repeat: the first call waits 600 ms, and every later tick
         ''' repeats at 10 ms. This overrides the interval set in the constructor.
         ''' </summary>
-        Private Sub ButtonTimer()
+        Private Sub StartAutoRepeat()
             If m_Timer.Enabled = False Then
                 m_Timer.Interval = 600
                 m_Timer.Start()
@@ -685,7 +685,7 @@ Namespace Brarevia.NetExplorerBar
 
 #Region "Event Handler-Timer"
         ''' <summary>
-        ''' Each tick scrolls again and passes True, so ButtonTimer keeps the fast repeat rate until
+        ''' Each tick scrolls again and passes True, so StartAutoRepeat keeps the fast repeat rate until
         ''' mouse up or CheckMouseLocation stops the timer.
         ''' </summary>
         Private Sub m_Timer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_Timer.Tick
@@ -719,7 +719,7 @@ Namespace Brarevia.NetExplorerBar
 
         Protected Overrides Sub OnHandleCreated(ByVal e As EventArgs)
             MyBase.OnHandleCreated(e)
-            CalculateButtonSize()
+            ScaleThicknessToDpi()
         End Sub
 
         Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
@@ -791,39 +791,39 @@ Namespace Brarevia.NetExplorerBar
             MyBase.OnMouseMove(e)
             If e.Button = MouseButtons.Left Then
                 If cDragging Then
-                    Dim cThumbPosOld As Integer = cValue
-                    Dim cThumbXY As Integer
+                    Dim oldValue As Integer = cValue
+                    Dim mousePos As Integer
 
                     cNearArrowState = ArrowState.Hover
                     cFarArrowState = ArrowState.Active
-                    cThumbXY = If(SmTrackBarOrientation = Orientation.Vertical, _
+                    mousePos = If(SmTrackBarOrientation = Orientation.Vertical, _
                         e.Location.Y, _
                         e.Location.X)
 
-                    If cThumbXY <= cThumbTop + cThumbDragOffset Then
+                    If mousePos <= cThumbTop + cThumbDragOffset Then
                         SetThumbPos(cThumbTop)
                         cValue = SmTrackBarMin
-                    ElseIf cThumbXY >= cThumbBottom + cThumbDragOffset Then
+                    ElseIf mousePos >= cThumbBottom + cThumbDragOffset Then
                         SetThumbPos(cThumbBottom)
                         cValue = SmTrackBarMax
                     Else
-                        SetThumbPos(cThumbXY - cThumbDragOffset)
-                        Dim lenPixels As Integer
-                        Dim ctlLen As Integer
+                        SetThumbPos(mousePos - cThumbDragOffset)
+                        Dim lenTravel As Integer
+                        Dim thumbPos As Integer
                         Dim startPos As Integer
 
                         If Me.SmTrackBarOrientation = Orientation.Vertical Then
-                            lenPixels = Me.Height - (2 * cTotalButtonHeight) - cThumbHeight
-                            ctlLen = cThumbRect.Y
+                            lenTravel = Me.Height - (2 * cTotalButtonHeight) - cThumbHeight
+                            thumbPos = cThumbRect.Y
                             startPos = cTotalButtonHeight
                         Else
-                            lenPixels = Me.Width - (2 * cTotalButtonWidth) - cThumbWidth
-                            ctlLen = cThumbRect.X
+                            lenTravel = Me.Width - (2 * cTotalButtonWidth) - cThumbWidth
+                            thumbPos = cThumbRect.X
                             startPos = cTotalButtonWidth
                         End If
 
                         Dim floatTravelRatio As Single = 0.0
-                        If lenPixels <> 0 Then floatTravelRatio = CSng(ctlLen - startPos) / CSng(lenPixels)
+                        If lenTravel <> 0 Then floatTravelRatio = CSng(thumbPos - startPos) / CSng(lenTravel)
                         ' Inverse of ThumbPosFromScrollPos. For example, with 146 px of travel, a
                         ' thumb at Y 90 and 17 px buttons: (90 - 17) / 146 = 0.5, which gives 50
                         ' on a 0..100 range. A zero travel length yields Minimum.
@@ -832,9 +832,9 @@ Namespace Brarevia.NetExplorerBar
 
                     ' ThumbTrack is raised only when the integer value actually changes, not on
                     ' every pixel moved.
-                    If cThumbPosOld <> cValue Then
+                    If oldValue <> cValue Then
                         ' fire scroll event if the new thumb position is different
-                        OnScroll(New ScrollEventArgs(ScrollEventType.ThumbTrack, cThumbPosOld, cValue, SmTrackBarScrollOrientation))
+                        OnScroll(New ScrollEventArgs(ScrollEventType.ThumbTrack, oldValue, cValue, SmTrackBarScrollOrientation))
                         Me.Refresh()
                     End If
                 End If
@@ -923,11 +923,11 @@ Namespace Brarevia.NetExplorerBar
                 rectNeedDrawing.Height -= 2
             End If
 
-            DrawNearOut(e.Graphics, Me.ClientRectangle)
-            DrawThumbOrNearOut(e.Graphics, rectNeedDrawing, ThumbState.Normal)
-            DrawFarOut(e.Graphics, cThumbRect, cThumbState)
-            Me.DrawImage(e.Graphics, cNearArrowRect, cNearArrowState, True)
-            Me.DrawImage(e.Graphics, cFarArrowRect, cFarArrowState, False)
+            DrawBackground(e.Graphics, Me.ClientRectangle)
+            DrawPressedTrack(e.Graphics, rectNeedDrawing, ThumbState.Normal)
+            DrawThumb(e.Graphics, cThumbRect, cThumbState)
+            Me.DrawArrow(e.Graphics, cNearArrowRect, cNearArrowState, True)
+            Me.DrawArrow(e.Graphics, cFarArrowRect, cFarArrowState, False)
 
             ' Near paging highlights the span from the start of the track to the thumb; far paging
             ' highlights the span from just past the thumb to cTrackBottom.
@@ -939,7 +939,7 @@ Namespace Brarevia.NetExplorerBar
                     cPressedTrackRect.X = cThumbTop
                     cPressedTrackRect.Width = cThumbRect.X - cThumbTop
                 End If
-                DrawThumbOrNearOut(e.Graphics, cPressedTrackRect, ThumbState.Pressed)
+                DrawPressedTrack(e.Graphics, cPressedTrackRect, ThumbState.Pressed)
             ElseIf cFarTrackPressed Then
                 If SmTrackBarOrientation = Orientation.Vertical Then
                     cPressedTrackRect.Y = cThumbRect.Bottom + 1
@@ -948,7 +948,7 @@ Namespace Brarevia.NetExplorerBar
                     cPressedTrackRect.X = cThumbRect.Right + 1
                     cPressedTrackRect.Width = cTrackBottom - cPressedTrackRect.X + 1
                 End If
-                DrawThumbOrNearOut(e.Graphics, cPressedTrackRect, ThumbState.Pressed)
+                DrawPressedTrack(e.Graphics, cPressedTrackRect, ThumbState.Pressed)
             End If
         End Sub
 
@@ -981,41 +981,41 @@ Namespace Brarevia.NetExplorerBar
         ''' </summary>
         Private Sub PerformScroll(ByVal startTimer As Boolean)
             Dim oldValue As Integer = cValue
-            Dim sct As ScrollEventType = ScrollEventType.First
+            Dim scrollType As ScrollEventType = ScrollEventType.First
 
-            Dim cTrackBarHeightWidth As Integer
-            Dim pos As Integer
+            Dim thumbLength As Integer
+            Dim thumbPos As Integer
 
             If SmTrackBarOrientation = Orientation.Vertical Then
-                pos = cThumbRect.Y
-                cTrackBarHeightWidth = cThumbRect.Height
+                thumbPos = cThumbRect.Y
+                thumbLength = cThumbRect.Height
             Else
-                pos = cThumbRect.X
-                cTrackBarHeightWidth = cThumbRect.Width
+                thumbPos = cThumbRect.X
+                thumbLength = cThumbRect.Width
             End If
 
             ' For far paging, the thumb's trailing edge must still be before the click point; for
             ' near paging, its leading edge must still be after it.
-            If cFarArrowPressed OrElse (cFarTrackPressed AndAlso pos + cTrackBarHeightWidth < cMouseDownPosition) Then
-                sct = If(cFarArrowPressed, ScrollEventType.SmallIncrement, ScrollEventType.LargeIncrement)
-                cValue = ValueFromThumbPos(cFarArrowPressed, False)
+            If cFarArrowPressed OrElse (cFarTrackPressed AndAlso thumbPos + thumbLength < cMouseDownPosition) Then
+                scrollType = If(cFarArrowPressed, ScrollEventType.SmallIncrement, ScrollEventType.LargeIncrement)
+                cValue = GetNewValue(cFarArrowPressed, False)
                 ' Reaching Maximum snaps the thumb exactly to cThumbBottom and reports Last. This
                 ' avoids a rounded pixel position leaving a gap at the end.
                 If cValue = SmTrackBarMax Then
                     SetThumbPos(cThumbBottom)
-                    sct = ScrollEventType.Last
+                    scrollType = ScrollEventType.Last
                 Else
                     SetThumbPos(Math.Min(cThumbBottom, ThumbPosFromScrollPos()))
                 End If
 
-            ElseIf cNearArrowPressed OrElse (cNearTrackPressed AndAlso pos > cMouseDownPosition) Then
-                sct = If(cNearArrowPressed, ScrollEventType.SmallDecrement, ScrollEventType.LargeDecrement)
-                cValue = ValueFromThumbPos(cNearArrowPressed, True)
+            ElseIf cNearArrowPressed OrElse (cNearTrackPressed AndAlso thumbPos > cMouseDownPosition) Then
+                scrollType = If(cNearArrowPressed, ScrollEventType.SmallDecrement, ScrollEventType.LargeDecrement)
+                cValue = GetNewValue(cNearArrowPressed, True)
 
                 ' Reaching Minimum snaps the thumb to cThumbTop and reports First.
                 If cValue = SmTrackBarMin Then
                     SetThumbPos(cThumbTop)
-                    sct = ScrollEventType.First
+                    scrollType = ScrollEventType.First
                 Else
                     SetThumbPos(Math.Max(cThumbTop, ThumbPosFromScrollPos()))
                 End If
@@ -1027,16 +1027,16 @@ Namespace Brarevia.NetExplorerBar
 
             ' If the thumb position has changed since the last test, report the change:
             If oldValue <> cValue Then
-                OnScroll(New ScrollEventArgs(sct, oldValue, cValue, SmTrackBarScrollOrientation))
+                OnScroll(New ScrollEventArgs(scrollType, oldValue, cValue, SmTrackBarScrollOrientation))
                 Me.Invalidate(cTrackRect)
-                If startTimer Then Me.ButtonTimer()
+                If startTimer Then Me.StartAutoRepeat()
             Else
                 If cNearArrowPressed Then
-                    sct = ScrollEventType.SmallDecrement
+                    scrollType = ScrollEventType.SmallDecrement
                 ElseIf cFarArrowPressed Then
-                    sct = ScrollEventType.SmallIncrement
+                    scrollType = ScrollEventType.SmallIncrement
                 End If
-                OnScroll(New ScrollEventArgs(sct, cValue))
+                OnScroll(New ScrollEventArgs(scrollType, cValue))
             End If
         End Sub
 
@@ -1070,14 +1070,14 @@ Namespace Brarevia.NetExplorerBar
 
 #Region "Helper Methode-Control"
 
-        Private Sub cScrollBar_BackColorChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.BackColorChanged
+        Private Sub ScrollBar_BackColorChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.BackColorChanged
             Me.Invalidate()
         End Sub
 
         ''' <summary>
         ''' Releases the repeat timer together with the control.
         ''' </summary>
-        Private Sub cScrollBar_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
+        Private Sub ScrollBar_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
             DisposeTimer()
         End Sub
 
@@ -1623,7 +1623,7 @@ Namespace Brarevia.NetExplorerBar
         ''' example, 19 px at 144 dpi gives 19 * 144 \ 96 = 28. It then applies the new thickness to
         ''' the control.
         ''' </summary>
-        Private Sub CalculateButtonSize()
+        Private Sub ScaleThicknessToDpi()
             Dim dpi As Integer = DesktopDPI()
             ' If no desktop DPI could be read, the baseline is used, which gives a scale factor of
             ' 1.
