@@ -57,7 +57,7 @@ Namespace Brarevia.NetExplorerBar
         Private m_Slider As Rectangle
         Private m_SliderState As ScrollPartState = ScrollPartState.Normal
         Private m_SliderMin As Integer
-        Private m_ThumbDistance As Integer = 15
+        Private m_ThumbWidth As Integer = 15
         ''' <summary>
         ''' WithEvents is needed for Timer_Tick to be wired through Handles.
         ''' </summary>
@@ -111,7 +111,7 @@ Namespace Brarevia.NetExplorerBar
             FixVertical()
 
             m_Timer = New Timer
-            ' This interval is replaced in HandleTimerTick before the timer is first started.
+            ' This interval is replaced in StartAutoRepeat before the timer is first started.
             m_Timer.Interval = 20
 
         End Sub
@@ -124,7 +124,7 @@ Namespace Brarevia.NetExplorerBar
         ''' Every part's colors are derived from BackColor. A change therefore repaints the whole
         ''' control.
         ''' </summary>
-        Private Sub ScrollBar_ExplorerThemeChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.BackColorChanged
+        Private Sub ScrollBar_BackColorChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Me.BackColorChanged
             Me.Invalidate()
         End Sub
 
@@ -169,8 +169,8 @@ Namespace Brarevia.NetExplorerBar
 
             ' The image is m_ArrowSize wide and m_ButtonSize tall (15 x 17 at the defaults). It is
             ' returned undisposed, and DrawArrow owns it.
-            Dim Region As Rectangle = New Rectangle(0, 0, Me.m_ArrowSize, Me.m_ButtonSize)
-            Dim bmp As Bitmap = New Bitmap(Region.Width, Region.Height)
+            Dim bounds As Rectangle = New Rectangle(0, 0, Me.m_ArrowSize, Me.m_ButtonSize)
+            Dim bmp As Bitmap = New Bitmap(bounds.Width, bounds.Height)
 
             'set active, hover and pressed values
             active = (State = ArrowButtonState.Highlighted OrElse State = ArrowButtonState.Active)
@@ -181,7 +181,7 @@ Namespace Brarevia.NetExplorerBar
 
                 g.SmoothingMode = SmoothingMode.AntiAlias
 
-                Dim rect As Rectangle = New Rectangle(Region.X, Region.Y, Region.Width, Region.Height)
+                Dim rect As Rectangle = New Rectangle(bounds.X, bounds.Y, bounds.Width, bounds.Height)
                 rect.X += 1
                 rect.Y += 1
                 rect.Width -= 1
@@ -195,43 +195,43 @@ Namespace Brarevia.NetExplorerBar
                 End If
 
                 Using brush As SolidBrush = New SolidBrush(fill)
-                    g.FillRectangle(brush, Region)
+                    g.FillRectangle(brush, bounds)
                 End Using
 
                 'border color
-                Dim arrowColor As Color = Me.MixColor(fill, ControlPaint.Dark(fill))
+                Dim borderColor As Color = Me.MixColor(fill, ControlPaint.Dark(fill))
                 If hover Then
-                    arrowColor = Me.MixColor(fill, ControlPaint.Light(fill))
+                    borderColor = Me.MixColor(fill, ControlPaint.Light(fill))
                 ElseIf pressed Then
-                    arrowColor = Me.MixColor(fill, ControlPaint.Dark(fill))
+                    borderColor = Me.MixColor(fill, ControlPaint.Dark(fill))
                 End If
 
                 'last small outer rect
-                rect = New Rectangle(Region.X, Region.Y, Region.Width, Region.Height)
+                rect = New Rectangle(bounds.X, bounds.Y, bounds.Width, bounds.Height)
                 rect.Width -= 1
                 rect.Height -= 1
 
-                Using pen As Pen = New Pen(arrowColor)
+                Using pen As Pen = New Pen(borderColor)
                     g.DrawRectangle(pen, rect)
                 End Using
 
                 'determine color
-                Dim penColor As Color = ControlPaint.Dark(fill)
+                Dim arrowColor As Color = ControlPaint.Dark(fill)
 
                 ' Unavailable and Disabled draw the arrow lighter than the fill. All other states
                 ' draw it darker.
                 If State = ArrowButtonState.Unavailable OrElse State = ArrowButtonState.Disabled Then
-                    penColor = ControlPaint.Light(fill)
+                    arrowColor = ControlPaint.Light(fill)
                 End If
 
                 'draw arrow.
-                Using arrowBmp As Bitmap = Me.ChangeColor(ImageResources.ScrollBarArrow, Color.White, fill, Color.Black, penColor)
+                Using arrowBmp As Bitmap = Me.ChangeColor(ImageResources.ScrollBarArrow, Color.White, fill, Color.Black, arrowColor)
 
                     'determine padding
-                    Dim x As Integer = (Region.Width \ 2) - (arrowBmp.Width \ 2)
+                    Dim x As Integer = (bounds.Width \ 2) - (arrowBmp.Width \ 2)
                     ' Integer division centers the arrow. When the difference in sizes is odd, the
                     ' arrow sits one pixel toward the top-left.
-                    Dim y As Integer = (Region.Height \ 2) - (arrowBmp.Height \ 2)
+                    Dim y As Integer = (bounds.Height \ 2) - (arrowBmp.Height \ 2)
 
                     g.DrawImage(arrowBmp, x, y)
 
@@ -243,20 +243,20 @@ Namespace Brarevia.NetExplorerBar
 
         End Function 'GetArrowImage
 
-        Private Function GetSliderRegion() As Integer
+        Private Function GetSliderPosition() As Integer
 
-            Dim arrowHalfLength As Integer
-            Dim arrowLength As Integer
+            Dim offset As Integer
+            Dim travelLength As Integer
             Dim percent As Single
 
             If (Me.m_Orientation = Orientation.Vertical) Then
-                arrowLength = Me.Height - (2 * Me.m_ButtonSize) - Me.m_ThumbLength
-                arrowHalfLength = Me.m_ButtonSize
+                travelLength = Me.Height - (2 * Me.m_ButtonSize) - Me.m_ThumbLength
+                offset = Me.m_ButtonSize
             Else
-                ' In horizontal orientation, m_ArrowSize and m_ThumbDistance take the places that
+                ' In horizontal orientation, m_ArrowSize and m_ThumbWidth take the places that
                 ' m_ButtonSize and m_ThumbLength hold in vertical orientation.
-                arrowLength = Me.Width - (2 * Me.m_ArrowSize) - Me.m_ThumbDistance
-                arrowHalfLength = Me.m_ArrowSize
+                travelLength = Me.Width - (2 * Me.m_ArrowSize) - Me.m_ThumbWidth
+                offset = Me.m_ArrowSize
             End If
 
             'get range
@@ -273,20 +273,20 @@ Namespace Brarevia.NetExplorerBar
             ' m_SliderMin..m_SliderMax. Example, vertical with Height 200, m_ButtonSize 17,
             ' m_ThumbLength 0, range 0..100 and value 50: percent = 0.5, length = 200 - 34 - 0 =
             ' 166, result = 0.5 * 166 + 17 = 100. Convert.ToInt32 rounds halves to even.
-            Return Math.Max(Me.m_SliderMin, (Math.Min(Me.m_SliderMax, Convert.ToInt32(((percent * arrowLength) + arrowHalfLength)))))
+            Return Math.Max(Me.m_SliderMin, (Math.Min(Me.m_SliderMax, Convert.ToInt32(((percent * travelLength) + offset)))))
 
 
-        End Function 'GetSliderRegion
+        End Function 'GetSliderPosition
 
         Private Function GetPageSize() As Integer
 
             'get range
-            Dim valueRange As Integer
+            Dim trackLength As Integer
 
             If (Me.m_Orientation = Orientation.Vertical) Then
-                valueRange = Me.Height - (2 * Me.m_ButtonSize)
+                trackLength = Me.Height - (2 * Me.m_ButtonSize)
             Else
-                valueRange = Me.Width - (2 * Me.m_ArrowSize)
+                trackLength = Me.Width - (2 * Me.m_ArrowSize)
             End If
 
             If (Me.m_Maximum <> 0) AndAlso (Not Me.m_LargeChange = 0) Then
@@ -294,11 +294,11 @@ Namespace Brarevia.NetExplorerBar
                 ' result is kept between 10 and the track length. Example: Height 200,
                 ' m_ButtonSize 17, so the track is 166; LargeChange 10 and Maximum 100 give 10 *
                 ' 166 / 100 = 16.6, and CInt returns 17.
-                Dim tmp As Single = CType(Me.m_LargeChange, Single) * valueRange / Me.m_Maximum
+                Dim thumbLength As Single = CType(Me.m_LargeChange, Single) * trackLength / Me.m_Maximum
 
-                Return CInt(Math.Min(valueRange, Math.Max(tmp, 10)))
+                Return CInt(Math.Min(trackLength, Math.Max(thumbLength, 10)))
             Else
-                Return valueRange
+                Return trackLength
             End If
 
         End Function 'GetPageSize
@@ -367,12 +367,12 @@ Namespace Brarevia.NetExplorerBar
                 Using attr As ImageAttributes = New ImageAttributes
 
                     'create maps
-                    Dim maprb As ColorMap = New ColorMap
-                    maprb.OldColor = colorC
-                    maprb.NewColor = colorD
+                    Dim mapC As ColorMap = New ColorMap
+                    mapC.OldColor = colorC
+                    mapC.NewColor = colorD
 
                     'set remap table
-                    attr.SetRemapTable(New ColorMap() {maprb})
+                    attr.SetRemapTable(New ColorMap() {mapC})
 
                     'draw image
                     g.DrawImage(copy, New Rectangle(0, 0, copy.Width, copy.Height), 0, 0, copy.Width, copy.Height, GraphicsUnit.Pixel, attr)
@@ -471,7 +471,7 @@ Namespace Brarevia.NetExplorerBar
         ''' Moves the slider's leading edge (Y when vertical, X when horizontal) to pixels. Its size
         ''' is left unchanged.
         ''' </summary>
-        Private Sub SetSliderLength(ByVal pixels As Int32)
+        Private Sub SetSliderPosition(ByVal pixels As Int32)
 
             If (Me.m_Orientation = Orientation.Vertical) Then
                 Me.m_Slider.Y = pixels
@@ -633,15 +633,15 @@ Namespace Brarevia.NetExplorerBar
             If Me.m_GradientEnabled Then
 
                 'draw back ground
-                Dim newBrush As LinearGradientMode
+                Dim gradientMode As LinearGradientMode
 
                 If ((Orientation = Windows.Forms.Orientation.Horizontal)) Then
-                    newBrush = LinearGradientMode.Vertical
+                    gradientMode = LinearGradientMode.Vertical
                 Else
-                    newBrush = LinearGradientMode.Horizontal
+                    gradientMode = LinearGradientMode.Horizontal
                 End If
 
-                Using brush As LinearGradientBrush = New LinearGradientBrush(r, baseColor, Me.MixColor(baseColor, ControlPaint.Dark(baseColor)), newBrush)
+                Using brush As LinearGradientBrush = New LinearGradientBrush(r, baseColor, Me.MixColor(baseColor, ControlPaint.Dark(baseColor)), gradientMode)
                     g.FillRectangle(brush, r)
                 End Using
             Else
@@ -735,7 +735,7 @@ Namespace Brarevia.NetExplorerBar
         ''' switch it to a 10 ms repeat. The 20 ms set in the constructor is replaced before the
         ''' first start.
         ''' </summary>
-        Private Sub HandleTimerTick()
+        Private Sub StartAutoRepeat()
 
             'start timer
             If (Not Me.m_Timer.Enabled) Then
@@ -745,7 +745,7 @@ Namespace Brarevia.NetExplorerBar
                 Me.m_Timer.Interval = 10
             End If
 
-        End Sub 'HandleTimerTick
+        End Sub 'StartAutoRepeat
 
 #End Region
 
@@ -868,41 +868,41 @@ Namespace Brarevia.NetExplorerBar
                     'check pos
                     If (sliderPos <= (Me.m_SliderMin + Me.m_SliderDragDelta)) Then
                         'min
-                        Me.SetSliderLength(Me.m_SliderMin)
+                        Me.SetSliderPosition(Me.m_SliderMin)
                         ' Dragging past either end pins both the slider and the value to that end.
                         ' The value is not computed from the pointer there.
                         Me.m_value = Me.m_Minimum
                     ElseIf (sliderPos >= Me.m_SliderMax + Me.m_SliderDragDelta) Then
                         'max
-                        Me.SetSliderLength(Me.m_SliderMax)
+                        Me.SetSliderPosition(Me.m_SliderMax)
                         Me.m_value = Me.m_Maximum
                     Else
-                        Me.SetSliderLength(sliderPos - Me.m_SliderDragDelta)
+                        Me.SetSliderPosition(sliderPos - Me.m_SliderDragDelta)
 
                         'further calculations
-                        Dim relativeThumbTop As Integer
-                        Dim thumbSize As Integer
+                        Dim travelLength As Integer
+                        Dim offset As Integer
                         Dim thumbPos As Integer
 
                         'get values
                         If (Me.m_Orientation = Windows.Forms.Orientation.Vertical) Then
-                            relativeThumbTop = Me.Height - (2 * Me.m_ButtonSize) - Me.m_ThumbLength
+                            travelLength = Me.Height - (2 * Me.m_ButtonSize) - Me.m_ThumbLength
                             thumbPos = Me.m_Slider.Y
-                            thumbSize = Me.m_ButtonSize
+                            offset = Me.m_ButtonSize
                         Else
-                            relativeThumbTop = Me.Width - (2 * Me.m_ArrowSize) - Me.m_ThumbDistance
+                            travelLength = Me.Width - (2 * Me.m_ArrowSize) - Me.m_ThumbWidth
                             thumbPos = Me.m_Slider.X
-                            thumbSize = Me.m_ArrowSize
+                            offset = Me.m_ArrowSize
                         End If
 
                         Dim percent As Single = 0
 
-                        If (relativeThumbTop <> 0) Then
-                            ' This is the inverse of GetSliderRegion. With the same example
+                        If (travelLength <> 0) Then
+                            ' This is the inverse of GetSliderPosition. With the same example
                             ' (length 166, m_ButtonSize 17), a slider at Y = 100 gives (100 - 17)
                             ' / 166 = 0.5, which is value 50 on a 0..100 range. A zero length
                             ' leaves percent at 0 and avoids a division by zero.
-                            percent = CType(thumbPos - thumbSize, Single) / CType(relativeThumbTop, Single)
+                            percent = CType(thumbPos - offset, Single) / CType(travelLength, Single)
                         End If
 
                         ' CInt rounds to the nearest integer, with halves going to even.
@@ -1116,10 +1116,10 @@ Namespace Brarevia.NetExplorerBar
                 'increment
                 Me.m_value = Me.GetNewValue(Me.m_DownBottomDown, False)
                 If (Me.m_value = Me.m_Maximum) Then
-                    Me.SetSliderLength(Me.m_SliderMax)
+                    Me.SetSliderPosition(Me.m_SliderMax)
                     scrollType = ScrollEventType.Last
                 Else
-                    Me.SetSliderLength(CType(Math.Min(Me.m_SliderMax, Me.GetSliderRegion()), Integer))
+                    Me.SetSliderPosition(CType(Math.Min(Me.m_SliderMax, Me.GetSliderPosition()), Integer))
                 End If
             ElseIf (Me.m_DownTopUp) OrElse (Me.m_DownPageUp AndAlso relativeThumbTop > Me.m_MouseDownPosition) Then
 
@@ -1129,11 +1129,11 @@ Namespace Brarevia.NetExplorerBar
 
                 If (Me.m_value = Me.m_Minimum) Then
                     'Minimum value
-                    Me.SetSliderLength(Me.m_SliderMin)
+                    Me.SetSliderPosition(Me.m_SliderMin)
                     scrollType = ScrollEventType.First
                 Else
                     'Move to correct position
-                    Me.SetSliderLength(CType(Math.Max(Me.m_SliderMin, Me.GetSliderRegion()), Integer))
+                    Me.SetSliderPosition(CType(Math.Max(Me.m_SliderMin, Me.GetSliderPosition()), Integer))
                 End If
             ElseIf (Not Me.m_DownTopUp OrElse relativeThumbTop <> Me.m_SliderMin) _
                         AndAlso (Not Me.m_DownBottomDown OrElse relativeThumbTop <> Me.m_SliderMax) Then
@@ -1153,9 +1153,9 @@ Namespace Brarevia.NetExplorerBar
                 Me.Invalidate(Me.m_TrackRegion)
 
                 ' Timer_Tick also passes True. So every tick that changes the value calls
-                ' HandleTimerTick, which keeps the fast repeat interval.
+                ' StartAutoRepeat, which keeps the fast repeat interval.
                 If (start) Then
-                    Me.HandleTimerTick()
+                    Me.StartAutoRepeat()
                 End If
             Else
                 'set drag type
@@ -1331,7 +1331,7 @@ Namespace Brarevia.NetExplorerBar
                         ' raises a Scroll event.
                         Me.Position = Me.m_Maximum
                     Else
-                        Me.SetSliderLength(Me.GetSliderRegion())
+                        Me.SetSliderPosition(Me.GetSliderPosition())
                         Me.Refresh()
                     End If
                 End If
@@ -1378,7 +1378,7 @@ Namespace Brarevia.NetExplorerBar
                         'set new value
                         Me.Position = value
                     Else
-                        Me.SetSliderLength(Me.GetSliderRegion())
+                        Me.SetSliderPosition(Me.GetSliderPosition())
                         Me.Refresh()
                     End If
                 End If
@@ -1479,7 +1479,7 @@ Namespace Brarevia.NetExplorerBar
                     'set value
                     Me.m_value = value
                     'set slider pos
-                    Me.SetSliderLength(Me.GetSliderRegion())
+                    Me.SetSliderPosition(Me.GetSliderPosition())
 
                     'scroll event
                     Me.OnScroll(New ScrollEventArgs(ScrollEventType.ThumbPosition, -1, Me.m_value, Me.m_ScrollOrientation))
@@ -1550,28 +1550,28 @@ Namespace Brarevia.NetExplorerBar
             ' Both the constructor and OnHandleCreated call this method. Once scaled, the thickness
             ' is in the monitor's DPI, which becomes the baseline, so a later call scales it only by
             ' a change.
-            Dim intMonitor_DPI As Integer = GetDeviceDPI()
+            Dim dpi As Integer = GetDeviceDPI()
 
-            If intMonitor_DPI = 0 Then
-                intMonitor_DPI = m_DefaultDPI
+            If dpi = 0 Then
+                dpi = m_DefaultDPI
             End If
 
-            If intMonitor_DPI <> 0 Then
+            If dpi <> 0 Then
 
                 ' Scales the thickness from the 96 DPI baseline, then rounds up any fraction.
                 ' Example at 120 DPI: 19 * 120 / 96 = 23.75, which has a fraction and becomes
                 ' 24.75; the Int16 conversion rounds that to 25. At 96 DPI the value stays 19.
-                Dim dblScrollBarOffset As Single = (Me.m_HeightWidth * intMonitor_DPI) / m_DefaultDPI
+                Dim newSize As Single = (Me.m_HeightWidth * dpi) / m_DefaultDPI
 
                 ' Fix truncates toward zero. For the positive values seen here, this test is true
                 ' only when there is a fractional part.
-                If dblScrollBarOffset > Fix(dblScrollBarOffset) Then
-                    dblScrollBarOffset += 1
+                If newSize > Fix(newSize) Then
+                    newSize += 1
                 End If
 
                 ' The Int16 conversion rounds to the nearest whole number. It does not truncate.
-                Me.m_HeightWidth = CType(dblScrollBarOffset, Int16)
-                m_DefaultDPI = intMonitor_DPI
+                Me.m_HeightWidth = CType(newSize, Int16)
+                m_DefaultDPI = dpi
 
             End If
 
