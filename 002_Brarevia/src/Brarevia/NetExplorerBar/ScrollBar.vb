@@ -906,7 +906,7 @@ Namespace Brarevia.NetExplorerBar
                         End If
 
                         ' CInt rounds to the nearest integer, with halves going to even.
-                        Me.m_value = CInt(CSng((percent * (Me.m_Maximum - Me.m_Minimum)) + Me.m_Minimum))
+                        Me.m_value = CInt((percent * (Me.m_Maximum - Me.m_Minimum)) + Me.m_Minimum)
 
                     End If
 
@@ -1119,7 +1119,7 @@ Namespace Brarevia.NetExplorerBar
                     Me.SetSliderPosition(Me.m_SliderMax)
                     scrollType = ScrollEventType.Last
                 Else
-                    Me.SetSliderPosition(CType(Math.Min(Me.m_SliderMax, Me.GetSliderPosition()), Integer))
+                    Me.SetSliderPosition(Math.Min(Me.m_SliderMax, Me.GetSliderPosition()))
                 End If
             ElseIf (Me.m_DownTopUp) OrElse (Me.m_DownPageUp AndAlso relativeThumbTop > Me.m_MouseDownPosition) Then
 
@@ -1133,7 +1133,7 @@ Namespace Brarevia.NetExplorerBar
                     scrollType = ScrollEventType.First
                 Else
                     'Move to correct position
-                    Me.SetSliderPosition(CType(Math.Max(Me.m_SliderMin, Me.GetSliderPosition()), Integer))
+                    Me.SetSliderPosition(Math.Max(Me.m_SliderMin, Me.GetSliderPosition()))
                 End If
             ElseIf (Not Me.m_DownTopUp OrElse relativeThumbTop <> Me.m_SliderMin) _
                         AndAlso (Not Me.m_DownBottomDown OrElse relativeThumbTop <> Me.m_SliderMax) Then
