@@ -159,9 +159,9 @@ Namespace Brarevia.NetExplorerBar
         ''' kept at least 1 so that AddArc never receives a zero size. For example, a radius of 2 on
         ''' a 15 x 20 thumb gives 4 x 4 arcs.
         ''' </summary>
-        Private Function RoundedRectsPath(ByVal rect As Rectangle, ByVal minDiaX As Single, ByVal minDiaY As Single) As GraphicsPath
+        Private Function RoundedRectsPath(ByVal rect As Rectangle, ByVal radiusX As Single, ByVal radiusY As Single) As GraphicsPath
             Dim path As New GraphicsPath()
-            Dim diameter As PointF = New PointF(Math.Min(minDiaX * 2, rect.Width), Math.Min(minDiaY * 2, rect.Height))
+            Dim diameter As PointF = New PointF(Math.Min(radiusX * 2, rect.Width), Math.Min(radiusY * 2, rect.Height))
 
             diameter.X = Math.Max(1, diameter.X)
             diameter.Y = Math.Max(1, diameter.Y)

@@ -139,14 +139,14 @@ Namespace Brarevia.NetExplorerBar
 
 #Region " Methods "
 
-        Private Function RoundedRectangle(ByVal Rect As Rectangle, ByVal X As Single, ByVal Y As Single) As GraphicsPath
+        Private Function RoundedRectangle(ByVal Rect As Rectangle, ByVal radiusX As Single, ByVal radiusY As Single) As GraphicsPath
 
             Dim Diameter As PointF
             Dim GrPath As GraphicsPath = New GraphicsPath
 
-            ' X and Y act as corner radii. Each diameter is capped at the rectangle's size and
+            ' radiusX and radiusY act as corner radii. Each diameter is capped at the rectangle's size and
             ' kept at least 1, so the arcs never get a zero size.
-            Diameter = New PointF(Math.Min(X * 2, Rect.Width), Math.Min(Y * 2, Rect.Height))
+            Diameter = New PointF(Math.Min(radiusX * 2, Rect.Width), Math.Min(radiusY * 2, Rect.Height))
             Diameter.X = Math.Max(1.0!, Diameter.X)
             Diameter.Y = Math.Max(1.0!, Diameter.Y)
 
