@@ -222,8 +222,8 @@ Namespace Brarevia.NetExplorerBar
                 inner.Width -= 1
                 inner.Height -= 1
 
-                Using brushBorder As New Pen(border)
-                    g.DrawRectangle(brushBorder, inner)
+                Using penBorder As New Pen(border)
+                    g.DrawRectangle(penBorder, inner)
                 End Using
 
                 Dim arrowColor As Color = ControlPaint.Dark(background)
@@ -554,20 +554,20 @@ Namespace Brarevia.NetExplorerBar
                     End Using
                 End If
             Else
-                Using brushThumb As New SolidBrush(Me.BlendColor(ControlPaint.LightLight(Me.BackColor), ControlPaint.Light(Me.BackColor)))
-                    g.FillRectangle(brushThumb, rect)
+                Using brushBackground As New SolidBrush(Me.BlendColor(ControlPaint.LightLight(Me.BackColor), ControlPaint.Light(Me.BackColor)))
+                    g.FillRectangle(brushBackground, rect)
                 End Using
             End If
 
             ' paint borders
-            Using brushBorder As Pen = New Pen(ControlPaint.Dark(Me.BackColor))
+            Using penBorder As Pen = New Pen(ControlPaint.Dark(Me.BackColor))
                 ' The rectangle is a copy, so shrinking it here only affects the border.
                 ' DrawRectangle covers one pixel beyond Width and Height, so reducing both by 1
                 ' keeps the border inside the control.
                 bounds.Width -= 1
                 bounds.Height -= 1
 
-                g.DrawRectangle(brushBorder, bounds)
+                g.DrawRectangle(penBorder, bounds)
             End Using
         End Sub
 
