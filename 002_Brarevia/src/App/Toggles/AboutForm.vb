@@ -53,14 +53,14 @@ Friend Class AboutForm
     ''' </summary>
     ''' <returns>Current Application Version</returns>
     Private Function GetApplicationVersion() As String
-        Dim ass As Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly
+        Dim asm As Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly
         Dim attrib As Attribute = Nothing
 
         Try
             ' This fallback is kept when no AssemblyFileVersionAttribute is found. The first match
             ' wins.
             GetApplicationVersion = "Version 2.0.9875.9861"
-            Dim objs() As Object = ass.GetCustomAttributes(False)
+            Dim objs() As Object = asm.GetCustomAttributes(False)
             For i As Integer = 0 To objs.Length - 1
                 attrib = CType(objs(i), Attribute)
                 If TypeOf attrib Is Reflection.AssemblyFileVersionAttribute Then
