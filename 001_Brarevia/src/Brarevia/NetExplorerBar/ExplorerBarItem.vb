@@ -333,22 +333,22 @@ Namespace Brarevia.NetExplorerBar
             End If
 
             Dim bRet As Boolean = False
-            Dim nScrollBar As Integer = 0
+            Dim nItemHeight As Integer = 0
             Dim nMargin As Integer = Me.GetMargin()
             '//Figure out the type of the scroll bar
             Dim ClientWidth As Integer = m_ExplorerBar.ClientRectangle.Width - nMargin
             If (m_ExplorerBar.VScrollBar.Visible) Then
-                nScrollBar = m_nHeightWithScroll
+                nItemHeight = m_nHeightWithScroll
                 ClientWidth -= m_ExplorerBar.VScrollBar.Width
             Else
-                nScrollBar = m_nHeightWithoutScroll
+                nItemHeight = m_nHeightWithoutScroll
             End If
 
             ' Both edges are inclusive. The height used depends on whether the vertical scroll bar
             ' is visible. X must lie between the margin and the client width minus the bar. For
             ' example, client 200, margin 12 and bar 17 accept X from 12 to 171.
             If (pt.Y >= m_nTop) Then
-                If (pt.Y <= (m_nTop + nScrollBar)) Then
+                If (pt.Y <= (m_nTop + nItemHeight)) Then
                     If (pt.X >= nMargin) Then
                         If (pt.X <= ClientWidth) Then
                             bRet = True
@@ -472,20 +472,20 @@ Namespace Brarevia.NetExplorerBar
             If (MouseOver AndAlso IsToggleOrLinkItem()) Then
 
                 ' The hot-light extends one pixel above and one below the item.
-                Dim r As New Rectangle(rect.Left, rect.Top - 1, rect.Width, rect.Height + 2)
+                Dim rectHot As New Rectangle(rect.Left, rect.Top - 1, rect.Width, rect.Height + 2)
 
                 ' When the item margin is larger than the content spacing, the hot-light grows
                 ' into the margin on both sides. For example, margin 8 and spacing 4 move X left
                 ' by 4 and widen it by 8.
                 If (GetContentSpacing() < m_ExplorerBar.ItemsHorizontalMargin) Then
 
-                    r.X -= (m_ExplorerBar.ItemsHorizontalMargin - GetContentSpacing())
-                    r.Width += ((m_ExplorerBar.ItemsHorizontalMargin - GetContentSpacing()) * 2)
+                    rectHot.X -= (m_ExplorerBar.ItemsHorizontalMargin - GetContentSpacing())
+                    rectHot.Width += ((m_ExplorerBar.ItemsHorizontalMargin - GetContentSpacing()) * 2)
                 End If
 
                 Using hotBrush As New SolidBrush(GetHotLightTopColor(grp))
 
-                    dp.Graphics.FillRectangle(hotBrush, r.Left, r.Top, r.Width, r.Height)
+                    dp.Graphics.FillRectangle(hotBrush, rectHot.Left, rectHot.Top, rectHot.Width, rectHot.Height)
 
                 End Using
 
@@ -493,8 +493,8 @@ Namespace Brarevia.NetExplorerBar
                 Try
 
                     ' DrawRectangle covers width+1 by height+1 pixels, hence the -1 that keeps the
-                    ' border inside r.
-                    dp.Graphics.DrawRectangle(borderPen, r.Left, r.Top, r.Width - 1, r.Height - 1)
+                    ' border inside rectHot.
+                    dp.Graphics.DrawRectangle(borderPen, rectHot.Left, rectHot.Top, rectHot.Width - 1, rectHot.Height - 1)
                 Finally
 
 
@@ -506,25 +506,25 @@ Namespace Brarevia.NetExplorerBar
             End If  '(MouseOver AndAlso IsToggleOrLinkItem())
 
             '//Draws the checkbox/radio button
-            Dim nCtrlWidth As Integer = 0
+            Dim nIconWidth As Integer = 0
             If (m_ItemType = ExplorerBarItemTypeEnum.CheckBox OrElse m_ItemType = ExplorerBarItemTypeEnum.RadioButton) Then
 
-                nCtrlWidth = DrawCheckboxOrRadio(dp, rect)
+                nIconWidth = DrawCheckboxOrRadio(dp, rect)
             Else
 
-                nCtrlWidth = DrawImage(dp, rect)
+                nIconWidth = DrawImage(dp, rect)
             End If
 
             '//Adjust the rect for text rendering
             If (Not dp.RightToLeft) Then
 
-                ' Operator precedence makes this nCtrlWidth + (spacing \ 2). With a 16 px icon and
+                ' Operator precedence makes this nIconWidth + (spacing \ 2). With a 16 px icon and
                 ' spacing 4, the text starts 18 px in. In right-to-left layout the icon sits on
                 ' the right, so X is not moved, but the width still shrinks.
-                rect.X += (nCtrlWidth + Me.GetContentSpacing() \ 2)
+                rect.X += (nIconWidth + Me.GetContentSpacing() \ 2)
             End If
 
-            rect.Width -= (nCtrlWidth + Me.GetContentSpacing() \ 2)
+            rect.Width -= (nIconWidth + Me.GetContentSpacing() \ 2)
 
             '//Draw separator or text.
             If (m_ItemType = ExplorerBarItemTypeEnum.Separator) Then
@@ -652,11 +652,11 @@ Namespace Brarevia.NetExplorerBar
 
         End Sub
         Private Sub MeasureImpl(ByVal mp As MeasureItemParams)
-            Dim max As Integer = 0
-            Dim max1 As Integer = 0
+            Dim dwHeightWithoutScroll As Integer = 0
+            Dim dwHeightWithScroll As Integer = 0
             Dim iconSize As Size
-            Dim dwXIconWithScroll As Integer = 0
-            Dim dwXIcon As Integer = 0
+            Dim dwWidthWithScroll As Integer = 0
+            Dim dwWidthWithoutScroll As Integer = 0
 
             ' Width available for text. For example, a panel width of 200, margin 12, icon 16 and
             ' spacing 4 give 200 - 24 - 24 = 152.
@@ -673,10 +673,10 @@ Namespace Brarevia.NetExplorerBar
                 iconSize = MeasureAutoSystemSize(mp)
             End If
 
-            max1 = iconSize.Height
-            max = iconSize.Height
-            dwXIconWithScroll = iconSize.Width + Me.GetContentSpacing()
-            dwXIcon = iconSize.Width + Me.GetContentSpacing()
+            dwHeightWithScroll = iconSize.Height
+            dwHeightWithoutScroll = iconSize.Height
+            dwWidthWithScroll = iconSize.Width + Me.GetContentSpacing()
+            dwWidthWithoutScroll = iconSize.Width + Me.GetContentSpacing()
 
             '//And dont forget the size checkbox
             dwMaxWidth -= (iconSize.Width + Me.GetContentSpacing() * 2)
@@ -689,10 +689,10 @@ Namespace Brarevia.NetExplorerBar
                 '//The width = 0
                 If (m_ItemType = ExplorerBarItemTypeEnum.Separator) Then
                     ' Separator height is spacing + 1 = 3 px, and it reports zero width.
-                    max1 = Me.GetContentSpacing() + 1
-                    max = max1
-                    dwXIcon = 0
-                    dwXIconWithScroll = 0
+                    dwHeightWithScroll = Me.GetContentSpacing() + 1
+                    dwHeightWithoutScroll = dwHeightWithScroll
+                    dwWidthWithoutScroll = 0
+                    dwWidthWithScroll = 0
                 Else
                     Dim bCreatedFont As Boolean = False
                     Dim fnt As Font = Me.Font
@@ -711,30 +711,30 @@ Namespace Brarevia.NetExplorerBar
                             bCreatedFont = True
                         End If
                     End If
-                    Using m_StringFormat As StringFormat = GetStringFormat(Me.IsWordWrapEnabled(), False)
-                        Dim max2 As SizeF = mp.Graphics.MeasureString(Me.Text, fnt, dwMaxWidth, m_StringFormat)
+                    Using sf As StringFormat = GetStringFormat(Me.IsWordWrapEnabled(), False)
+                        Dim textSize As SizeF = mp.Graphics.MeasureString(Me.Text, fnt, dwMaxWidth, sf)
 
 
                         ' Height is text height + spacing, but never less than the icon height.
                         ' CInt rounds the fractional height.
-                        If ((CInt(max2.Height) + Me.GetContentSpacing()) > max) Then
+                        If ((CInt(textSize.Height) + Me.GetContentSpacing()) > dwHeightWithoutScroll) Then
 
-                            max = CInt(max2.Height) + GetContentSpacing()
-                            max1 = max
+                            dwHeightWithoutScroll = CInt(textSize.Height) + GetContentSpacing()
+                            dwHeightWithScroll = dwHeightWithoutScroll
                         End If
 
-                        dwXIcon = CInt(max2.Width)
+                        dwWidthWithoutScroll = CInt(textSize.Width)
 
                         ' Measured again with the width narrowed by the scroll bar. For example, a
                         ' 17 px bar turns 152 into 135, which can wrap to more lines.
-                        max2 = mp.Graphics.MeasureString(Me.Text, fnt, dwMaxWidth - (mp.WidthWithoutScroll - mp.WidthWithScroll), m_StringFormat)
+                        textSize = mp.Graphics.MeasureString(Me.Text, fnt, dwMaxWidth - (mp.WidthWithoutScroll - mp.WidthWithScroll), sf)
 
-                        If ((CInt(max2.Height) + Me.GetContentSpacing()) > max1) Then
+                        If ((CInt(textSize.Height) + Me.GetContentSpacing()) > dwHeightWithScroll) Then
 
-                            max1 = CInt(max2.Height) + GetContentSpacing()
+                            dwHeightWithScroll = CInt(textSize.Height) + GetContentSpacing()
                         End If
 
-                        dwXIconWithScroll = CInt(max2.Width)
+                        dwWidthWithScroll = CInt(textSize.Width)
 
                     End Using
 
@@ -747,11 +747,11 @@ Namespace Brarevia.NetExplorerBar
                 End If
             End If
 
-            m_nHeightWithScroll = max1
-            m_nHeightWithoutScroll = max
+            m_nHeightWithScroll = dwHeightWithScroll
+            m_nHeightWithoutScroll = dwHeightWithoutScroll
 
-            m_nWidthWithScroll = dwXIconWithScroll
-            m_nWidthWithoutScroll = dwXIcon
+            m_nWidthWithScroll = dwWidthWithScroll
+            m_nWidthWithoutScroll = dwWidthWithoutScroll
         End Sub 'MeasureImpl
         Friend Sub NotifyOwnerChanged()
 
@@ -1215,15 +1215,15 @@ Namespace Brarevia.NetExplorerBar
             Set(ByVal value As String)
 
                 Dim bChanged As Boolean
-                Dim _Text As String = If(value, "")
+                Dim sNewText As String = If(value, "")
 
-                bChanged = Not m_Text.Equals(_Text)
+                bChanged = Not m_Text.Equals(sNewText)
 
                 ' A separator never keeps text, whatever value is passed.
                 If m_ItemType = ExplorerBarItemTypeEnum.Separator Then
 
-                    _Text = ""
-                    bChanged = Not m_Text.Equals(_Text)
+                    sNewText = ""
+                    bChanged = Not m_Text.Equals(sNewText)
 
 
                 Else
@@ -1231,9 +1231,9 @@ Namespace Brarevia.NetExplorerBar
                     ' The text "-" turns the item into a separator. ItemType is changed first, so
                     ' the nested Text = "" call takes the separator branch. This call then stores
                     ' "" again.
-                    If _Text.Equals("-") Then
+                    If sNewText.Equals("-") Then
                         Me.ItemType = ExplorerBarItemTypeEnum.Separator
-                        _Text = ""
+                        sNewText = ""
                         bChanged = True
 
                     End If
@@ -1243,7 +1243,7 @@ Namespace Brarevia.NetExplorerBar
                 ' text.
                 If (bChanged) Then
 
-                    m_Text = _Text
+                    m_Text = sNewText
                     Me.ParseText()
                     Me.RequestOwnerRedraw()
                 End If
@@ -1318,15 +1318,15 @@ Namespace Brarevia.NetExplorerBar
             '//Returns the color of the item's hot-light top color.
 
             Dim crBorder As Color = GetHotLightBorderColor(grp)
-            Dim crText As Color = Me.HighlightColor
+            Dim crHighlight As Color = Me.HighlightColor
 
-            Dim nTintPercent As Integer = 70
+            Dim nBorderWeight As Integer = 70
             ' Blends the border colour with HighlightColor at weights 70/255 and 185/255. The
             ' weights sum to 1, so each channel stays within 0..255 and the Byte conversion cannot
             ' overflow. For example, border R 0 and highlight R 255 give 0 + 185 = 185.
-            Dim r As Byte = CType(CSng(crBorder.R * nTintPercent / 255.0 + crText.R * CSng((255 - nTintPercent) / 255.0)), Byte)
-            Dim b As Byte = CType(CSng(crBorder.B * nTintPercent / 255.0 + crText.B * CSng((255 - nTintPercent) / 255.0)), Byte)
-            Dim g As Byte = CType(CSng(crBorder.G * nTintPercent / 255.0 + crText.G * CSng((255 - nTintPercent) / 255.0)), Byte)
+            Dim r As Byte = CType(CSng(crBorder.R * nBorderWeight / 255.0 + crHighlight.R * CSng((255 - nBorderWeight) / 255.0)), Byte)
+            Dim b As Byte = CType(CSng(crBorder.B * nBorderWeight / 255.0 + crHighlight.B * CSng((255 - nBorderWeight) / 255.0)), Byte)
+            Dim g As Byte = CType(CSng(crBorder.G * nBorderWeight / 255.0 + crHighlight.G * CSng((255 - nBorderWeight) / 255.0)), Byte)
             Return Color.FromArgb(255, CInt(r), CInt(g), CInt(b))
 
         End Function

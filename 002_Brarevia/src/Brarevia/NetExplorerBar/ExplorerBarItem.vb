@@ -193,17 +193,17 @@ Namespace Brarevia.NetExplorerBar
 	End Function
 
 	Private Function GetRequiredHeight(ByVal Graphics As Graphics, ByVal text As String, ByVal Font As Font, ByVal TextWidth As Integer) As Single
-		Dim height As SizeF
+		Dim textSize As SizeF
 		Dim measureFormat As StringFormat = Me.GetStringFormat(False, False)
 		Try
-			height = Graphics.MeasureString(text, Font, TextWidth, measureFormat)
+			textSize = Graphics.MeasureString(text, Font, TextWidth, measureFormat)
 		Finally
 			If (Not measureFormat Is Nothing) Then
 				measureFormat.Dispose()
 			End If
 		End Try
 
-		Return height.Height
+		Return textSize.Height
 	End Function
 
 	Private Function GetStartMargin() As Integer
@@ -257,21 +257,21 @@ Namespace Brarevia.NetExplorerBar
 		End If
 
 		Dim hit As Boolean = False
-		Dim scroll As Integer = 0
+		Dim itemHeight As Integer = 0
 
-		Dim sHoriz As Integer = Me.GetStartMargin
-		Dim RightBoundary As Integer = (mv_ExplorerBar.ClientRectangle.Width - sHoriz)
+		Dim startMargin As Integer = Me.GetStartMargin
+		Dim RightBoundary As Integer = (mv_ExplorerBar.ClientRectangle.Width - startMargin)
 		If (Me.mv_ExplorerBar.VerticalScrollBar.Visible) Then
-			scroll = mv_HeightWithScroll
+			itemHeight = mv_HeightWithScroll
 			RightBoundary = (RightBoundary - Me.mv_ExplorerBar.VerticalScrollBar.Width)
 		Else
-			scroll = mv_HeightWithoutScroll
+			itemHeight = mv_HeightWithoutScroll
 		End If
 
 		' Both vertical bounds are inclusive, so a point at mv_Top + height also counts as a hit.
 		' For example, with client width 200, start margin 10 and a visible 17-pixel scroll bar, X
 		' must lie within 10..173.
-		If (Point.Y >= Me.mv_Top) AndAlso (Point.Y <= (Me.mv_Top + scroll)) AndAlso (Point.X >= sHoriz) AndAlso (Point.X <= RightBoundary) Then
+		If (Point.Y >= Me.mv_Top) AndAlso (Point.Y <= (Me.mv_Top + itemHeight)) AndAlso (Point.X >= startMargin) AndAlso (Point.X <= RightBoundary) Then
 			hit = True
 		End If
 
@@ -355,22 +355,22 @@ Namespace Brarevia.NetExplorerBar
 		End If
 
 		Dim itemGroup As Brarevia.NetExplorerBar.ExplorerBarGroup
-		Dim highlightRect As Rectangle
+		Dim itemRect As Rectangle
 		Dim iCanvasLeftRight As Integer
 
 		itemGroup = Me.Group
 		iCanvasLeftRight = GetStartMargin()
 
 		If (Params.ScrollShowing) Then
-			highlightRect = New Rectangle(iCanvasLeftRight, Params.Top, (Params.WidthWithScroll - (iCanvasLeftRight * 2)), Me.HeightWithScroll)
+			itemRect = New Rectangle(iCanvasLeftRight, Params.Top, (Params.WidthWithScroll - (iCanvasLeftRight * 2)), Me.HeightWithScroll)
 		Else
-			highlightRect = New Rectangle(iCanvasLeftRight, Params.Top, (Params.WidthWithoutScroll - (iCanvasLeftRight * 2)), Me.HeightWithoutScroll)
+			itemRect = New Rectangle(iCanvasLeftRight, Params.Top, (Params.WidthWithoutScroll - (iCanvasLeftRight * 2)), Me.HeightWithoutScroll)
 		End If
 
 		' Focus/highlight
 		If (Me.mv_MouseOver AndAlso Me.CanActivate()) Then
 			' Draw hot background
-			Dim rHot As Rectangle = New Rectangle(highlightRect.Left, (highlightRect.Top - 1), (highlightRect.Width), (highlightRect.Height + 2))
+			Dim rHot As Rectangle = New Rectangle(itemRect.Left, (itemRect.Top - 1), (itemRect.Width), (itemRect.Height + 2))
 
 			' When the text margin is narrower than the item margin, the hot rectangle spreads
 			' outward by the difference on each side. For example, item margin 8 and text margin 4
@@ -380,37 +380,37 @@ Namespace Brarevia.NetExplorerBar
 				rHot.Width = (rHot.Width + ((mv_ExplorerBar.ItemsHorizontalMargin - Me.GetHorizontalTextBorderMargin) * 2))
 			End If
 
-			Dim playBrush As SolidBrush = Nothing
+			Dim hotBrush As SolidBrush = Nothing
 			Try
-				playBrush = New SolidBrush(Me.GetHighlightColor(itemGroup))
-				Params.Graphics.FillRectangle(playBrush, rHot.Left, rHot.Top, rHot.Width, rHot.Height)
+				hotBrush = New SolidBrush(Me.GetHighlightColor(itemGroup))
+				Params.Graphics.FillRectangle(hotBrush, rHot.Left, rHot.Top, rHot.Width, rHot.Height)
 			Finally
-				If playBrush Is Nothing Then
+				If hotBrush Is Nothing Then
 				Else
-					playBrush.Dispose()
+					hotBrush.Dispose()
 				End If
 			End Try
 
-			Dim playPen As Pen = New Pen(Me.GetBorderColor(itemGroup))
+			Dim borderPen As Pen = New Pen(Me.GetBorderColor(itemGroup))
 			Try
 				' The width and height are reduced by one because DrawRectangle's right and bottom
 				' edges fall one pixel outside the given size.
-				Params.Graphics.DrawRectangle(playPen, rHot.Left, rHot.Top, (rHot.Width - 1), (rHot.Height - 1))
+				Params.Graphics.DrawRectangle(borderPen, rHot.Left, rHot.Top, (rHot.Width - 1), (rHot.Height - 1))
 			Finally
-				If playPen Is Nothing Then
+				If borderPen Is Nothing Then
 				Else
-					playPen.Dispose()
+					borderPen.Dispose()
 				End If
 			End Try
 		End If
 
-		Dim placeHolderImage As Integer = 0
+		Dim iconWidth As Integer = 0
 
 		' Checkbox/radio button
 		If (Me.m_ItemType = ExplorerBarItemTypeEnum.CheckBox OrElse Me.m_ItemType = ExplorerBarItemTypeEnum.RadioButton) Then
-			placeHolderImage = Me.DrawCheckBoxOrRadioButton(Params, highlightRect)
+			iconWidth = Me.DrawCheckBoxOrRadioButton(Params, itemRect)
 		Else
-			placeHolderImage = Me.DrawIcon(Params, highlightRect)
+			iconWidth = Me.DrawIcon(Params, itemRect)
 		End If
 
 		' Move canvas past the icon/checkbox/radio button
@@ -418,21 +418,21 @@ Namespace Brarevia.NetExplorerBar
 			' \ binds tighter than +, so the shift is the icon width plus half the text margin,
 			' for example 16 + 2 = 18. In right-to-left mode the icon sits on the right, so only
 			' the width shrinks.
-			highlightRect.X = (highlightRect.X + (placeHolderImage + Me.GetHorizontalTextBorderMargin \ 2))
+			itemRect.X = (itemRect.X + (iconWidth + Me.GetHorizontalTextBorderMargin \ 2))
 		End If
 
 
-		highlightRect.Width = (highlightRect.Width - (placeHolderImage + Me.GetHorizontalTextBorderMargin \ 2))
+		itemRect.Width = (itemRect.Width - (iconWidth + Me.GetHorizontalTextBorderMargin \ 2))
 
 		If (Me.m_ItemType = ExplorerBarItemTypeEnum.Separator) Then
-			Dim playPen As Pen = New Pen(Me.GetBorderColor(itemGroup))
+			Dim sepPen As Pen = New Pen(Me.GetBorderColor(itemGroup))
 			Try
-				Dim scroll As Integer = (highlightRect.Y + ((highlightRect.Height - 1) \ 2))
-				Params.Graphics.DrawLine(playPen, highlightRect.X, scroll, highlightRect.Right, scroll)
+				Dim sepY As Integer = (itemRect.Y + ((itemRect.Height - 1) \ 2))
+				Params.Graphics.DrawLine(sepPen, itemRect.X, sepY, itemRect.Right, sepY)
 			Finally
-				If playPen Is Nothing Then
+				If sepPen Is Nothing Then
 				Else
-					playPen.Dispose()
+					sepPen.Dispose()
 				End If
 			End Try
 		ElseIf (Not Me.m_Text Is Nothing AndAlso Me.m_Text.Length > 0) Then
@@ -457,33 +457,33 @@ Namespace Brarevia.NetExplorerBar
 
 			Dim textFormat As StringFormat = Me.GetStringFormat(Me.MultiLine, Params.RightToLeft)
 			Try
-				Dim playBrush As Brush = Nothing
+				Dim textBrush As Brush = Nothing
 				Try
-					playBrush = New SolidBrush(Me.ForeColor)
+					textBrush = New SolidBrush(Me.ForeColor)
 
-					Dim textRect As Rectangle = New Rectangle(highlightRect.Left, highlightRect.Top, (highlightRect.Width - (Me.GetHorizontalTextBorderMargin * 2)), highlightRect.Height)
+					Dim textRect As Rectangle = New Rectangle(itemRect.Left, itemRect.Top, (itemRect.Width - (Me.GetHorizontalTextBorderMargin * 2)), itemRect.Height)
 
 					' measure the string for the purpose of the focus rectangle
-					Dim minimumSize As SizeF = Params.Graphics.MeasureString(Me.m_Text, drawingFont, textRect.Width, textFormat)
+					Dim textSize As SizeF = Params.Graphics.MeasureString(Me.m_Text, drawingFont, textRect.Width, textFormat)
 
 					Dim actualHeight As Single = Me.GetRequiredHeight(Params.Graphics, Me.m_Text, drawingFont, textRect.Width)
 
 					If (textRect.Width > 0) Then
 						If (textRect.Height > 0) Then
-							Params.Graphics.DrawString(Me.m_Text, drawingFont, playBrush, textRect, textFormat)
+							Params.Graphics.DrawString(Me.m_Text, drawingFont, textBrush, textRect, textFormat)
 
 							' The focus rectangle is drawn only while the bar reports keyboard
 							' focus, sized to the measured text.
 							If (Me.Focused AndAlso mv_ExplorerBar.IsKeyboardFocusActive()) Then
-								Dim rect As Rectangle = New Rectangle(textRect.Location, minimumSize.ToSize)
+								Dim rect As Rectangle = New Rectangle(textRect.Location, textSize.ToSize)
 								ControlPaint.DrawFocusRectangle(Params.Graphics, rect)
 							End If
 						End If
 					End If
 				Finally
-					If playBrush Is Nothing Then
+					If textBrush Is Nothing Then
 					Else
-						playBrush.Dispose()
+						textBrush.Dispose()
 					End If
 				End Try
 			Finally
@@ -1035,23 +1035,23 @@ Namespace Brarevia.NetExplorerBar
 			Return Me.m_Text
 		End Get
 		Set(ByVal Value As String)
-			Dim t As String = If(Value, "")
-			Dim change As Boolean = (Not Me.m_Text.Equals(t))
+			Dim newText As String = If(Value, "")
+			Dim change As Boolean = (Not Me.m_Text.Equals(newText))
 			If (Me.m_ItemType = ExplorerBarItemTypeEnum.Separator) Then
-				t = ""
-				change = (Not Me.m_Text.Equals(t))
-			ElseIf t.Equals("-") Then
+				newText = ""
+				change = (Not Me.m_Text.Equals(newText))
+			ElseIf newText.Equals("-") Then
 				' Setting the text to "-" turns the item into a separator. The ItemType setter
 				' clears Text again, re-entering this setter, which returns with m_Text already
 				' "". Change is forced to True afterwards so the mnemonic is parsed again and
 				' layout is requested either way.
 				Me.ItemType = ExplorerBarItemTypeEnum.Separator
-				t = ""
+				newText = ""
 				change = True
 			End If
 
 			If change Then
-				Me.m_Text = t
+				Me.m_Text = newText
 				ParseText()
 				Me.RequestLayout()
 			End If
@@ -1102,13 +1102,13 @@ Namespace Brarevia.NetExplorerBar
 		Dim border As Color = Me.GetBorderColor(itemGroup)
 		Dim backColor As Color = Me.HighlightColor
 
-		Const transparency As Integer = 70
+		Const borderWeight As Integer = 70
 
 		' blend the two together
 
-		Dim r As Byte = CByte(CSng((border.R * transparency) / 255 + backColor.R * CSng((255 - transparency) / 255)))
-		Dim b As Byte = CByte(CSng((border.B * transparency) / 255 + backColor.B * CSng((255 - transparency) / 255)))
-		Dim g As Byte = CByte(CSng((border.G * transparency) / 255 + backColor.G * CSng((255 - transparency) / 255)))
+		Dim r As Byte = CByte(CSng((border.R * borderWeight) / 255 + backColor.R * CSng((255 - borderWeight) / 255)))
+		Dim b As Byte = CByte(CSng((border.B * borderWeight) / 255 + backColor.B * CSng((255 - borderWeight) / 255)))
+		Dim g As Byte = CByte(CSng((border.G * borderWeight) / 255 + backColor.G * CSng((255 - borderWeight) / 255)))
 
 		Dim newColor As Color = Color.FromArgb(255, r, g, b)
 
