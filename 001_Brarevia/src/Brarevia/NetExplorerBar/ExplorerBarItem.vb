@@ -10,7 +10,7 @@ Namespace Brarevia.NetExplorerBar
         Inherits System.ComponentModel.Component
         Implements ICloneable
 
-        <NonSerialized()> Friend _layoutDirty As Boolean
+        <NonSerialized()> Friend m_NeedsDefaultText As Boolean
         '
         ' Member Variables
         '
@@ -49,12 +49,12 @@ Namespace Brarevia.NetExplorerBar
         Private m_ToolTipText As String
 
         ''' <summary>
-        ''' Only a blank item is marked for layout, so only it gets the numbered default text when
-        ''' it is inserted into a collection.
+        ''' Only a blank item is marked as needing default text, so only it gets the numbered default
+        ''' text when it is inserted into a collection.
         ''' </summary>
         Public Sub New()
             Me.New(ExplorerBarItemTypeEnum.Label, "", "", Nothing)
-            _layoutDirty = True
+            m_NeedsDefaultText = True
         End Sub
         Public Sub New(ByVal sText As String)
             Me.New(ExplorerBarItemTypeEnum.Label, sText, "", Nothing)

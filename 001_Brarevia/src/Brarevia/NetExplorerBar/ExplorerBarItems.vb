@@ -496,12 +496,12 @@ Namespace Brarevia.NetExplorerBar
             Dim oExplorerBarItem As ExplorerBarItem = _
                 DirectCast(value, ExplorerBarItem)
 
-            If oExplorerBarItem._layoutDirty Then
-                oExplorerBarItem._layoutDirty = False
+            If oExplorerBarItem.m_NeedsDefaultText Then
+                oExplorerBarItem.m_NeedsDefaultText = False
 
                 ' Count is read before the insert, so with two entries already present the new one
                 ' gets the stored prefix followed by "3". The default is applied only once, while
-                ' _layoutDirty is still set.
+                ' m_NeedsDefaultText is still set.
                 If oExplorerBarItem.Text = "" Then
                     oExplorerBarItem.Text = ExplorerBarHost.PackedStrings.ReadString( _
                         400) + (Me.Count + 1).ToString

@@ -12,7 +12,7 @@ Namespace Brarevia.NetExplorerBar
 	Inherits Component
 	Implements ICloneable
 
-	<NonSerialized()> Friend _isDirty As Boolean
+	<NonSerialized()> Friend m_NeedsDefaultText As Boolean
 	<NonSerialized()> Private fIsFocusable As Boolean
 	<NonSerialized()> Private WithEvents m_Control As Control
 	<NonSerialized()> Private mv_ExplorerBar As Brarevia.NetExplorerBar.ExplorerBar

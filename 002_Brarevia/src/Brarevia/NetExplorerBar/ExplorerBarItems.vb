@@ -427,8 +427,8 @@ Namespace Brarevia.NetExplorerBar
 
         Dim oExplorerBarItem As ExplorerBarItem = CType(value, ExplorerBarItem)
 
-        If oExplorerBarItem._isDirty Then
-            oExplorerBarItem._isDirty = False
+        If oExplorerBarItem.m_NeedsDefaultText Then
+            oExplorerBarItem.m_NeedsDefaultText = False
             If oExplorerBarItem.Text = "" Then
                 oExplorerBarItem.Text = "Item " & (Me.Count + 1).ToString
             End If
