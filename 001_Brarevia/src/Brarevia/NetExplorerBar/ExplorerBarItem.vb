@@ -784,7 +784,7 @@ Namespace Brarevia.NetExplorerBar
         ''' Used for changes that affect size (bold, font, text, type), which need a new layout.
         ''' NotifyOwnerChanged only invalidates, for appearance-only changes.
         ''' </summary>
-        Friend Sub RequestOwnerRedraw()
+        Friend Sub RequestLayout()
 
             If Not m_ExplorerBar Is Nothing Then
 
@@ -851,7 +851,7 @@ Namespace Brarevia.NetExplorerBar
                 If (m_Bold <> value) Then
 
                     m_Bold = value
-                    Me.RequestOwnerRedraw()
+                    Me.RequestLayout()
                 End If
             End Set
         End Property
@@ -1007,7 +1007,7 @@ Namespace Brarevia.NetExplorerBar
                 If (Not value Is Nothing) AndAlso Not m_Font Is value Then
                     m_Font = CType(value.Clone(), Font)
                 End If
-                Me.RequestOwnerRedraw()
+                Me.RequestLayout()
             End Set
         End Property
         <Description("Gets/sets the foreground colour for this item."), DefaultValue(GetType(Color), "ControlText"), Category("ExplorerBar")> _
@@ -1073,7 +1073,7 @@ Namespace Brarevia.NetExplorerBar
                     m_Image = CType(value.Clone(), Image)
                 End If
 
-                Me.RequestOwnerRedraw()
+                Me.RequestLayout()
 
             End Set
         End Property
@@ -1125,7 +1125,7 @@ Namespace Brarevia.NetExplorerBar
                     End If
                     ' The type changes size and drawing, so a full layout is requested rather than
                     ' a repaint.
-                    Me.RequestOwnerRedraw()
+                    Me.RequestLayout()
                 End If
 
             End Set
@@ -1245,7 +1245,7 @@ Namespace Brarevia.NetExplorerBar
 
                     m_Text = sNewText
                     Me.ParseText()
-                    Me.RequestOwnerRedraw()
+                    Me.RequestLayout()
                 End If
 
             End Set
