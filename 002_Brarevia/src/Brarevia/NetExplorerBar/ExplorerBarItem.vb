@@ -511,13 +511,13 @@ Namespace Brarevia.NetExplorerBar
 	''' Control item height comes from the hosted control, so font or size changes must re-run
 	''' layout.
 	''' </summary>
-	Private Sub mcm_FontChanged(ByVal sender As Object, ByVal e As EventArgs) Handles m_Control.FontChanged
+	Private Sub OnControlFontChanged(ByVal sender As Object, ByVal e As EventArgs) Handles m_Control.FontChanged
 		If (Not Me.mv_ExplorerBar Is Nothing) Then
 			Me.mv_ExplorerBar.RecalculateLayout()
 		End If
 	End Sub
 
-	Private Sub mcm_SizeChanged(ByVal sender As Object, ByVal e As EventArgs) Handles m_Control.Resize
+	Private Sub OnControlResized(ByVal sender As Object, ByVal e As EventArgs) Handles m_Control.Resize
 		If (Not Me.mv_ExplorerBar Is Nothing) Then
 			Me.mv_ExplorerBar.RecalculateLayout()
 		End If
