@@ -66,11 +66,11 @@ Namespace Brarevia.NetExplorerBar
                "Gets the ExplorerBarItem with specified key.")> Default _
         Public ReadOnly Property Item(ByVal key As String) As ExplorerBarItem
             Get
-                For Each local As ExplorerBarItem In Me.InnerList
+                For Each oItem As ExplorerBarItem In Me.InnerList
                     ' Exact, case-sensitive match. The first entry with the key wins, and Nothing
                     ' comes back when none matches.
-                    If local.Key.Equals(key) Then
-                        Return local
+                    If oItem.Key.Equals(key) Then
+                        Return oItem
                     End If
                 Next
 
@@ -138,7 +138,7 @@ Namespace Brarevia.NetExplorerBar
 
         Friend Function GetNextItem( _
                 ByVal oCurrent As ExplorerBarItem) As ExplorerBarItem
-            Dim bFindNext As Boolean = False
+            Dim bFound As Boolean = False
             Dim oFind As ExplorerBarItem = Nothing
             Dim i As Integer
 
@@ -148,9 +148,9 @@ Namespace Brarevia.NetExplorerBar
             For i = 0 To Me.InnerList.Count - 1
                 Dim oTemp As ExplorerBarItem = CType(Me.InnerList(i), ExplorerBarItem)
 
-                If Not bFindNext Then
+                If Not bFound Then
                     If oTemp Is oCurrent Then
-                        bFindNext = True
+                        bFound = True
                     End If
 
                     Continue For
@@ -166,7 +166,7 @@ Namespace Brarevia.NetExplorerBar
 
         Friend Function GetPreviousItem( _
                 ByVal oCurrent As ExplorerBarItem) As ExplorerBarItem
-            Dim bFindNext As Boolean = False
+            Dim bFound As Boolean = False
             Dim oFind As ExplorerBarItem = Nothing
 
             ' Scans from the end and returns the entry directly before oCurrent, or Nothing when
@@ -174,9 +174,9 @@ Namespace Brarevia.NetExplorerBar
             For i As Integer = Me.InnerList.Count - 1 To 0 Step -1
                 Dim oTemp As ExplorerBarItem = CType(Me.InnerList(i), ExplorerBarItem)
 
-                If Not bFindNext Then
+                If Not bFound Then
                     If oTemp Is oCurrent Then
-                        bFindNext = True
+                        bFound = True
                     End If
 
                     Continue For
@@ -222,7 +222,7 @@ Namespace Brarevia.NetExplorerBar
 
         Friend Function FindNextFocusable( _
                 ByVal oCurrent As ExplorerBarItem) As ExplorerBarItem
-            Dim bFindNext As Boolean = False
+            Dim bFound As Boolean = False
             Dim oFind As ExplorerBarItem = Nothing
 
 
@@ -231,9 +231,9 @@ Namespace Brarevia.NetExplorerBar
             For i As Integer = 0 To Me.InnerList.Count - 1
                 Dim oTemp As ExplorerBarItem = CType(Me.InnerList(i), ExplorerBarItem)
 
-                If Not bFindNext Then
+                If Not bFound Then
                     If oTemp Is oCurrent Then
-                        bFindNext = True
+                        bFound = True
                     End If
 
                     Continue For
@@ -251,7 +251,7 @@ Namespace Brarevia.NetExplorerBar
 
         Friend Function FindPreviousFocusable( _
                 ByVal oCurrent As ExplorerBarItem) As ExplorerBarItem
-            Dim bFindNext As Boolean = False
+            Dim bFound As Boolean = False
             Dim oFind As ExplorerBarItem = Nothing
 
             ' Backward form of the search above: the nearest focusable entry before oCurrent, or
@@ -259,9 +259,9 @@ Namespace Brarevia.NetExplorerBar
             For i As Integer = Me.InnerList.Count - 1 To 0 Step -1
                 Dim oTemp As ExplorerBarItem = CType(Me.InnerList(i), ExplorerBarItem)
 
-                If Not bFindNext Then
+                If Not bFound Then
                     If oTemp Is oCurrent Then
-                        bFindNext = True
+                        bFound = True
                     End If
 
                     Continue For

@@ -113,14 +113,14 @@ Namespace Brarevia.NetExplorerBar
     ''' </summary>
     Friend Function GetNextItem(ByVal oItemOrg As ExplorerBarItem) As ExplorerBarItem
 
-        Dim oItemFound As Boolean = False
+        Dim bFound As Boolean = False
         Dim oItemNext As ExplorerBarItem = Nothing
 
         For i As Integer = 0 To InnerList.Count - 1
 
             Dim oItem As ExplorerBarItem = DirectCast(InnerList(i), ExplorerBarItem)
 
-            If oItemFound Then
+            If bFound Then
                 oItemNext = oItem
                 Exit For
             End If
@@ -129,7 +129,7 @@ Namespace Brarevia.NetExplorerBar
                 Continue For
             End If
 
-            oItemFound = True
+            bFound = True
 
         Next
 
@@ -143,16 +143,16 @@ Namespace Brarevia.NetExplorerBar
     ''' </summary>
     Friend Function GetPreviousItem(ByVal oItemOrg As ExplorerBarItem) As ExplorerBarItem
 
-        Dim oItemFound As Boolean = False
+        Dim bFound As Boolean = False
         Dim oItemPrev As ExplorerBarItem = Nothing
 
         For i As Integer = InnerList.Count - 1 To 0 Step -1
 
             Dim oItem As ExplorerBarItem = DirectCast(InnerList(i), ExplorerBarItem)
 
-            If Not oItemFound Then
+            If Not bFound Then
                 If oItem Is oItemOrg Then
-                    oItemFound = True
+                    bFound = True
                 End If
             Else
                 oItemPrev = oItem
@@ -171,13 +171,13 @@ Namespace Brarevia.NetExplorerBar
     ''' </summary>
     Friend Function FindPreviousFocusable(ByVal oItemOrg As ExplorerBarItem) As ExplorerBarItem
 
-        Dim oItemFound As Boolean = False
+        Dim bFound As Boolean = False
         Dim oItemPrev As ExplorerBarItem = Nothing
 
         For i As Integer = InnerList.Count - 1 To 0 Step -1
             Dim oItem As ExplorerBarItem = DirectCast(InnerList(i), ExplorerBarItem)
 
-            If oItemFound Then
+            If bFound Then
                 If Not oItem.CanFocus Then
                     Continue For
                 End If
@@ -189,7 +189,7 @@ Namespace Brarevia.NetExplorerBar
                 Continue For
             End If
 
-            oItemFound = True
+            bFound = True
         Next
 
         Return oItemPrev
@@ -220,13 +220,13 @@ Namespace Brarevia.NetExplorerBar
     ''' </summary>
     Friend Function FindNextFocusable(ByVal oItemOrg As ExplorerBarItem) As ExplorerBarItem
 
-        Dim oItemFound As Boolean = False
+        Dim bFound As Boolean = False
         Dim oItemNext As ExplorerBarItem = Nothing
 
         For i As Integer = 0 To InnerList.Count - 1
             Dim oItem As ExplorerBarItem = DirectCast(InnerList(i), ExplorerBarItem)
 
-            If oItemFound Then
+            If bFound Then
                 If Not oItem.CanFocus Then
                     Continue For
                 End If
@@ -238,7 +238,7 @@ Namespace Brarevia.NetExplorerBar
                 Continue For
             End If
 
-            oItemFound = True
+            bFound = True
         Next
 
         Return oItemNext
@@ -253,7 +253,7 @@ Namespace Brarevia.NetExplorerBar
     ''' Clears the owner and disposes every item through Clear.
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        PRIVATE_Dispose()
+        UnBindFromExplorerBar()
         System.GC.SuppressFinalize(Me)
     End Sub
 
@@ -466,7 +466,7 @@ Namespace Brarevia.NetExplorerBar
 #Region "Private Methods"
 
 
-    Private Sub PRIVATE_Dispose()
+    Private Sub UnBindFromExplorerBar()
 
         If Not moExplorerBar Is Nothing Then moExplorerBar = Nothing
         Clear()
