@@ -365,9 +365,7 @@ Namespace Brarevia.NetExplorerBar
             '//Measures the requested size for the item. This is for items
             '//that display a checkbox or a radio button.
 
-            Dim sz As New Size(m_ImageSize.Width, m_ImageSize.Height)
-
-            Return sz
+            Return New Size(m_ImageSize.Width, m_ImageSize.Height)
 
         End Function
         Private Function MeasureAutoSystemSize(ByVal mp As MeasureItemParams) As System.Drawing.Size
@@ -375,11 +373,9 @@ Namespace Brarevia.NetExplorerBar
             '//that display an image.
 
             If (Not m_Image Is Nothing) Then
-                Dim sz As New Size(m_ImageSize.Width, m_ImageSize.Height)
-                Return sz
+                Return New Size(m_ImageSize.Width, m_ImageSize.Height)
             Else
-                Dim sz As New Size(0, 0)
-                Return sz
+                Return New Size(0, 0)
             End If
 
         End Function
@@ -388,7 +384,7 @@ Namespace Brarevia.NetExplorerBar
             '//Returns whether WordWrap is enabled.
             If Not m_ExplorerBar Is Nothing Then
                 ' A detached item wraps by default.
-                Return CBool(m_ExplorerBar.Multiline)
+                Return m_ExplorerBar.Multiline
             End If
             Return True
 

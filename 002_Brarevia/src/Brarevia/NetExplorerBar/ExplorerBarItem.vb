@@ -1110,9 +1110,7 @@ Namespace Brarevia.NetExplorerBar
 		Dim b As Byte = CByte(CSng((border.B * borderWeight) / 255 + backColor.B * CSng((255 - borderWeight) / 255)))
 		Dim g As Byte = CByte(CSng((border.G * borderWeight) / 255 + backColor.G * CSng((255 - borderWeight) / 255)))
 
-		Dim newColor As Color = Color.FromArgb(255, r, g, b)
-
-		Return newColor
+		Return Color.FromArgb(255, r, g, b)
 	End Function
 
 End Class
