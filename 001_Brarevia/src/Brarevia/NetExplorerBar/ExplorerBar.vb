@@ -125,7 +125,7 @@ Public Class ExplorerBar
             Dim t As Integer = _groups.Count - 1
             Do While t >= 0
                 If _groups.Item(t).Expanded Then
-                    result = _groups.Item(t).Items.GetLastItem()
+                    result = _groups.Item(t).Items.FindLastFocusable()
                 End If
                 If result Is Nothing Then result = _groups.Item(t)
                 t = t - 1
@@ -160,7 +160,7 @@ Public Class ExplorerBar
                 Do While result Is Nothing AndAlso done = False
                     result = group
                     If Not Me.CanHaveAFocus(result) Then
-                        result = group.Items.GetLastItem()
+                        result = group.Items.FindLastFocusable()
                         If result Is Nothing Then
                             group = _groups.GetPreviousGroup(group)
                             done = (group Is Nothing)
@@ -178,7 +178,7 @@ Public Class ExplorerBar
                         If Not Me.CanHaveAFocus(result) Then
                             group = result
                             result = Nothing
-                            result = group.Items.GetFirstItem()
+                            result = group.Items.FindFirstFocusable()
                             If result Is Nothing Then
                                 group = _groups.GetNextGroup(group)
                                 done = (group Is Nothing)
@@ -201,11 +201,11 @@ Public Class ExplorerBar
             If backward Then
                 group = _groups.GetPreviousGroup(group)
                 If Not group Is Nothing Then
-                    If group.Expanded Then result = group.Items.GetLastItem()
+                    If group.Expanded Then result = group.Items.FindLastFocusable()
                     If result Is Nothing Then result = group
                 End If
             Else
-                If group.Expanded Then result = group.Items.GetFirstItem()
+                If group.Expanded Then result = group.Items.FindFirstFocusable()
                 If result Is Nothing Then result = _groups.GetNextGroup(group)
             End If
         End If

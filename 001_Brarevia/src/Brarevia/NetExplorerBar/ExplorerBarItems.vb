@@ -101,7 +101,7 @@ Namespace Brarevia.NetExplorerBar
             Return oExplorerBar
         End Function
 
-        Friend Function GetFirstItem() As ExplorerBarItem
+        Friend Function FindFirstFocusable() As ExplorerBarItem
             Dim oFind As ExplorerBarItem = Nothing
             Dim i As Integer
 
@@ -118,7 +118,7 @@ Namespace Brarevia.NetExplorerBar
             Return oFind
         End Function
 
-        Friend Function GetLastItem() As ExplorerBarItem
+        Friend Function FindLastFocusable() As ExplorerBarItem
             Dim oFind As ExplorerBarItem = Nothing
             Dim i As Integer
 
