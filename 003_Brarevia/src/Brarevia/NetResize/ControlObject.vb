@@ -526,7 +526,7 @@ Namespace Brarevia.NetResize
                 ' rectangle instead.
                 If Not Me.m_TextBox.Multiline Then
                     'Reset the margins to the defaults of the font  
-                    NativeMethods.SendMessage(hWnd, NativeMethods.EM_SETMARGINS, New IntPtr(&HFFFF), IntPtr.Zero)
+                    NativeMethods.SendMessage(hWnd, NativeMethods.EM_SETMARGINS, New IntPtr(NativeMethods.EC_USEFONTINFO), IntPtr.Zero)
                     'Retrieve the current margins of the textbox.  
                     Dim lMargin As Integer = NativeMethods.SendMessage(Me.m_TextBox.Handle, NativeMethods.EM_GETMARGINS, IntPtr.Zero, IntPtr.Zero).ToInt32
                     'Add the original margins of textbox (mainly the default windows margins, the 'margin error' of the textbox).  
@@ -546,8 +546,8 @@ Namespace Brarevia.NetResize
                         ' Packed the same way: lLeft 40 and lRight 3 give &H00030028.
                         lMarginsValue = (lRight << 16) Or (lLeft And &HFFFF)
                     Else
-                        ' With no margins needed, &HFFFF again resets both to the font defaults.
-                        lMarginsFlags = &HFFFF
+                        ' With no margins needed, EC_USEFONTINFO again resets both to the font defaults.
+                        lMarginsFlags = NativeMethods.EC_USEFONTINFO
                     End If
                     'Set the margin + the 'margin error'.  
                     'Now you have the textbox where the text start exactly where you want (at lLeft position).  
@@ -612,7 +612,7 @@ Namespace Brarevia.NetResize
                         ' set again on every call.
                         If Not oldMargin.IsEqual(newMargin) Then
                             ' EM_SETRECTNP
-                            NativeMethods.SendMessageRect(hWnd, &HB4, IntPtr.Zero, newMargin)
+                            NativeMethods.SendMessageRect(hWnd, NativeMethods.EM_SETRECTNP, IntPtr.Zero, newMargin)
                         End If
                     End If
                 End If
