@@ -21,7 +21,7 @@ Namespace Brarevia.NetResize
         ''' <summary>
         ''' Keyed by the type's full name, matched without regard to case.
         ''' </summary>
-        Private m_ExcludedTypes As New Dictionary(Of String, ExcludedTypeName)(StringComparer.OrdinalIgnoreCase)
+        Private m_ExcludedTypes As New Dictionary(Of String, ExcludedTypeSettings)(StringComparer.OrdinalIgnoreCase)
         Private m_IsDisposed As Boolean = False
         Private m_InitializedForm As Boolean = False
         Private m_LabelsAutoEllipse As Boolean = False
@@ -132,7 +132,7 @@ Namespace Brarevia.NetResize
         ''' </summary>
         Public Sub ExcludedTypeAdd(ByVal sFullName As String, ByVal bResizeLocation As Boolean, ByVal bResizeSize As Boolean, _
             ByVal bResizeChildren As Boolean, ByVal bResizeFont As Boolean)
-            m_ExcludedTypes(sFullName) = New ExcludedTypeName(bResizeLocation, bResizeSize, bResizeChildren, bResizeFont)
+            m_ExcludedTypes(sFullName) = New ExcludedTypeSettings(bResizeLocation, bResizeSize, bResizeChildren, bResizeFont)
         End Sub
 
         Public Sub ShowFontScaleDialog()
@@ -153,31 +153,31 @@ Namespace Brarevia.NetResize
         ''' <summary>
         ''' Nothing when the type is not listed.
         ''' </summary>
-        Friend Function ExcludedTypeFind(ByVal sFullName As String) As ExcludedTypeName
-            Dim oType As ExcludedTypeName = Nothing
-            m_ExcludedTypes.TryGetValue(sFullName, oType)
-            Return oType
+        Friend Function ExcludedTypeFind(ByVal sFullName As String) As ExcludedTypeSettings
+            Dim oSettings As ExcludedTypeSettings = Nothing
+            m_ExcludedTypes.TryGetValue(sFullName, oSettings)
+            Return oSettings
         End Function
 
         ' A type that is not listed is fully resized.
         Friend Function ExcludedTypeResizeLocation(ByVal sFullName As String) As Boolean
-            Dim oType As ExcludedTypeName = ExcludedTypeFind(sFullName)
-            Return oType Is Nothing OrElse oType.ResizeLocation
+            Dim oSettings As ExcludedTypeSettings = ExcludedTypeFind(sFullName)
+            Return oSettings Is Nothing OrElse oSettings.ResizeLocation
         End Function
 
         Friend Function ExcludedTypeResizeSize(ByVal sFullName As String) As Boolean
-            Dim oType As ExcludedTypeName = ExcludedTypeFind(sFullName)
-            Return oType Is Nothing OrElse oType.ResizeSize
+            Dim oSettings As ExcludedTypeSettings = ExcludedTypeFind(sFullName)
+            Return oSettings Is Nothing OrElse oSettings.ResizeSize
         End Function
 
         Friend Function ExcludedTypeResizeChildren(ByVal sFullName As String) As Boolean
-            Dim oType As ExcludedTypeName = ExcludedTypeFind(sFullName)
-            Return oType Is Nothing OrElse oType.ResizeChildren
+            Dim oSettings As ExcludedTypeSettings = ExcludedTypeFind(sFullName)
+            Return oSettings Is Nothing OrElse oSettings.ResizeChildren
         End Function
 
         Friend Function ExcludedTypeResizeFont(ByVal sFullName As String) As Boolean
-            Dim oType As ExcludedTypeName = ExcludedTypeFind(sFullName)
-            Return oType Is Nothing OrElse oType.ResizeFont
+            Dim oSettings As ExcludedTypeSettings = ExcludedTypeFind(sFullName)
+            Return oSettings Is Nothing OrElse oSettings.ResizeFont
         End Function
 #End Region
 

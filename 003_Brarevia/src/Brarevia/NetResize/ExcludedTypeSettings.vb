@@ -7,7 +7,7 @@ Namespace Brarevia.NetResize
     ''' <summary>
     ''' Per-type resize switches. The parameterless constructor leaves all four switches True.
     ''' </summary>
-    Friend Class ExcludedTypeName
+    Friend Class ExcludedTypeSettings
         Public ResizeLocation As Boolean = True
         Public ResizeSize As Boolean = True
         Public ResizeChildren As Boolean = True
