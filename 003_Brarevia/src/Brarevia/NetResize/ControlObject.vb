@@ -115,9 +115,9 @@ Namespace Brarevia.NetResize
         ''' </summary>
         Public Function FindShape(ByVal oShape As Object) As ControlBounds
             If Not Me.OriginalShapes Is Nothing Then
-                For Each obj As ControlBounds In Me.OriginalShapes
-                    If obj.Shape Is oShape Then
-                        Return obj
+                For Each oBounds As ControlBounds In Me.OriginalShapes
+                    If oBounds.Shape Is oShape Then
+                        Return oBounds
                     End If
                 Next
             End If
@@ -259,12 +259,12 @@ Namespace Brarevia.NetResize
                         Else
                             If .TabPages.Count > 0 Then
                                 For i As Integer = 0 To .TabPages.Count - 1
-                                    Dim rc As Size = .GetTabRect(i).Size
-                                    If rc.Width > curMaxW Then
-                                        curMaxW = rc.Width
+                                    Dim tabSize As Size = .GetTabRect(i).Size
+                                    If tabSize.Width > curMaxW Then
+                                        curMaxW = tabSize.Width
                                     End If
-                                    If rc.Height > curMaxH Then
-                                        curMaxH = rc.Height
+                                    If tabSize.Height > curMaxH Then
+                                        curMaxH = tabSize.Height
                                     End If
                                 Next
                             End If
@@ -574,11 +574,11 @@ Namespace Brarevia.NetResize
                     ' With scrollbars, or when multiline resizing is allowed, the text area is
                     ' just the narrowed client rectangle.
                     If Not Me.m_TextBox.ScrollBars = ScrollBars.None OrElse Me.ResizeTextBoxMultiline Then
-                        Dim rcMargin As NativeMethods.RECT = New NativeMethods.RECT(rcClient)
-                        NativeMethods.SendMessageRect(hWnd, NativeMethods.EM_SETRECT, IntPtr.Zero, rcMargin)
+                        Dim rcFormat As NativeMethods.RECT = New NativeMethods.RECT(rcClient)
+                        NativeMethods.SendMessageRect(hWnd, NativeMethods.EM_SETRECT, IntPtr.Zero, rcFormat)
                     Else
-                        Dim oldMargin As New NativeMethods.RECT
-                        NativeMethods.SendMessageRect(hWnd, NativeMethods.EM_GETRECT, IntPtr.Zero, oldMargin)
+                        Dim rcOldFormat As New NativeMethods.RECT
+                        NativeMethods.SendMessageRect(hWnd, NativeMethods.EM_GETRECT, IntPtr.Zero, rcOldFormat)
                         ' Height of one line, rounded up to an even number. For example, a client
                         ' height of 30 and a text height of 15 become 16, giving Top = 15 - 8 = 7
                         ' and Bottom = 23.
@@ -586,33 +586,33 @@ Namespace Brarevia.NetResize
                         If ((textHeight Mod 2) > 0) Then
                             textHeight += 1
                         End If
-                        Dim newMargin As New NativeMethods.RECT
-                        newMargin.Top = ((rcClient.Height \ 2) - (textHeight \ 2))
+                        Dim rcNewFormat As New NativeMethods.RECT
+                        rcNewFormat.Top = ((rcClient.Height \ 2) - (textHeight \ 2))
                         ' Top and bottom are clamped to the client rectangle.
-                        If newMargin.Top < rcClient.Top Then
-                            newMargin.Top = rcClient.Top
+                        If rcNewFormat.Top < rcClient.Top Then
+                            rcNewFormat.Top = rcClient.Top
                         End If
-                        newMargin.Bottom = (newMargin.Top + textHeight)
-                        If newMargin.Bottom > rcClient.Bottom Then
-                            newMargin.Bottom = rcClient.Bottom
+                        rcNewFormat.Bottom = (rcNewFormat.Top + textHeight)
+                        If rcNewFormat.Bottom > rcClient.Bottom Then
+                            rcNewFormat.Bottom = rcClient.Bottom
                         End If
                         ' The left and right edges are inset by the border width for each style.
                         Select Case Me.m_TextBox.BorderStyle
                             Case BorderStyle.None
-                                newMargin.Left = rcClient.Left
-                                newMargin.Right = rcClient.Right
+                                rcNewFormat.Left = rcClient.Left
+                                rcNewFormat.Right = rcClient.Right
                             Case BorderStyle.FixedSingle
-                                newMargin.Left = rcClient.Left + SystemInformation.BorderSize.Width
-                                newMargin.Right = rcClient.Right - SystemInformation.BorderSize.Width
+                                rcNewFormat.Left = rcClient.Left + SystemInformation.BorderSize.Width
+                                rcNewFormat.Right = rcClient.Right - SystemInformation.BorderSize.Width
                             Case BorderStyle.Fixed3D
-                                newMargin.Left = rcClient.Left + SystemInformation.Border3DSize.Width
-                                newMargin.Right = rcClient.Right - SystemInformation.Border3DSize.Width
+                                rcNewFormat.Left = rcClient.Left + SystemInformation.Border3DSize.Width
+                                rcNewFormat.Right = rcClient.Right - SystemInformation.Border3DSize.Width
                         End Select
                         ' The rectangle is sent only when it changed, so the same rectangle is not
                         ' set again on every call.
-                        If Not oldMargin.IsEqual(newMargin) Then
+                        If Not rcOldFormat.IsEqual(rcNewFormat) Then
                             ' EM_SETRECTNP
-                            NativeMethods.SendMessageRect(hWnd, NativeMethods.EM_SETRECTNP, IntPtr.Zero, newMargin)
+                            NativeMethods.SendMessageRect(hWnd, NativeMethods.EM_SETRECTNP, IntPtr.Zero, rcNewFormat)
                         End If
                     End If
                 End If
