@@ -29,10 +29,10 @@ Namespace ControlResizing
 #Region "Constructors and Destructors"
 
         Friend Sub New(ByVal oResize As Brarevia.NetResize.NetResize, ByVal oControl As System.Windows.Forms.Control)
-            Dim bRtime As Boolean
+            Dim bDesignTime As Boolean
             Dim nIndex As Integer
-            bRtime = IsDesignerProcess()
-            If Not bRtime AndAlso oControl.Dock = System.Windows.Forms.DockStyle.None AndAlso oControl.Anchor <> System.Windows.Forms.AnchorStyles.None Then
+            bDesignTime = IsDesignerProcess()
+            If Not bDesignTime AndAlso oControl.Dock = System.Windows.Forms.DockStyle.None AndAlso oControl.Anchor <> System.Windows.Forms.AnchorStyles.None Then
                 oControl.Anchor = System.Windows.Forms.AnchorStyles.None
             End If
             Me.mControl = oControl
@@ -60,7 +60,7 @@ Namespace ControlResizing
                         Me.msCellFontSize = .DefaultCellStyle.Font.Size
                         Me.msColumnHeadersFontSize = .ColumnHeadersDefaultCellStyle.Font.Size
                         Me.msRowHeadersFontSize = .RowHeadersDefaultCellStyle.Font.Size
-                        If Not bRtime Then
+                        If Not bDesignTime Then
                             .DefaultCellStyle.Font = New System.Drawing.Font(.DefaultCellStyle.Font, .DefaultCellStyle.Font.Style)
                             .ColumnHeadersDefaultCellStyle.Font = New System.Drawing.Font(.ColumnHeadersDefaultCellStyle.Font, .ColumnHeadersDefaultCellStyle.Font.Style)
                             .RowHeadersDefaultCellStyle.Font = New System.Drawing.Font(.RowHeadersDefaultCellStyle.Font, .RowHeadersDefaultCellStyle.Font.Style)
@@ -83,7 +83,7 @@ Namespace ControlResizing
             Else
                 Me.mResizeMode = Brarevia.NetResize.NetResize.ResizeEnum.reResize
             End If
-            If Not bRtime AndAlso TypeOf oControl Is System.Windows.Forms.Label Then
+            If Not bDesignTime AndAlso TypeOf oControl Is System.Windows.Forms.Label Then
                 With CType(oControl, System.Windows.Forms.Label)
                     If Not .AutoEllipsis AndAlso oResize.LabelsAutoEllipse Then
                         .AutoEllipsis = True
@@ -93,7 +93,7 @@ Namespace ControlResizing
             If oControl.Font IsNot Nothing Then
                 Me.mFontResizeMode = Brarevia.NetResize.NetResize.ResizeEnum.reResize
                 Me.msFontSize = oControl.Font.Size
-                If Not bRtime Then
+                If Not bDesignTime Then
                     oControl.Font = New System.Drawing.Font(oControl.Font, oControl.Font.Style)
                 End If
             Else
@@ -114,11 +114,11 @@ Namespace ControlResizing
             Return True
         End Function
 
-        Friend Function FindChildByShape(ByVal oControl As Object) As ResizeShapes.ControlBounds
+        Friend Function FindChildByShape(ByVal oShape As Object) As ResizeShapes.ControlBounds
             Dim oFound As ResizeShapes.ControlBounds = Nothing
             If Me.mChildBounds IsNot Nothing Then
                 For Each oBounds As ResizeShapes.ControlBounds In Me.mChildBounds
-                    If oBounds.Shape Is oControl Then
+                    If oBounds.Shape Is oShape Then
                         oFound = oBounds
                         Exit For
                     End If
