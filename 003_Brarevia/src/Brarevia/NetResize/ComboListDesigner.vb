@@ -14,14 +14,14 @@ Namespace Brarevia.NetResize
         ''' <summary>
         ''' Kept so that Dispose can detach the same delegate that Initialize attached.
         ''' </summary>
-        Dim propChanged As EventHandler = Nothing
+        Dim styleChangedHandler As EventHandler = Nothing
 
         Protected Overrides Sub Dispose(disposing As Boolean)
             If disposing Then
-                If Not propChanged Is Nothing Then
+                If Not styleChangedHandler Is Nothing Then
                     ' The designer expects to be attached only to a ComboBox, because Control is
                     ' cast to one here and in Initialize.
-                    RemoveHandler CType(Control, ComboBox).StyleChanged, propChanged
+                    RemoveHandler CType(Control, ComboBox).StyleChanged, styleChangedHandler
                 End If
             End If
 
@@ -38,8 +38,8 @@ Namespace Brarevia.NetResize
             Me.AutoResizeHandles = True
 
             'hook on the StyleChanged event and listen when the style is changed. 
-            propChanged = New EventHandler(AddressOf OnControlPropertyChanged)
-            AddHandler CType(Control, ComboBox).StyleChanged, propChanged
+            styleChangedHandler = New EventHandler(AddressOf OnControlStyleChanged)
+            AddHandler CType(Control, ComboBox).StyleChanged, styleChangedHandler
         End Sub
 
         Public Overrides Sub InitializeNewComponent(defaultValues As IDictionary)
@@ -57,7 +57,7 @@ Namespace Brarevia.NetResize
         ''' <summary>
         ''' The style of the control has been changed.
         ''' </summary>
-        Private Sub OnControlPropertyChanged(sender As [Object], e As EventArgs)
+        Private Sub OnControlStyleChanged(sender As [Object], e As EventArgs)
             ' The selection is re-synced after a style change, and skipped when no behavior
             ' service is present.
             If Not (Me.BehaviorService Is Nothing) Then
