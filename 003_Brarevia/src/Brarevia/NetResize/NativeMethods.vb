@@ -234,9 +234,9 @@ Namespace Brarevia.NetResize
         Public Shared Function RoundIntUp(ByVal value As Double) As Integer
             ' Any nonzero fraction adds one, so 6.0 stays 6 and 6.1 gives 7. CInt throws
             ' OverflowException outside the Integer range.
-            Dim J As Double = Math.Truncate(value)
-            If (value - J) <> 0 Then J += 1
-            Return CInt(J)
+            Dim dRounded As Double = Math.Truncate(value)
+            If (value - dRounded) <> 0 Then dRounded += 1
+            Return CInt(dRounded)
         End Function
 
 #End Region
