@@ -32,17 +32,17 @@ Namespace Brarevia.NetExplorerBar
         <NonSerialized()> Private m_IsFadingGroup As Boolean = False
         <NonSerialized()> Private m_Explorerbar As ExplorerBar = Nothing
         <NonSerialized()> Private m_Focused As Boolean = False
-        <NonSerialized()> Private m_HeightExpanded As Integer = 12
-        <NonSerialized()> Private m_HeightNormal As Integer = 12
+        <NonSerialized()> Private m_HeightWithoutScroll As Integer = 12
+        <NonSerialized()> Private m_HeightWithScroll As Integer = 12
         <NonSerialized()> Private m_MnemonicChar As Char = Chr(0)
         <NonSerialized()> Private m_MouseDown As Boolean = False
         <NonSerialized()> Private m_MouseOver As Boolean = False
         <NonSerialized()> Private m_ProcessedBackgroundImage As Image = Nothing
         <NonSerialized()> Private m_Tag As Object = Nothing
-        <NonSerialized()> Private m_TitleHeightExpanded As Integer = 24
-        <NonSerialized()> Private m_TitleHeightNormal As Integer = 24
-        <NonSerialized()> Private m_TitleHeightExpandedLast As Integer = 24
-        <NonSerialized()> Private m_TitleHeightNormalLast As Integer = 24
+        <NonSerialized()> Private m_TitleHeightWithoutScroll As Integer = 24
+        <NonSerialized()> Private m_TitleHeightWithScroll As Integer = 24
+        <NonSerialized()> Private m_TitleTextHeightWithoutScroll As Integer = 24
+        <NonSerialized()> Private m_TitleTextHeightWithScroll As Integer = 24
         <NonSerialized()> Private m_Top As Integer = 0
 
 #End Region
@@ -235,11 +235,11 @@ Namespace Brarevia.NetExplorerBar
 
             If oDp.ScrollShowing Then
 
-                r = New Rectangle(XMargin, oDp.Top, oDp.ItemHeight - (XMargin * 2), m_TitleHeightNormal)
+                r = New Rectangle(XMargin, oDp.Top, oDp.ItemHeight - (XMargin * 2), m_TitleHeightWithScroll)
 
             Else
 
-                r = New Rectangle(XMargin, oDp.Top, oDp.ItemWidth - (XMargin * 2), m_TitleHeightExpanded)
+                r = New Rectangle(XMargin, oDp.Top, oDp.ItemWidth - (XMargin * 2), m_TitleHeightWithoutScroll)
 
             End If
 
@@ -547,7 +547,7 @@ Namespace Brarevia.NetExplorerBar
         End Function
 
         ''' <summary>
-        ''' Height when the vertical scrollbar is hidden. While fading it is m_HeightExpanded +
+        ''' Height when the vertical scrollbar is hidden. While fading it is m_HeightWithoutScroll +
         ''' m_FadeStepMult whatever Expanded says. For example, 120 with m_FadeStepMult -40 reports
         ''' 80. When collapsed it is the title height alone.
         ''' </summary>
@@ -557,17 +557,17 @@ Namespace Brarevia.NetExplorerBar
 
             If m_IsFading OrElse m_IsFadingGroup Then
 
-                iRes = m_HeightExpanded + m_FadeStepMult
+                iRes = m_HeightWithoutScroll + m_FadeStepMult
 
             Else
 
                 If m_Expanded Then
 
-                    iRes = m_HeightExpanded
+                    iRes = m_HeightWithoutScroll
 
                 Else
 
-                    iRes = m_TitleHeightExpanded
+                    iRes = m_TitleHeightWithoutScroll
 
                 End If
 
@@ -578,7 +578,7 @@ Namespace Brarevia.NetExplorerBar
         End Function
 
         ''' <summary>
-        ''' Same rule as GetHeightWithoutScroll, using the "Normal" (scrollbar showing) heights.
+        ''' Same rule as GetHeightWithoutScroll, using the heights measured with the scrollbar showing.
         ''' </summary>
         Friend Function GetHeightWithScroll() As Integer
 
@@ -586,17 +586,17 @@ Namespace Brarevia.NetExplorerBar
 
             If m_IsFadingGroup OrElse m_IsFading Then
 
-                iRes = m_HeightNormal + m_FadeStepMult
+                iRes = m_HeightWithScroll + m_FadeStepMult
 
             Else
 
                 If m_Expanded Then
 
-                    iRes = m_HeightNormal
+                    iRes = m_HeightWithScroll
 
                 Else
 
-                    iRes = m_TitleHeightNormal
+                    iRes = m_TitleHeightWithScroll
 
                 End If
 
@@ -623,15 +623,15 @@ Namespace Brarevia.NetExplorerBar
 
             If m_Explorerbar.VScrollBar.Visible Then
 
-                Hgt = m_TitleHeightNormalLast
+                Hgt = m_TitleTextHeightWithScroll
                 ' With the scrollbar visible, the clickable width loses the scrollbar's width.
                 XSize = XSize - m_Explorerbar.VScrollBar.Width
-                Py = m_Top + (m_TitleHeightNormal - m_TitleHeightNormalLast)
+                Py = m_Top + (m_TitleHeightWithScroll - m_TitleTextHeightWithScroll)
 
             Else
 
-                Hgt = m_TitleHeightExpanded
-                Py = m_Top + (m_TitleHeightExpanded - m_TitleHeightExpandedLast)
+                Hgt = m_TitleHeightWithoutScroll
+                Py = m_Top + (m_TitleHeightWithoutScroll - m_TitleTextHeightWithoutScroll)
 
             End If
 
@@ -647,13 +647,13 @@ Namespace Brarevia.NetExplorerBar
 
         Friend Function GetCollapsedHeight() As Integer
 
-            Return m_TitleHeightExpanded
+            Return m_TitleHeightWithoutScroll
 
         End Function
 
         Friend Function GetCollapsedHeightWithScroll() As Integer
 
-            Return m_TitleHeightNormal
+            Return m_TitleHeightWithScroll
 
         End Function
 
@@ -697,8 +697,8 @@ Namespace Brarevia.NetExplorerBar
             If m_Explorerbar Is Nothing Then Exit Sub
 
             Dim iTop As Integer = 0
-            Dim iHeightNormal As Integer = 0
-            Dim iHeightExpanded As Integer = 0
+            Dim iBodyHeightWithScroll As Integer = 0
+            Dim iBodyHeightWithoutScroll As Integer = 0
             Dim XMargin As Integer = m_Explorerbar.GroupsHorizontalMargin
 
             ' While fading, iTop stays 0 because the body goes into the animation bitmap, whose
@@ -712,24 +712,24 @@ Namespace Brarevia.NetExplorerBar
             Dim rGrBkg As Rectangle = Rectangle.Empty
             ' Body height is total height minus title height. A group without items is measured to
             ' title height only, so these are 0 and no body is drawn.
-            iHeightNormal = m_HeightNormal - iCaptBkgHeight
-            iHeightExpanded = m_HeightExpanded - iCaptBkgHeight
+            iBodyHeightWithScroll = m_HeightWithScroll - iCaptBkgHeight
+            iBodyHeightWithoutScroll = m_HeightWithoutScroll - iCaptBkgHeight
 
             If oDp.ScrollShowing Then
 
                 If oDp.ScrollShowing Then
 
-                    If iHeightNormal > 0 Then
+                    If iBodyHeightWithScroll > 0 Then
 
-                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemHeight - (XMargin * 2), iHeightNormal)
+                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemHeight - (XMargin * 2), iBodyHeightWithScroll)
 
                     End If
 
                 Else
 
-                    If iHeightExpanded > 0 Then
+                    If iBodyHeightWithoutScroll > 0 Then
 
-                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemHeight - (XMargin * 2), iHeightExpanded)
+                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemHeight - (XMargin * 2), iBodyHeightWithoutScroll)
 
                     End If
 
@@ -739,17 +739,17 @@ Namespace Brarevia.NetExplorerBar
 
                 If oDp.ScrollShowing Then
 
-                    If iHeightNormal > 0 Then
+                    If iBodyHeightWithScroll > 0 Then
 
-                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemWidth - (XMargin * 2), iHeightNormal)
+                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemWidth - (XMargin * 2), iBodyHeightWithScroll)
 
                     End If
 
                 Else
 
-                    If iHeightExpanded > 0 Then
+                    If iBodyHeightWithoutScroll > 0 Then
 
-                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemWidth - (XMargin * 2), iHeightExpanded)
+                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemWidth - (XMargin * 2), iBodyHeightWithoutScroll)
 
                     End If
 
@@ -857,11 +857,11 @@ Namespace Brarevia.NetExplorerBar
 
                 If oDp.ScrollShowing Then
 
-                    Pos = oDp.Top + m_TitleHeightNormal
+                    Pos = oDp.Top + m_TitleHeightWithScroll
 
                 Else
 
-                    Pos = oDp.Top + m_TitleHeightExpanded
+                    Pos = oDp.Top + m_TitleHeightWithoutScroll
 
                 End If
 
@@ -930,11 +930,11 @@ Namespace Brarevia.NetExplorerBar
 
                         If oDp.ScrollShowing Then
 
-                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemHeight - XMargin * 2, m_HeightNormal - m_TitleHeightNormal + m_FadeStepMult)
+                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemHeight - XMargin * 2, m_HeightWithScroll - m_TitleHeightWithScroll + m_FadeStepMult)
 
                         Else
 
-                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemHeight - XMargin * 2, m_HeightExpanded - m_TitleHeightExpanded + m_FadeStepMult)
+                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemHeight - XMargin * 2, m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_FadeStepMult)
 
                         End If
 
@@ -942,11 +942,11 @@ Namespace Brarevia.NetExplorerBar
 
                         If oDp.ScrollShowing Then
 
-                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemWidth - XMargin * 2, m_HeightNormal - m_TitleHeightNormal + m_FadeStepMult)
+                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemWidth - XMargin * 2, m_HeightWithScroll - m_TitleHeightWithScroll + m_FadeStepMult)
 
                         Else
 
-                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemWidth - XMargin * 2, m_HeightExpanded - m_TitleHeightExpanded + m_FadeStepMult)
+                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemWidth - XMargin * 2, m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_FadeStepMult)
 
                         End If
 
@@ -1045,7 +1045,7 @@ Namespace Brarevia.NetExplorerBar
         End Sub
 
         ''' <summary>
-        ''' Fills m_HeightNormal (scrollbar showing) and m_HeightExpanded (scrollbar hidden). A
+        ''' Fills m_HeightWithScroll and m_HeightWithoutScroll. A
         ''' group with no background drawing and empty text gets a zero-height title.
         ''' </summary>
         Friend Sub Measure(ByVal oMp As MeasureItemParams)
@@ -1055,16 +1055,16 @@ Namespace Brarevia.NetExplorerBar
             If Not oMp.DrawGroupsBackground AndAlso _
                 m_Text.Length = 0 Then
 
-                m_TitleHeightNormal = 0
-                m_TitleHeightExpanded = 0
-                m_HeightNormal = 0
-                m_HeightExpanded = 0
+                m_TitleHeightWithScroll = 0
+                m_TitleHeightWithoutScroll = 0
+                m_HeightWithScroll = 0
+                m_HeightWithoutScroll = 0
 
             Else
 
                 CalcHeights(oMp)
-                m_HeightNormal = m_TitleHeightNormal
-                m_HeightExpanded = m_TitleHeightExpanded
+                m_HeightWithScroll = m_TitleHeightWithScroll
+                m_HeightWithoutScroll = m_TitleHeightWithoutScroll
 
             End If
 
@@ -1077,10 +1077,10 @@ Namespace Brarevia.NetExplorerBar
                         Dim IBarItem As ExplorerBarItem = m_Items(Idx)
 
                         IBarItem.MeasureItem(oMp)
-                        m_HeightNormal = m_HeightNormal + IBarItem.HeightWithScroll
-                        m_HeightExpanded = m_HeightExpanded + IBarItem.HeightWithoutScroll
-                        m_HeightNormal = m_HeightNormal + m_Explorerbar.ItemsVerticalMargin
-                        m_HeightExpanded = m_HeightExpanded + m_Explorerbar.ItemsVerticalMargin
+                        m_HeightWithScroll = m_HeightWithScroll + IBarItem.HeightWithScroll
+                        m_HeightWithoutScroll = m_HeightWithoutScroll + IBarItem.HeightWithoutScroll
+                        m_HeightWithScroll = m_HeightWithScroll + m_Explorerbar.ItemsVerticalMargin
+                        m_HeightWithoutScroll = m_HeightWithoutScroll + m_Explorerbar.ItemsVerticalMargin
                         IBarItem = Nothing
 
                     Next
@@ -1089,8 +1089,8 @@ Namespace Brarevia.NetExplorerBar
                     ' swapped for 8 px, giving 4 px above the first item and 4 px below the last.
                     ' For example, title 24, two items of 20 and margin 2 give 24+20+2+20+2+6 =
                     ' 74.
-                    m_HeightNormal = m_HeightNormal + (8 - m_Explorerbar.ItemsVerticalMargin)
-                    m_HeightExpanded = m_HeightExpanded + (8 - m_Explorerbar.ItemsVerticalMargin)
+                    m_HeightWithScroll = m_HeightWithScroll + (8 - m_Explorerbar.ItemsVerticalMargin)
+                    m_HeightWithoutScroll = m_HeightWithoutScroll + (8 - m_Explorerbar.ItemsVerticalMargin)
 
                 End If
 
@@ -1099,23 +1099,23 @@ Namespace Brarevia.NetExplorerBar
         End Sub
 
         ''' <summary>
-        ''' Title height without scrollbar (m_TitleHeightExpanded) and with scrollbar
-        ''' (m_TitleHeightNormal). Both are never less than 24.
+        ''' Title height without scrollbar (m_TitleHeightWithoutScroll) and with scrollbar
+        ''' (m_TitleHeightWithScroll). Both are never less than 24.
         ''' </summary>
         Private Sub CalcHeights(ByVal oMp As MeasureItemParams)
 
             If m_Explorerbar Is Nothing Then Exit Sub
 
             Const Limit As Integer = 512
-            Dim iHeightNormal As Integer = GetHeightWithScroll()
-            Dim iHeightExpanded As Integer = GetHeightWithoutScroll()
-            Dim BorderImageMinNormal As Integer = 0
-            Dim BorderImageMinExpanded As Integer = 0
+            Dim iHeightWithScroll As Integer = GetHeightWithScroll()
+            Dim iHeightWithoutScroll As Integer = GetHeightWithoutScroll()
+            Dim iTitleHeightWithScroll As Integer = 0
+            Dim iTitleHeightWithoutScroll As Integer = 0
 
             If oMp.DrawGroupsBackground Then
 
-                BorderImageMinNormal = ImageSize
-                BorderImageMinExpanded = BorderImageMinNormal
+                iTitleHeightWithScroll = ImageSize
+                iTitleHeightWithoutScroll = iTitleHeightWithScroll
 
             Else
 
@@ -1151,13 +1151,13 @@ Namespace Brarevia.NetExplorerBar
                     Dim IFontSize As SizeF = oMp.Graphics.MeasureString(m_Text, oFont, iWmin)
                     ' Wrapped text height plus 8 px padding. For example, one 15 px line gives 23,
                     ' raised to 24 below, and two lines give 38.
-                    BorderImageMinExpanded = CInt(IFontSize.Height) + 8
+                    iTitleHeightWithoutScroll = CInt(IFontSize.Height) + 8
                     ' The scrollbar-showing width is adjusted by the difference between the two
-                    ' client widths. Text that wraps to more lines there gives a taller Normal
-                    ' title.
+                    ' client widths. Text that wraps to more lines there gives a taller
+                    ' title with the scrollbar showing.
                     iWmin = iWmin - (oMp.WidthWithoutScroll - oMp.WidthWithScroll)
                     IFontSize = oMp.Graphics.MeasureString(m_Text, oFont, iWmin)
-                    BorderImageMinNormal = CInt(IFontSize.Height) + 8
+                    iTitleHeightWithScroll = CInt(IFontSize.Height) + 8
 
                 Else
 
@@ -1169,8 +1169,8 @@ Namespace Brarevia.NetExplorerBar
 
                     End Using
 
-                    BorderImageMinExpanded = CInt(IFontSize.Height) + 8
-                    BorderImageMinNormal = BorderImageMinExpanded
+                    iTitleHeightWithoutScroll = CInt(IFontSize.Height) + 8
+                    iTitleHeightWithScroll = iTitleHeightWithoutScroll
 
                 End If
 
@@ -1183,41 +1183,41 @@ Namespace Brarevia.NetExplorerBar
 
             End If
 
-            If BorderImageMinExpanded < 24 Then
+            If iTitleHeightWithoutScroll < 24 Then
 
-                BorderImageMinExpanded = 24
+                iTitleHeightWithoutScroll = 24
 
             End If
 
-            If BorderImageMinNormal < 24 Then
+            If iTitleHeightWithScroll < 24 Then
 
-                BorderImageMinNormal = 24
+                iTitleHeightWithScroll = 24
 
             End If
 
             ' Stored before the title-image minimum is applied. IsPointInTitle offsets by the
             ' difference between these and the final heights.
-            m_TitleHeightExpandedLast = BorderImageMinExpanded
-            m_TitleHeightNormalLast = BorderImageMinNormal
+            m_TitleTextHeightWithoutScroll = iTitleHeightWithoutScroll
+            m_TitleTextHeightWithScroll = iTitleHeightWithScroll
 
             If Not m_TitleImage Is Nothing Then
 
-                If BorderImageMinNormal < ImageSize Then
+                If iTitleHeightWithScroll < ImageSize Then
 
-                    BorderImageMinNormal = ImageSize
+                    iTitleHeightWithScroll = ImageSize
 
                 End If
 
-                If BorderImageMinExpanded < ImageSize Then
+                If iTitleHeightWithoutScroll < ImageSize Then
 
-                    BorderImageMinExpanded = ImageSize
+                    iTitleHeightWithoutScroll = ImageSize
 
                 End If
 
             End If
 
-            m_TitleHeightNormal = BorderImageMinNormal
-            m_TitleHeightExpanded = BorderImageMinExpanded
+            m_TitleHeightWithScroll = iTitleHeightWithScroll
+            m_TitleHeightWithoutScroll = iTitleHeightWithoutScroll
 
         End Sub
 

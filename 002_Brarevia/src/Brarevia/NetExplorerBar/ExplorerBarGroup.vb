@@ -37,13 +37,13 @@ Public Class ExplorerBarGroup
     <NonSerialized()> Private m_Focused As Boolean = False
 
     'Group Size Members
-    <NonSerialized()> Private m_OpenGroupExpandedHeight As Integer = 12
+    <NonSerialized()> Private m_HeightWithoutScroll As Integer = 12
     ''' <summary>
-    ''' This field and m_OpenGroupExpandedHeight hold the full height of the open group, title plus
-    ''' items. MeasureHeight builds the Collapsed one from each item's HeightWithScroll and the
-    ''' Expanded one from HeightWithoutScroll.
+    ''' This field and m_HeightWithoutScroll hold the full height of the open group, title plus
+    ''' items. MeasureHeight builds this one from each item's HeightWithScroll and the
+    ''' other one from HeightWithoutScroll.
     ''' </summary>
-    <NonSerialized()> Private m_OpenGroupCollapsedHeight As Integer = 12
+    <NonSerialized()> Private m_HeightWithScroll As Integer = 12
     <NonSerialized()> Private m_Mnemonic As Char = ControlChars.NullChar
     <NonSerialized()> Private m_MouseDown As Boolean = False
     <NonSerialized()> Private m_MouseOver As Boolean = False
@@ -52,17 +52,17 @@ Public Class ExplorerBarGroup
     <NonSerialized()> Private m_Tag As Object = Nothing
 
     ''' <summary>
-    ''' These two hold the title height only. The Expanded one is measured at WidthWithoutScroll;
-    ''' the Collapsed one is used whenever the scroll bar is showing.
+    ''' These two hold the title height only. The WithoutScroll one is measured at WidthWithoutScroll;
+    ''' the WithScroll one is used whenever the scroll bar is showing.
     ''' </summary>
-    <NonSerialized()> Private m_CollapsedGroupExpandedHeight As Integer = 24
-    <NonSerialized()> Private m_CollapsedGroupCollapsedHeight As Integer = 24
+    <NonSerialized()> Private m_TitleHeightWithoutScroll As Integer = 24
+    <NonSerialized()> Private m_TitleHeightWithScroll As Integer = 24
     ''' <summary>
     ''' These hold the title text band heights, saved by CalculateGroupSizes before the title-image
     ''' clamp. HitTestTitle reads them.
     ''' </summary>
-    <NonSerialized()> Private m_OpenGroupExpandedTextHeight As Integer = 24
-    <NonSerialized()> Private m_OpenGroupCollapsedTextHeight As Integer = 24
+    <NonSerialized()> Private m_TitleTextHeightWithoutScroll As Integer = 24
+    <NonSerialized()> Private m_TitleTextHeightWithScroll As Integer = 24
     ''' <summary>
     ''' Draw sets this to the title's top on every paint. SetItemsVisible(False) parks it at
     ''' Integer.MinValue so HitTestTitle misses until the next Draw.
@@ -255,9 +255,9 @@ Public Class ExplorerBarGroup
         If DrawParams.ScrollShowing Then
             ' When the scroll bar shows, the narrower width and the title height measured for that
             ' case are used.
-            r = New Rectangle(Leftpadding, DrawParams.Top, DrawParams.WidthWithScroll - (Leftpadding * 2), m_CollapsedGroupCollapsedHeight)
+            r = New Rectangle(Leftpadding, DrawParams.Top, DrawParams.WidthWithScroll - (Leftpadding * 2), m_TitleHeightWithScroll)
         Else
-            r = New Rectangle(Leftpadding, DrawParams.Top, DrawParams.WidthWithoutScroll - (Leftpadding * 2), m_CollapsedGroupExpandedHeight)
+            r = New Rectangle(Leftpadding, DrawParams.Top, DrawParams.WidthWithoutScroll - (Leftpadding * 2), m_TitleHeightWithoutScroll)
         End If
 
         Dim NeedHeight As Integer = 0
@@ -529,11 +529,11 @@ Public Class ExplorerBarGroup
     Friend Function GetExpandedHeight() As Integer
         Dim IncExpinBarHeight As Integer = 0
         If Me.m_Flicker OrElse Me.m_IsAnimated Then
-            IncExpinBarHeight = Me.m_OpenGroupCollapsedHeight + Me.m_Phase
+            IncExpinBarHeight = Me.m_HeightWithScroll + Me.m_Phase
         ElseIf Me.m_Expanded Then
-            IncExpinBarHeight = Me.m_OpenGroupCollapsedHeight
+            IncExpinBarHeight = Me.m_HeightWithScroll
         Else
-            IncExpinBarHeight = Me.m_CollapsedGroupCollapsedHeight
+            IncExpinBarHeight = Me.m_TitleHeightWithScroll
         End If
         Return IncExpinBarHeight
     End Function
@@ -546,11 +546,11 @@ Public Class ExplorerBarGroup
     Friend Function GetHeight() As Integer
         Dim IncExpinBarHeight As Integer = 0
         If Me.m_IsAnimated OrElse Me.m_Flicker Then
-            IncExpinBarHeight = Me.m_OpenGroupExpandedHeight + Me.m_Phase
+            IncExpinBarHeight = Me.m_HeightWithoutScroll + Me.m_Phase
         ElseIf Me.m_Expanded Then
-            IncExpinBarHeight = Me.m_OpenGroupExpandedHeight
+            IncExpinBarHeight = Me.m_HeightWithoutScroll
         Else
-            IncExpinBarHeight = Me.m_CollapsedGroupExpandedHeight
+            IncExpinBarHeight = Me.m_TitleHeightWithoutScroll
         End If
         Return IncExpinBarHeight
     End Function
@@ -573,15 +573,15 @@ Public Class ExplorerBarGroup
         ' and the right edge excludes the scroll bar. Both ends of the band are inclusive. For
         ' example, m_Top 100 with a 24-pixel title and 24-pixel text band hits rows 100 to 124.
         If Me.m_ExplorerBar.VerticalScrollBar.Visible Then
-            ySkip = m_OpenGroupCollapsedTextHeight
+            ySkip = m_TitleTextHeightWithScroll
             RightPadding -= Me.m_ExplorerBar.VerticalScrollBar.Width
-            Dim y As Integer = Me.m_Top + (Me.m_CollapsedGroupCollapsedHeight - Me.m_OpenGroupCollapsedTextHeight)
+            Dim y As Integer = Me.m_Top + (Me.m_TitleHeightWithScroll - Me.m_TitleTextHeightWithScroll)
             If pt.Y >= y AndAlso pt.Y <= (y + ySkip) AndAlso pt.X >= LeftPadding AndAlso pt.X <= RightPadding Then
                 Result = True
             End If
         Else
-            ySkip = Me.m_CollapsedGroupExpandedHeight
-            Dim y As Integer = Me.m_Top + (Me.m_CollapsedGroupExpandedHeight - Me.m_OpenGroupExpandedTextHeight)
+            ySkip = Me.m_TitleHeightWithoutScroll
+            Dim y As Integer = Me.m_Top + (Me.m_TitleHeightWithoutScroll - Me.m_TitleTextHeightWithoutScroll)
             If pt.Y >= y AndAlso pt.Y <= (y + ySkip) AndAlso pt.X >= LeftPadding AndAlso pt.X <= (RightPadding) Then
                 Result = True
             End If
@@ -596,13 +596,13 @@ Public Class ExplorerBarGroup
     ''' returns the scroll-bar case.
     ''' </summary>
     Friend Function GetCollapsedHeight() As Integer
-        Return Me.m_CollapsedGroupExpandedHeight
+        Return Me.m_TitleHeightWithoutScroll
     End Function
 #End Region
 
 #Region "GetCollapsedHeightWithScroll"
     Friend Function GetCollapsedHeightWithScroll() As Integer
-        Return Me.m_CollapsedGroupCollapsedHeight
+        Return Me.m_TitleHeightWithScroll
     End Function
 #End Region
 
@@ -651,16 +651,16 @@ Public Class ExplorerBarGroup
 
         ' Determine the display rectangle, accounting for the margins 
         ' of the group container.
-        Dim normalHeight As Integer = m_OpenGroupCollapsedHeight - IncreasedHeight
+        Dim bodyHeightWithScroll As Integer = m_HeightWithScroll - IncreasedHeight
         ' The body height is the open height minus the title height. For example, 74 - 24 = 50.
-        Dim expandedHeight As Integer = m_OpenGroupExpandedHeight - IncreasedHeight
+        Dim bodyHeightWithoutScroll As Integer = m_HeightWithoutScroll - IncreasedHeight
 
         If (DrawParams.ScrollShowing) Then
-            If (normalHeight > 0) Then
-                rect = New Rectangle(iframe, itemTop, DrawParams.WidthWithScroll - (iframe * 2), normalHeight)
+            If (bodyHeightWithScroll > 0) Then
+                rect = New Rectangle(iframe, itemTop, DrawParams.WidthWithScroll - (iframe * 2), bodyHeightWithScroll)
             End If
-        ElseIf (expandedHeight > 0) Then
-            rect = New Rectangle(iframe, itemTop, DrawParams.WidthWithoutScroll - (iframe * 2), expandedHeight)
+        ElseIf (bodyHeightWithoutScroll > 0) Then
+            rect = New Rectangle(iframe, itemTop, DrawParams.WidthWithoutScroll - (iframe * 2), bodyHeightWithoutScroll)
         End If
 
         If rect.IsEmpty = False Then
@@ -744,9 +744,9 @@ Public Class ExplorerBarGroup
 
             Dim topOfItemWithoutScroll As Integer
             If DrawParams.ScrollShowing Then
-                topOfItemWithoutScroll = DrawParams.Top + Me.m_CollapsedGroupCollapsedHeight
+                topOfItemWithoutScroll = DrawParams.Top + Me.m_TitleHeightWithScroll
             Else
-                topOfItemWithoutScroll = DrawParams.Top + Me.m_CollapsedGroupExpandedHeight
+                topOfItemWithoutScroll = DrawParams.Top + Me.m_TitleHeightWithoutScroll
             End If
 
             Dim defaultTopOfItemsForDefaultScroll As Integer = topOfItemWithoutScroll
@@ -794,9 +794,9 @@ Public Class ExplorerBarGroup
                 'bitmaps, so we must dispose the one we created.
                 Dim r As Rectangle
                 If DrawParams.ScrollShowing Then
-                    r = New Rectangle(Leftpadding, defaultTopOfItemsForDefaultScroll, DrawParams.WidthWithScroll - (2 * Leftpadding), m_OpenGroupCollapsedHeight - m_CollapsedGroupCollapsedHeight + m_Phase)
+                    r = New Rectangle(Leftpadding, defaultTopOfItemsForDefaultScroll, DrawParams.WidthWithScroll - (2 * Leftpadding), m_HeightWithScroll - m_TitleHeightWithScroll + m_Phase)
                 Else
-                    r = New Rectangle(Leftpadding, defaultTopOfItemsForDefaultScroll, DrawParams.WidthWithoutScroll - (2 * Leftpadding), m_OpenGroupExpandedHeight - m_CollapsedGroupExpandedHeight + m_Phase)
+                    r = New Rectangle(Leftpadding, defaultTopOfItemsForDefaultScroll, DrawParams.WidthWithoutScroll - (2 * Leftpadding), m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_Phase)
                 End If
 
                 ' This color matrix keeps RGB and scales only alpha by m_Alpha / 255. For example,
@@ -878,14 +878,14 @@ Public Class ExplorerBarGroup
         If e.DrawGroupsBackground = False AndAlso m_Text.Length = 0 Then
             ' Without a drawn background and without text, the title takes no space at all, so
             ' only items occupy the group. This test needs m_Text to be non-Nothing.
-            m_CollapsedGroupCollapsedHeight = 0
-            m_CollapsedGroupExpandedHeight = 0
-            m_OpenGroupCollapsedHeight = 0
-            m_OpenGroupExpandedHeight = 0
+            m_TitleHeightWithScroll = 0
+            m_TitleHeightWithoutScroll = 0
+            m_HeightWithScroll = 0
+            m_HeightWithoutScroll = 0
         Else
             CalculateGroupSizes(e)
-            m_OpenGroupCollapsedHeight = m_CollapsedGroupCollapsedHeight
-            m_OpenGroupExpandedHeight = m_CollapsedGroupExpandedHeight
+            m_HeightWithScroll = m_TitleHeightWithScroll
+            m_HeightWithoutScroll = m_TitleHeightWithoutScroll
         End If
 
         ' With no items, the open heights equal the title heights. PaintBackImage then finds a
@@ -899,19 +899,19 @@ Public Class ExplorerBarGroup
                 Dim Item As ExplorerBarItem = m_Items(i)
                 Item.MeasureItem(e)
                 ' Add the height of the item.
-                m_OpenGroupCollapsedHeight += Item.HeightWithScroll
-                m_OpenGroupExpandedHeight += Item.HeightWithoutScroll
+                m_HeightWithScroll += Item.HeightWithScroll
+                m_HeightWithoutScroll += Item.HeightWithoutScroll
                 ' Add the explorer bar item margin.
-                m_OpenGroupCollapsedHeight += m_ExplorerBar.ItemsVerticalMargin
-                m_OpenGroupExpandedHeight += m_ExplorerBar.ItemsVerticalMargin
+                m_HeightWithScroll += m_ExplorerBar.ItemsVerticalMargin
+                m_HeightWithoutScroll += m_ExplorerBar.ItemsVerticalMargin
                 Item = Nothing
             Next
 
 
             ' The last item's margin is replaced by 8 pixels of padding. For example, a 24-pixel
             ' title, two 20-pixel items and margin 2 give 24 + 22 + 22 + 6 = 74.
-            m_OpenGroupCollapsedHeight += (8 - m_ExplorerBar.ItemsVerticalMargin)
-            m_OpenGroupExpandedHeight += (8 - m_ExplorerBar.ItemsVerticalMargin)
+            m_HeightWithScroll += (8 - m_ExplorerBar.ItemsVerticalMargin)
+            m_HeightWithoutScroll += (8 - m_ExplorerBar.ItemsVerticalMargin)
         End If
 
     End Sub
@@ -921,14 +921,14 @@ Public Class ExplorerBarGroup
     Private Sub CalculateGroupSizes(ByVal e As MeasureItemParams)
         If m_ExplorerBar Is Nothing Then Return
 
-        Dim bGroupHeightWithoutScroll As Integer = 0
-        Dim hGroupHeightWithScroll As Integer = 0
+        Dim nTitleHeightWithoutScroll As Integer = 0
+        Dim nTitleHeightWithScroll As Integer = 0
 
         ' With DrawGroupsBackground the title isn't measured. Its height starts at ImageSize, and
         ' the 24-pixel minimum below then applies.
         If e.DrawGroupsBackground Then
-            hGroupHeightWithScroll = ImageSize
-            bGroupHeightWithoutScroll = hGroupHeightWithScroll
+            nTitleHeightWithScroll = ImageSize
+            nTitleHeightWithoutScroll = nTitleHeightWithScroll
         Else
 
             Dim NeedCloseFont As Boolean
@@ -960,21 +960,21 @@ Public Class ExplorerBarGroup
                 ' The measured text height is rounded, then PaddingY is added above and below. For
                 ' example, a 30-pixel wrapped title gives 38; a 15-pixel one gives 23, which the
                 ' minimum raises to 24.
-                bGroupHeightWithoutScroll = CInt(oSize.Height) + PaddingY * 2
+                nTitleHeightWithoutScroll = CInt(oSize.Height) + PaddingY * 2
 
                 ' The title is measured a second time, with the width shifted by the difference
                 ' between the two widths, for the scroll-bar-showing height.
                 nWidth -= e.WidthWithoutScroll - e.WidthWithScroll
                 oSize = e.Graphics.MeasureString(m_Text, NewFont, nWidth)
 
-                hGroupHeightWithScroll = CInt(oSize.Height) + PaddingY * 2
+                nTitleHeightWithScroll = CInt(oSize.Height) + PaddingY * 2
 
             Else
                 Dim sf As StringFormat = GetStringFormat(False)
 
                 Try
                     Dim oSize As System.Drawing.SizeF = e.Graphics.MeasureString(ChrW(32), NewFont, e.WidthWithoutScroll, sf)
-                    bGroupHeightWithoutScroll = CInt(oSize.Height) + PaddingY * 2
+                    nTitleHeightWithoutScroll = CInt(oSize.Height) + PaddingY * 2
 
                 Finally
                     If sf IsNot Nothing Then
@@ -982,7 +982,7 @@ Public Class ExplorerBarGroup
                     End If
                 End Try
 
-                hGroupHeightWithScroll = bGroupHeightWithoutScroll
+                nTitleHeightWithScroll = nTitleHeightWithoutScroll
 
             End If
             If NeedCloseFont Then
@@ -992,21 +992,21 @@ Public Class ExplorerBarGroup
         End If
         ' Titles are never shorter than 24 pixels, so a short font still leaves room for the
         ' 16-pixel button plus padding.
-        If (bGroupHeightWithoutScroll < 24) Then
-            bGroupHeightWithoutScroll = 24
+        If (nTitleHeightWithoutScroll < 24) Then
+            nTitleHeightWithoutScroll = 24
         End If
 
-        If (hGroupHeightWithScroll < 24) Then
-            hGroupHeightWithScroll = 24
+        If (nTitleHeightWithScroll < 24) Then
+            nTitleHeightWithScroll = 24
         End If
-        m_OpenGroupExpandedTextHeight = bGroupHeightWithoutScroll
-        m_OpenGroupCollapsedTextHeight = hGroupHeightWithScroll
+        m_TitleTextHeightWithoutScroll = nTitleHeightWithoutScroll
+        m_TitleTextHeightWithScroll = nTitleHeightWithScroll
         If Me.m_TitleImage IsNot Nothing Then
-            If hGroupHeightWithScroll < ImageSize Then hGroupHeightWithScroll = ImageSize
-            If bGroupHeightWithoutScroll < ImageSize Then bGroupHeightWithoutScroll = ImageSize
+            If nTitleHeightWithScroll < ImageSize Then nTitleHeightWithScroll = ImageSize
+            If nTitleHeightWithoutScroll < ImageSize Then nTitleHeightWithoutScroll = ImageSize
         End If
-        m_CollapsedGroupCollapsedHeight = hGroupHeightWithScroll
-        m_CollapsedGroupExpandedHeight = bGroupHeightWithoutScroll
+        m_TitleHeightWithScroll = nTitleHeightWithScroll
+        m_TitleHeightWithoutScroll = nTitleHeightWithoutScroll
     End Sub
 #End Region
 
