@@ -26,10 +26,10 @@ Namespace Brarevia.NetExplorerBar
 
         <NonSerialized()> Friend _isInitialized As Boolean = False
 
-        <NonSerialized()> Private m_FadeStep As Integer = 255
-        <NonSerialized()> Private m_FadeStepMult As Integer = 0
-        <NonSerialized()> Private m_IsFading As Boolean = False
-        <NonSerialized()> Private m_IsFadingGroup As Boolean = False
+        <NonSerialized()> Private m_Alpha As Integer = 255
+        <NonSerialized()> Private m_AnimationOffset As Integer = 0
+        <NonSerialized()> Private m_IsCollapsing As Boolean = False
+        <NonSerialized()> Private m_IsExpanding As Boolean = False
         <NonSerialized()> Private m_Explorerbar As ExplorerBar = Nothing
         <NonSerialized()> Private m_Focused As Boolean = False
         <NonSerialized()> Private m_HeightWithoutScroll As Integer = 12
@@ -184,7 +184,7 @@ Namespace Brarevia.NetExplorerBar
         ''' </summary>
         Friend Function IsAnimating() As Boolean
 
-            If Not m_IsFadingGroup AndAlso Not m_IsFading Then
+            If Not m_IsExpanding AndAlso Not m_IsCollapsing Then
 
                 Return False
 
@@ -548,16 +548,16 @@ Namespace Brarevia.NetExplorerBar
 
         ''' <summary>
         ''' Height when the vertical scrollbar is hidden. While fading it is m_HeightWithoutScroll +
-        ''' m_FadeStepMult whatever Expanded says. For example, 120 with m_FadeStepMult -40 reports
+        ''' m_AnimationOffset whatever Expanded says. For example, 120 with m_AnimationOffset -40 reports
         ''' 80. When collapsed it is the title height alone.
         ''' </summary>
         Friend Function GetHeightWithoutScroll() As Integer
 
             Dim iRes As Integer = 0
 
-            If m_IsFading OrElse m_IsFadingGroup Then
+            If m_IsCollapsing OrElse m_IsExpanding Then
 
-                iRes = m_HeightWithoutScroll + m_FadeStepMult
+                iRes = m_HeightWithoutScroll + m_AnimationOffset
 
             Else
 
@@ -584,9 +584,9 @@ Namespace Brarevia.NetExplorerBar
 
             Dim iRes As Integer = 0
 
-            If m_IsFadingGroup OrElse m_IsFading Then
+            If m_IsExpanding OrElse m_IsCollapsing Then
 
-                iRes = m_HeightWithScroll + m_FadeStepMult
+                iRes = m_HeightWithScroll + m_AnimationOffset
 
             Else
 
@@ -703,7 +703,7 @@ Namespace Brarevia.NetExplorerBar
 
             ' While fading, iTop stays 0 because the body goes into the animation bitmap, whose
             ' row 0 maps to the bottom of the title.
-            If Not m_IsFadingGroup AndAlso Not m_IsFading Then
+            If Not m_IsExpanding AndAlso Not m_IsCollapsing Then
 
                 iTop = oDp.Top + iCaptBkgHeight
 
@@ -759,11 +759,11 @@ Namespace Brarevia.NetExplorerBar
 
             If Not rGrBkg.IsEmpty Then
 
-                If m_IsFadingGroup OrElse m_IsFading Then
+                If m_IsExpanding OrElse m_IsCollapsing Then
 
-                    ' During a fade the body grows or shrinks by m_FadeStepMult, matching
+                    ' During a fade the body grows or shrinks by m_AnimationOffset, matching
                     ' GetHeightWithScroll and GetHeightWithoutScroll.
-                    rGrBkg.Height = rGrBkg.Height + m_FadeStepMult
+                    rGrBkg.Height = rGrBkg.Height + m_AnimationOffset
 
                 End If
 
@@ -831,7 +831,7 @@ Namespace Brarevia.NetExplorerBar
 
             Dim iCaptBkgHeight As Integer = DoDraw(oDp)
 
-            If m_Expanded OrElse m_IsFadingGroup OrElse m_IsFading Then
+            If m_Expanded OrElse m_IsExpanding OrElse m_IsCollapsing Then
 
                 Dim g As Graphics = oDp.Graphics
                 Dim gg As Graphics = g
@@ -840,7 +840,7 @@ Namespace Brarevia.NetExplorerBar
                 ' the screen. Items draw through oDp.Graphics, so swapping it redirects them too.
                 ' Without a bitmap, everything is drawn straight to the screen and no alpha is
                 ' applied.
-                If m_IsFadingGroup OrElse m_IsFading Then
+                If m_IsExpanding OrElse m_IsCollapsing Then
 
                     If Not oDp.AnimationBitmap Is Nothing Then
 
@@ -872,11 +872,11 @@ Namespace Brarevia.NetExplorerBar
 
                 Dim iTempHeight As Integer = 0
 
-                If m_IsFadingGroup OrElse m_IsFading Then
+                If m_IsExpanding OrElse m_IsCollapsing Then
 
-                    Pos += m_FadeStepMult
+                    Pos += m_AnimationOffset
                     iTempHeight = Pos
-                    oDp.Top = m_FadeStepMult
+                    oDp.Top = m_AnimationOffset
 
                 Else
 
@@ -916,7 +916,7 @@ Namespace Brarevia.NetExplorerBar
 
                 End If
 
-                If m_IsFadingGroup OrElse m_IsFading Then
+                If m_IsExpanding OrElse m_IsCollapsing Then
 
                     oDp.Top += iTempHeight
 
@@ -930,11 +930,11 @@ Namespace Brarevia.NetExplorerBar
 
                         If oDp.ScrollShowing Then
 
-                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemHeight - XMargin * 2, m_HeightWithScroll - m_TitleHeightWithScroll + m_FadeStepMult)
+                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemHeight - XMargin * 2, m_HeightWithScroll - m_TitleHeightWithScroll + m_AnimationOffset)
 
                         Else
 
-                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemHeight - XMargin * 2, m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_FadeStepMult)
+                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemHeight - XMargin * 2, m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_AnimationOffset)
 
                         End If
 
@@ -942,11 +942,11 @@ Namespace Brarevia.NetExplorerBar
 
                         If oDp.ScrollShowing Then
 
-                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemWidth - XMargin * 2, m_HeightWithScroll - m_TitleHeightWithScroll + m_FadeStepMult)
+                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemWidth - XMargin * 2, m_HeightWithScroll - m_TitleHeightWithScroll + m_AnimationOffset)
 
                         Else
 
-                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemWidth - XMargin * 2, m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_FadeStepMult)
+                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemWidth - XMargin * 2, m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_AnimationOffset)
 
                         End If
 
@@ -955,9 +955,9 @@ Namespace Brarevia.NetExplorerBar
                     ' The 5x5 ColorMatrix that will be applied to the image.
                     Dim cm As ColorMatrix
 
-                    ' Identity matrix except the alpha scale m_FadeStep / 255. For example, 255
+                    ' Identity matrix except the alpha scale m_Alpha / 255. For example, 255
                     ' draws the body opaque, 0 hides it, and 128 gives about half opacity.
-                    cm = New ColorMatrix(New Single()() {New Single() {1, 0, 0, 0, 0}, New Single() {0, 1, 0, 0, 0}, New Single() {0, 0, 1, 0, 0}, New Single() {0, 0, 0, m_FadeStep / 255.0F, 0}, New Single() {0, 0, 0, 0, 1}})
+                    cm = New ColorMatrix(New Single()() {New Single() {1, 0, 0, 0, 0}, New Single() {0, 1, 0, 0, 0}, New Single() {0, 0, 1, 0, 0}, New Single() {0, 0, 0, m_Alpha / 255.0F, 0}, New Single() {0, 0, 0, 0, 1}})
 
                     ' The ImageAttributes object that will be passed to the drawing method.
                     Dim ia As New ImageAttributes()
@@ -1318,21 +1318,21 @@ Namespace Brarevia.NetExplorerBar
 
         End Sub
 
-        Friend Sub SetAnimationState(ByVal bIsFadingGroup As Boolean, ByVal bIsFading As Boolean)
+        Friend Sub SetAnimationState(ByVal bIsExpanding As Boolean, ByVal bIsCollapsing As Boolean)
 
-            m_IsFadingGroup = bIsFadingGroup
-            m_IsFading = bIsFading
+            m_IsExpanding = bIsExpanding
+            m_IsCollapsing = bIsCollapsing
 
         End Sub
 
         ''' <summary>
-        ''' m_FadeStepMult is iFading + 1, so iFading 0 gives an offset of 1. iFadingBmp is divided
+        ''' m_AnimationOffset is iOffset + 1, so iOffset 0 gives an offset of 1. iAlpha is divided
         ''' by 255 in Draw, so 255 means opaque.
         ''' </summary>
-        Friend Sub SetPositionAndAlpha(ByVal iFading As Integer, ByVal iFadingBmp As Integer)
+        Friend Sub SetPositionAndAlpha(ByVal iOffset As Integer, ByVal iAlpha As Integer)
 
-            m_FadeStepMult = iFading + 1
-            m_FadeStep = iFadingBmp
+            m_AnimationOffset = iOffset + 1
+            m_Alpha = iAlpha
 
         End Sub
 

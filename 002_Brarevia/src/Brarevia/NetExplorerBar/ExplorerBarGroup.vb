@@ -30,9 +30,9 @@ Public Class ExplorerBarGroup
     ''' This is the opacity, 0 to 255, that Draw applies to the animation bitmap. SetIndent sets it.
     ''' </summary>
     <NonSerialized()> Private m_Alpha As Integer = 255
-    <NonSerialized()> Private m_Phase As Integer = 0
-    <NonSerialized()> Private m_IsAnimated As Boolean = False
-    <NonSerialized()> Private m_Flicker As Boolean = False
+    <NonSerialized()> Private m_AnimationOffset As Integer = 0
+    <NonSerialized()> Private m_IsCollapsing As Boolean = False
+    <NonSerialized()> Private m_IsExpanding As Boolean = False
     <NonSerialized()> Private m_ExplorerBar As ExplorerBar = Nothing
     <NonSerialized()> Private m_Focused As Boolean = False
 
@@ -150,7 +150,7 @@ Public Class ExplorerBarGroup
 
 #Region "IsIdle"
     Friend Function IsIdle() As Boolean
-        If m_Flicker OrElse m_IsAnimated Then Return True
+        If m_IsExpanding OrElse m_IsCollapsing Then Return True
         Return False
     End Function
 #End Region
@@ -524,12 +524,12 @@ Public Class ExplorerBarGroup
 #Region "GetExpandedHeight"
     ''' <summary>
     ''' This is the height used while the scroll bar shows: the open height when expanded, the title
-    ''' height when collapsed. In either animation mode it returns the open height plus m_Phase.
+    ''' height when collapsed. In either animation mode it returns the open height plus m_AnimationOffset.
     ''' </summary>
     Friend Function GetExpandedHeight() As Integer
         Dim IncExpinBarHeight As Integer = 0
-        If Me.m_Flicker OrElse Me.m_IsAnimated Then
-            IncExpinBarHeight = Me.m_HeightWithScroll + Me.m_Phase
+        If Me.m_IsExpanding OrElse Me.m_IsCollapsing Then
+            IncExpinBarHeight = Me.m_HeightWithScroll + Me.m_AnimationOffset
         ElseIf Me.m_Expanded Then
             IncExpinBarHeight = Me.m_HeightWithScroll
         Else
@@ -545,8 +545,8 @@ Public Class ExplorerBarGroup
     ''' </summary>
     Friend Function GetHeight() As Integer
         Dim IncExpinBarHeight As Integer = 0
-        If Me.m_IsAnimated OrElse Me.m_Flicker Then
-            IncExpinBarHeight = Me.m_HeightWithoutScroll + Me.m_Phase
+        If Me.m_IsCollapsing OrElse Me.m_IsExpanding Then
+            IncExpinBarHeight = Me.m_HeightWithoutScroll + Me.m_AnimationOffset
         ElseIf Me.m_Expanded Then
             IncExpinBarHeight = Me.m_HeightWithoutScroll
         Else
@@ -641,7 +641,7 @@ Public Class ExplorerBarGroup
 
         ' While animating, the body is drawn into the animation bitmap starting at row 0, not at
         ' the bar position.
-        If Not Me.m_Flicker AndAlso Not Me.m_IsAnimated Then
+        If Not Me.m_IsExpanding AndAlso Not Me.m_IsCollapsing Then
             itemTop = DrawParams.Top + IncreasedHeight
         End If
 
@@ -664,9 +664,9 @@ Public Class ExplorerBarGroup
         End If
 
         If rect.IsEmpty = False Then
-            If m_Flicker OrElse m_IsAnimated Then
-                ' While animating, the body grows by m_Phase to match GetHeight.
-                rect.Height += m_Phase
+            If m_IsExpanding OrElse m_IsCollapsing Then
+                ' While animating, the body grows by m_AnimationOffset to match GetHeight.
+                rect.Height += m_AnimationOffset
             End If
         End If
 
@@ -726,12 +726,12 @@ Public Class ExplorerBarGroup
 
         ' The body is also painted while animating, so a collapse can still show its shrinking
         ' contents.
-        If Me.m_Expanded OrElse Me.m_Flicker OrElse Me.m_IsAnimated Then
+        If Me.m_Expanded OrElse Me.m_IsExpanding OrElse Me.m_IsCollapsing Then
 
             Dim g As Graphics = DrawParams.Graphics
             Dim gInner As Graphics = g
 
-            If (m_Flicker OrElse m_IsAnimated) Then
+            If (m_IsExpanding OrElse m_IsCollapsing) Then
                 If (DrawParams.AnimationBitmap IsNot Nothing) Then
                     ' While animating, the body and items go into AnimationBitmap through a
                     ' Graphics swapped into DrawParams. That way PaintBackImage and Item.Arrange
@@ -755,12 +755,12 @@ Public Class ExplorerBarGroup
             topOfItemWithoutScroll = defaultTopOfItemsForDefaultScroll + 4    'ItemGroupsMarginHeight = 4
 
             Dim topOfItems As Integer = 0
-            If m_Flicker OrElse m_IsAnimated Then
-                topOfItemWithoutScroll += m_Phase
+            If m_IsExpanding OrElse m_IsCollapsing Then
+                topOfItemWithoutScroll += m_AnimationOffset
                 topOfItems = topOfItemWithoutScroll
-                ' Item tops become bitmap-relative here, beginning at m_Phase instead of the bar
+                ' Item tops become bitmap-relative here, beginning at m_AnimationOffset instead of the bar
                 ' position.
-                DrawParams.Top = m_Phase
+                DrawParams.Top = m_AnimationOffset
             Else
                 DrawParams.Top = topOfItemWithoutScroll
             End If
@@ -787,16 +787,16 @@ Public Class ExplorerBarGroup
 
             ' This turns the bitmap-relative running top back into bar coordinates by adding the
             ' screen offset of the item area.
-            If (Me.m_Flicker OrElse Me.m_IsAnimated) Then DrawParams.Top = DrawParams.Top + topOfItems
+            If (Me.m_IsExpanding OrElse Me.m_IsCollapsing) Then DrawParams.Top = DrawParams.Top + topOfItems
 
             If gInner IsNot g Then
                 'GDI+ doesn't like us to share the same Graphics between two different
                 'bitmaps, so we must dispose the one we created.
                 Dim r As Rectangle
                 If DrawParams.ScrollShowing Then
-                    r = New Rectangle(Leftpadding, defaultTopOfItemsForDefaultScroll, DrawParams.WidthWithScroll - (2 * Leftpadding), m_HeightWithScroll - m_TitleHeightWithScroll + m_Phase)
+                    r = New Rectangle(Leftpadding, defaultTopOfItemsForDefaultScroll, DrawParams.WidthWithScroll - (2 * Leftpadding), m_HeightWithScroll - m_TitleHeightWithScroll + m_AnimationOffset)
                 Else
-                    r = New Rectangle(Leftpadding, defaultTopOfItemsForDefaultScroll, DrawParams.WidthWithoutScroll - (2 * Leftpadding), m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_Phase)
+                    r = New Rectangle(Leftpadding, defaultTopOfItemsForDefaultScroll, DrawParams.WidthWithoutScroll - (2 * Leftpadding), m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_AnimationOffset)
                 End If
 
                 ' This color matrix keeps RGB and scales only alpha by m_Alpha / 255. For example,
@@ -1083,17 +1083,17 @@ Public Class ExplorerBarGroup
     ''' <summary>
     ''' Either flag puts height reporting and drawing into animation mode.
     ''' </summary>
-    Friend Sub SetAnimationFlags(ByVal flicker As Boolean, ByVal isAnimated As Boolean)
-        Me.m_Flicker = flicker
-        m_IsAnimated = isAnimated
+    Friend Sub SetAnimationFlags(ByVal isExpanding As Boolean, ByVal isCollapsing As Boolean)
+        Me.m_IsExpanding = isExpanding
+        m_IsCollapsing = isCollapsing
     End Sub
 #End Region
 
 #Region "SetIndent"
-    Friend Sub SetIndent(ByVal ix As Integer, ByVal alphaValue As Integer)
-        ' m_Phase is ix + 1. GetHeight, GetExpandedHeight, PaintBackImage and Draw add it while
+    Friend Sub SetIndent(ByVal offset As Integer, ByVal alphaValue As Integer)
+        ' m_AnimationOffset is offset + 1. GetHeight, GetExpandedHeight, PaintBackImage and Draw add it while
         ' either animation flag is set.
-        m_Phase = ix + 1
+        m_AnimationOffset = offset + 1
         Me.m_Alpha = alphaValue
     End Sub
 #End Region
