@@ -121,9 +121,9 @@ Namespace Brarevia.NetExplorerBar
             Group.SetParentBar(m_Explorerbar)
 
             'Items
-            For Each IExBarItem As ExplorerBarItem In m_Items
+            For Each BarItem As ExplorerBarItem In m_Items
 
-                Dim NewItem As ExplorerBarItem = CType(IExBarItem.Clone, ExplorerBarItem)
+                Dim NewItem As ExplorerBarItem = CType(BarItem.Clone, ExplorerBarItem)
                 Group.Items.Add(NewItem)
 
             Next
@@ -199,9 +199,9 @@ Namespace Brarevia.NetExplorerBar
         ''' </summary>
         Public Function CanAnimateGroup() As Boolean
 
-            For Each IBarItem As ExplorerBarItem In m_Items
+            For Each BarItem As ExplorerBarItem In m_Items
 
-                If IBarItem.ItemType = ExplorerBarItemTypeEnum.Control Then Return False
+                If BarItem.ItemType = ExplorerBarItemTypeEnum.Control Then Return False
 
             Next
 
@@ -281,11 +281,11 @@ Namespace Brarevia.NetExplorerBar
 
                 ' Centres the 16 px icon vertically. For example, a 24 px title gives an offset of
                 ' 12 - 8 = 4.
-                Dim Top As Integer = (r.Height \ 2) - (ImageSize \ 2)
+                Dim iImageY As Integer = (r.Height \ 2) - (ImageSize \ 2)
 
                 If oDp.RightToLeft Then
 
-                    Dim rPic As New Rectangle(r.Right - 4 - ImageSize, r.Top + Top, ImageSize, ImageSize)
+                    Dim rPic As New Rectangle(r.Right - 4 - ImageSize, r.Top + iImageY, ImageSize, ImageSize)
 
                     ' In right-to-left the chevron sits at the left, so the icon is drawn only if
                     ' more than 24 px remain left of it. Width then shrinks by 24 (16 icon + 4
@@ -303,7 +303,7 @@ Namespace Brarevia.NetExplorerBar
 
                 Else
 
-                    Dim rPic As New Rectangle(r.Left + 4, r.Top + Top, ImageSize, ImageSize)
+                    Dim rPic As New Rectangle(r.Left + 4, r.Top + iImageY, ImageSize, ImageSize)
 
                     ' In left-to-right the chevron sits at the right, so the icon is drawn only
                     ' when there is room left before it. The text then starts 4 px after the icon.
@@ -617,25 +617,25 @@ Namespace Brarevia.NetExplorerBar
 
             Dim bRes As Boolean = False
             Dim XMargin As Integer = m_Explorerbar.GroupsHorizontalMargin
-            Dim XSize As Integer = m_Explorerbar.ClientSize.Width - XMargin
-            Dim Py As Integer
-            Dim Hgt As Integer
+            Dim XRight As Integer = m_Explorerbar.ClientSize.Width - XMargin
+            Dim TitleTop As Integer
+            Dim TitleHeight As Integer
 
             If m_Explorerbar.VScrollBar.Visible Then
 
-                Hgt = m_TitleTextHeightWithScroll
+                TitleHeight = m_TitleTextHeightWithScroll
                 ' With the scrollbar visible, the clickable width loses the scrollbar's width.
-                XSize = XSize - m_Explorerbar.VScrollBar.Width
-                Py = m_Top + (m_TitleHeightWithScroll - m_TitleTextHeightWithScroll)
+                XRight = XRight - m_Explorerbar.VScrollBar.Width
+                TitleTop = m_Top + (m_TitleHeightWithScroll - m_TitleTextHeightWithScroll)
 
             Else
 
-                Hgt = m_TitleHeightWithoutScroll
-                Py = m_Top + (m_TitleHeightWithoutScroll - m_TitleTextHeightWithoutScroll)
+                TitleHeight = m_TitleHeightWithoutScroll
+                TitleTop = m_Top + (m_TitleHeightWithoutScroll - m_TitleTextHeightWithoutScroll)
 
             End If
 
-            If oPt.Y >= Py AndAlso oPt.Y <= Py + Hgt AndAlso oPt.X >= XMargin AndAlso oPt.X <= XSize Then
+            If oPt.Y >= TitleTop AndAlso oPt.Y <= TitleTop + TitleHeight AndAlso oPt.X >= XMargin AndAlso oPt.X <= XRight Then
 
                 bRes = True
 
@@ -692,7 +692,7 @@ Namespace Brarevia.NetExplorerBar
 
         End Sub
 
-        Private Sub DrawBackground(ByVal oDp As DrawParams, ByVal iCaptBkgHeight As Integer)
+        Private Sub DrawBackground(ByVal oDp As DrawParams, ByVal iTitleHeight As Integer)
 
             If m_Explorerbar Is Nothing Then Exit Sub
 
@@ -705,15 +705,15 @@ Namespace Brarevia.NetExplorerBar
             ' row 0 maps to the bottom of the title.
             If Not m_IsExpanding AndAlso Not m_IsCollapsing Then
 
-                iTop = oDp.Top + iCaptBkgHeight
+                iTop = oDp.Top + iTitleHeight
 
             End If
 
             Dim rGrBkg As Rectangle = Rectangle.Empty
             ' Body height is total height minus title height. A group without items is measured to
             ' title height only, so these are 0 and no body is drawn.
-            iBodyHeightWithScroll = m_HeightWithScroll - iCaptBkgHeight
-            iBodyHeightWithoutScroll = m_HeightWithoutScroll - iCaptBkgHeight
+            iBodyHeightWithScroll = m_HeightWithScroll - iTitleHeight
+            iBodyHeightWithoutScroll = m_HeightWithoutScroll - iTitleHeight
 
             If oDp.ScrollShowing Then
 
@@ -829,12 +829,12 @@ Namespace Brarevia.NetExplorerBar
 
             m_Top = oDp.Top
 
-            Dim iCaptBkgHeight As Integer = DoDraw(oDp)
+            Dim iTitleHeight As Integer = DoDraw(oDp)
 
             If m_Expanded OrElse m_IsExpanding OrElse m_IsCollapsing Then
 
                 Dim g As Graphics = oDp.Graphics
-                Dim gg As Graphics = g
+                Dim gInner As Graphics = g
 
                 ' While fading, the body and items are drawn into the animation bitmap instead of
                 ' the screen. Items draw through oDp.Graphics, so swapping it redirects them too.
@@ -844,14 +844,14 @@ Namespace Brarevia.NetExplorerBar
 
                     If Not oDp.AnimationBitmap Is Nothing Then
 
-                        gg = Graphics.FromImage(oDp.AnimationBitmap)
-                        oDp.Graphics = gg
+                        gInner = Graphics.FromImage(oDp.AnimationBitmap)
+                        oDp.Graphics = gInner
 
                     End If
 
                 End If
 
-                DrawBackground(oDp, iCaptBkgHeight)
+                DrawBackground(oDp, iTitleHeight)
 
                 Dim Pos As Integer
 
@@ -865,17 +865,17 @@ Namespace Brarevia.NetExplorerBar
 
                 End If
 
-                Dim iBottom As Integer = Pos
+                Dim iTitleBottom As Integer = Pos
                 ' This 4 px gap above the first item is part of the 8 px that Measure adds per
                 ' group.
                 Pos = Pos + 4
 
-                Dim iTempHeight As Integer = 0
+                Dim iItemsTop As Integer = 0
 
                 If m_IsExpanding OrElse m_IsCollapsing Then
 
                     Pos += m_AnimationOffset
-                    iTempHeight = Pos
+                    iItemsTop = Pos
                     oDp.Top = m_AnimationOffset
 
                 Else
@@ -918,11 +918,11 @@ Namespace Brarevia.NetExplorerBar
 
                 If m_IsExpanding OrElse m_IsCollapsing Then
 
-                    oDp.Top += iTempHeight
+                    oDp.Top += iItemsTop
 
                 End If
 
-                If Not gg Is g Then
+                If Not gInner Is g Then
 
                     Dim rgClip As Rectangle
 
@@ -930,11 +930,11 @@ Namespace Brarevia.NetExplorerBar
 
                         If oDp.ScrollShowing Then
 
-                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemHeight - XMargin * 2, m_HeightWithScroll - m_TitleHeightWithScroll + m_AnimationOffset)
+                            rgClip = New Rectangle(XMargin, iTitleBottom, oDp.ItemHeight - XMargin * 2, m_HeightWithScroll - m_TitleHeightWithScroll + m_AnimationOffset)
 
                         Else
 
-                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemHeight - XMargin * 2, m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_AnimationOffset)
+                            rgClip = New Rectangle(XMargin, iTitleBottom, oDp.ItemHeight - XMargin * 2, m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_AnimationOffset)
 
                         End If
 
@@ -942,11 +942,11 @@ Namespace Brarevia.NetExplorerBar
 
                         If oDp.ScrollShowing Then
 
-                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemWidth - XMargin * 2, m_HeightWithScroll - m_TitleHeightWithScroll + m_AnimationOffset)
+                            rgClip = New Rectangle(XMargin, iTitleBottom, oDp.ItemWidth - XMargin * 2, m_HeightWithScroll - m_TitleHeightWithScroll + m_AnimationOffset)
 
                         Else
 
-                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemWidth - XMargin * 2, m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_AnimationOffset)
+                            rgClip = New Rectangle(XMargin, iTitleBottom, oDp.ItemWidth - XMargin * 2, m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_AnimationOffset)
 
                         End If
 
@@ -966,7 +966,7 @@ Namespace Brarevia.NetExplorerBar
 
                         ia.SetColorMatrix(cm, ColorMatrixFlag.Default, ColorAdjustType.Bitmap)
 
-                        ' Source row 0 of the bitmap is drawn at iBottom, the title's lower edge.
+                        ' Source row 0 of the bitmap is drawn at iTitleBottom, the title's lower edge.
                         ' This is why DrawBackground starts the body at 0 while fading.
                         g.DrawImage(oDp.AnimationBitmap, rgClip, rgClip.Left, 0, rgClip.Width, rgClip.Height, GraphicsUnit.Pixel, ia)
 
@@ -980,12 +980,12 @@ Namespace Brarevia.NetExplorerBar
                     ' Restore the caller's Graphics before disposing the bitmap Graphics, so oDp
                     ' never holds a disposed object.
                     oDp.Graphics = g
-                    gg.Dispose()
+                    gInner.Dispose()
 
                 End If
 
                 g = Nothing
-                gg = Nothing
+                gInner = Nothing
 
             End If
 
@@ -1008,19 +1008,19 @@ Namespace Brarevia.NetExplorerBar
 
             For Idx As Integer = 0 To m_Items.Count - 1
 
-                Dim IItem As ExplorerBarItem = m_Items(Idx)
+                Dim BarItem As ExplorerBarItem = m_Items(Idx)
 
-                If IItem.ItemType = ExplorerBarItemTypeEnum.Control Then
+                If BarItem.ItemType = ExplorerBarItemTypeEnum.Control Then
 
-                    If Not IItem.Control Is Nothing Then
+                    If Not BarItem.Control Is Nothing Then
 
                         If Not m_Expanded OrElse bValue Then
 
-                            IItem.Control.Visible = bValue
+                            BarItem.Control.Visible = bValue
 
                         Else
 
-                            IItem.Control.Top = Integer.MinValue
+                            BarItem.Control.Top = Integer.MinValue
 
                         End If
 
@@ -1030,7 +1030,7 @@ Namespace Brarevia.NetExplorerBar
 
                 If Not bValue Then
 
-                    IItem.Top = Integer.MinValue
+                    BarItem.Top = Integer.MinValue
 
                 End If
 
@@ -1074,14 +1074,14 @@ Namespace Brarevia.NetExplorerBar
 
                     For Idx As Integer = 0 To m_Items.Count - 1
 
-                        Dim IBarItem As ExplorerBarItem = m_Items(Idx)
+                        Dim BarItem As ExplorerBarItem = m_Items(Idx)
 
-                        IBarItem.MeasureItem(oMp)
-                        m_HeightWithScroll = m_HeightWithScroll + IBarItem.HeightWithScroll
-                        m_HeightWithoutScroll = m_HeightWithoutScroll + IBarItem.HeightWithoutScroll
+                        BarItem.MeasureItem(oMp)
+                        m_HeightWithScroll = m_HeightWithScroll + BarItem.HeightWithScroll
+                        m_HeightWithoutScroll = m_HeightWithoutScroll + BarItem.HeightWithoutScroll
                         m_HeightWithScroll = m_HeightWithScroll + m_Explorerbar.ItemsVerticalMargin
                         m_HeightWithoutScroll = m_HeightWithoutScroll + m_Explorerbar.ItemsVerticalMargin
-                        IBarItem = Nothing
+                        BarItem = Nothing
 
                     Next
 
@@ -1147,29 +1147,29 @@ Namespace Brarevia.NetExplorerBar
 
                     r.Width = r.Width - 8
 
-                    Dim iWmin As Integer = r.Width
-                    Dim IFontSize As SizeF = oMp.Graphics.MeasureString(m_Text, oFont, iWmin)
+                    Dim iTextWidth As Integer = r.Width
+                    Dim oTextSize As SizeF = oMp.Graphics.MeasureString(m_Text, oFont, iTextWidth)
                     ' Wrapped text height plus 8 px padding. For example, one 15 px line gives 23,
                     ' raised to 24 below, and two lines give 38.
-                    iTitleHeightWithoutScroll = CInt(IFontSize.Height) + 8
+                    iTitleHeightWithoutScroll = CInt(oTextSize.Height) + 8
                     ' The scrollbar-showing width is adjusted by the difference between the two
                     ' client widths. Text that wraps to more lines there gives a taller
                     ' title with the scrollbar showing.
-                    iWmin = iWmin - (oMp.WidthWithoutScroll - oMp.WidthWithScroll)
-                    IFontSize = oMp.Graphics.MeasureString(m_Text, oFont, iWmin)
-                    iTitleHeightWithScroll = CInt(IFontSize.Height) + 8
+                    iTextWidth = iTextWidth - (oMp.WidthWithoutScroll - oMp.WidthWithScroll)
+                    oTextSize = oMp.Graphics.MeasureString(m_Text, oFont, iTextWidth)
+                    iTitleHeightWithScroll = CInt(oTextSize.Height) + 8
 
                 Else
 
-                    Dim IFontSize As SizeF
+                    Dim oTextSize As SizeF
 
                     Using oFormat As StringFormat = GetStringFormat(False)
 
-                        IFontSize = oMp.Graphics.MeasureString("W", oFont, oMp.WidthWithoutScroll, oFormat)
+                        oTextSize = oMp.Graphics.MeasureString("W", oFont, oMp.WidthWithoutScroll, oFormat)
 
                     End Using
 
-                    iTitleHeightWithoutScroll = CInt(IFontSize.Height) + 8
+                    iTitleHeightWithoutScroll = CInt(oTextSize.Height) + 8
                     iTitleHeightWithScroll = iTitleHeightWithoutScroll
 
                 End If

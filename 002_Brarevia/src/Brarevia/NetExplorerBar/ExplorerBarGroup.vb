@@ -244,7 +244,7 @@ Public Class ExplorerBarGroup
         If Me.m_ExplorerBar Is Nothing Then Return 0
 
         Dim NewFont As Font
-        Dim OldFont As Boolean
+        Dim NeedCloseFont As Boolean
         Dim StringFormat As StringFormat
         Dim Leftpadding As Integer
 
@@ -324,10 +324,10 @@ Public Class ExplorerBarGroup
 
         'gets the font used 
         NewFont = Me.m_Font
-        OldFont = False
+        NeedCloseFont = False
         If NewFont Is Nothing Then
             NewFont = New Font(DrawParams.DefaultFont.FontFamily.Name, DrawParams.DefaultFont.Size, DrawParams.DefaultFont.Style Or FontStyle.Bold)
-            OldFont = True
+            NeedCloseFont = True
         End If
 
         StringFormat = Me.GetStringFormat(DrawParams.RightToLeft)
@@ -362,7 +362,7 @@ Public Class ExplorerBarGroup
         End If
         StringFormat.Dispose()
         ' Only a fallback font created above is disposed. m_Font belongs to the group.
-        If OldFont = True Then NewFont.Dispose()
+        If NeedCloseFont = True Then NewFont.Dispose()
 
         ' Only the width and X of r change above, so this is the full title height.
         Return r.Height
@@ -375,7 +375,7 @@ Public Class ExplorerBarGroup
     ''' flat color when the gradient is off, then draws the border and the arrow button. It returns
     ''' rect.Height unchanged.
     ''' </summary>
-    Private Function DrawRectangleGradientFill(ByVal g As Graphics, ByVal rect As Rectangle, ByVal rightToLeft As Boolean, ByVal expandedState As Boolean, ByVal mouseOver As Boolean, ByVal selected As Boolean, ByVal drawBackground As Boolean) As Integer
+    Private Function DrawRectangleGradientFill(ByVal g As Graphics, ByVal rect As Rectangle, ByVal rightToLeft As Boolean, ByVal expandedState As Boolean, ByVal mouseOver As Boolean, ByVal mouseDown As Boolean, ByVal drawBackground As Boolean) As Integer
 
         ' Draw the gradient background for the group
         If drawBackground Then
@@ -477,7 +477,7 @@ Public Class ExplorerBarGroup
             If mouseOver Then
                 ' The button is sunken while pressed and raised while only hovered. It has no
                 ' border when the mouse is elsewhere.
-                If selected Then
+                If mouseDown Then
                     ControlPaint.DrawBorder3D(g, buttonRect, Border3DStyle.Sunken, Border3DSide.Left Or Border3DSide.Top Or Border3DSide.Right Or Border3DSide.Bottom)
                 Else
                     ControlPaint.DrawBorder3D(g, buttonRect, Border3DStyle.Raised, Border3DSide.Left Or Border3DSide.Top Or Border3DSide.Right Or Border3DSide.Bottom)
@@ -527,15 +527,15 @@ Public Class ExplorerBarGroup
     ''' height when collapsed. In either animation mode it returns the open height plus m_AnimationOffset.
     ''' </summary>
     Friend Function GetExpandedHeight() As Integer
-        Dim IncExpinBarHeight As Integer = 0
+        Dim height As Integer = 0
         If Me.m_IsExpanding OrElse Me.m_IsCollapsing Then
-            IncExpinBarHeight = Me.m_HeightWithScroll + Me.m_AnimationOffset
+            height = Me.m_HeightWithScroll + Me.m_AnimationOffset
         ElseIf Me.m_Expanded Then
-            IncExpinBarHeight = Me.m_HeightWithScroll
+            height = Me.m_HeightWithScroll
         Else
-            IncExpinBarHeight = Me.m_TitleHeightWithScroll
+            height = Me.m_TitleHeightWithScroll
         End If
-        Return IncExpinBarHeight
+        Return height
     End Function
 #End Region
 
@@ -544,15 +544,15 @@ Public Class ExplorerBarGroup
     ''' This is the same as GetExpandedHeight, but with the heights measured for no scroll bar.
     ''' </summary>
     Friend Function GetHeight() As Integer
-        Dim IncExpinBarHeight As Integer = 0
+        Dim height As Integer = 0
         If Me.m_IsCollapsing OrElse Me.m_IsExpanding Then
-            IncExpinBarHeight = Me.m_HeightWithoutScroll + Me.m_AnimationOffset
+            height = Me.m_HeightWithoutScroll + Me.m_AnimationOffset
         ElseIf Me.m_Expanded Then
-            IncExpinBarHeight = Me.m_HeightWithoutScroll
+            height = Me.m_HeightWithoutScroll
         Else
-            IncExpinBarHeight = Me.m_TitleHeightWithoutScroll
+            height = Me.m_TitleHeightWithoutScroll
         End If
-        Return IncExpinBarHeight
+        Return height
     End Function
 #End Region
 
@@ -567,22 +567,22 @@ Public Class ExplorerBarGroup
         If Me.m_ExplorerBar Is Nothing Then Return False
         Dim Result As Boolean = False
         Dim LeftPadding As Integer = Me.m_ExplorerBar.GroupsHorizontalMargin
-        Dim ySkip As Integer = 0
-        Dim RightPadding As Integer = Me.m_ExplorerBar.ClientSize.Width - LeftPadding
+        Dim titleHeight As Integer = 0
+        Dim rightEdge As Integer = Me.m_ExplorerBar.ClientSize.Width - LeftPadding
         ' With the scroll bar visible, the hit band is the text band at the bottom of the title,
         ' and the right edge excludes the scroll bar. Both ends of the band are inclusive. For
         ' example, m_Top 100 with a 24-pixel title and 24-pixel text band hits rows 100 to 124.
         If Me.m_ExplorerBar.VerticalScrollBar.Visible Then
-            ySkip = m_TitleTextHeightWithScroll
-            RightPadding -= Me.m_ExplorerBar.VerticalScrollBar.Width
-            Dim y As Integer = Me.m_Top + (Me.m_TitleHeightWithScroll - Me.m_TitleTextHeightWithScroll)
-            If pt.Y >= y AndAlso pt.Y <= (y + ySkip) AndAlso pt.X >= LeftPadding AndAlso pt.X <= RightPadding Then
+            titleHeight = m_TitleTextHeightWithScroll
+            rightEdge -= Me.m_ExplorerBar.VerticalScrollBar.Width
+            Dim titleTop As Integer = Me.m_Top + (Me.m_TitleHeightWithScroll - Me.m_TitleTextHeightWithScroll)
+            If pt.Y >= titleTop AndAlso pt.Y <= (titleTop + titleHeight) AndAlso pt.X >= LeftPadding AndAlso pt.X <= rightEdge Then
                 Result = True
             End If
         Else
-            ySkip = Me.m_TitleHeightWithoutScroll
-            Dim y As Integer = Me.m_Top + (Me.m_TitleHeightWithoutScroll - Me.m_TitleTextHeightWithoutScroll)
-            If pt.Y >= y AndAlso pt.Y <= (y + ySkip) AndAlso pt.X >= LeftPadding AndAlso pt.X <= (RightPadding) Then
+            titleHeight = Me.m_TitleHeightWithoutScroll
+            Dim titleTop As Integer = Me.m_Top + (Me.m_TitleHeightWithoutScroll - Me.m_TitleTextHeightWithoutScroll)
+            If pt.Y >= titleTop AndAlso pt.Y <= (titleTop + titleHeight) AndAlso pt.X >= LeftPadding AndAlso pt.X <= (rightEdge) Then
                 Result = True
             End If
         End If
@@ -618,10 +618,10 @@ Public Class ExplorerBarGroup
     Private Sub InitMnemonic()
         ' The mnemonic is the character right after the first marker character in m_Text. A marker
         ' in last position, or no marker, gives NullChar.
-        Dim c As Integer = m_Text.IndexOf(ChrW(45))
+        Dim pos As Integer = m_Text.IndexOf(ChrW(45))
 
-        If (c > -1) AndAlso (c < m_Text.Length - 1) Then
-            m_Mnemonic = m_Text.Substring(c + 1, 1).ToCharArray()(0)
+        If (pos > -1) AndAlso (pos < m_Text.Length - 1) Then
+            m_Mnemonic = m_Text.Substring(pos + 1, 1).ToCharArray()(0)
         Else
             m_Mnemonic = ControlChars.NullChar
         End If
@@ -630,7 +630,7 @@ Public Class ExplorerBarGroup
 #End Region
 
 #Region "PaintBackImage"
-    Private Sub PaintBackImage(ByVal DrawParams As DrawParams, ByVal IncreasedHeight As Integer)
+    Private Sub PaintBackImage(ByVal DrawParams As DrawParams, ByVal titleHeight As Integer)
 
         If m_ExplorerBar Is Nothing Then Return
 
@@ -642,7 +642,7 @@ Public Class ExplorerBarGroup
         ' While animating, the body is drawn into the animation bitmap starting at row 0, not at
         ' the bar position.
         If Not Me.m_IsExpanding AndAlso Not Me.m_IsCollapsing Then
-            itemTop = DrawParams.Top + IncreasedHeight
+            itemTop = DrawParams.Top + titleHeight
         End If
 
         ' rect stays Empty when the body height is zero or negative. In that case no fill, border
@@ -651,9 +651,9 @@ Public Class ExplorerBarGroup
 
         ' Determine the display rectangle, accounting for the margins 
         ' of the group container.
-        Dim bodyHeightWithScroll As Integer = m_HeightWithScroll - IncreasedHeight
+        Dim bodyHeightWithScroll As Integer = m_HeightWithScroll - titleHeight
         ' The body height is the open height minus the title height. For example, 74 - 24 = 50.
-        Dim bodyHeightWithoutScroll As Integer = m_HeightWithoutScroll - IncreasedHeight
+        Dim bodyHeightWithoutScroll As Integer = m_HeightWithoutScroll - titleHeight
 
         If (DrawParams.ScrollShowing) Then
             If (bodyHeightWithScroll > 0) Then
@@ -722,7 +722,7 @@ Public Class ExplorerBarGroup
         m_Top = DrawParams.Top
         ' DrawGroupTitle returns the title height. PaintBackImage then places the body directly
         ' below it.
-        Dim GroupHeight As Integer = DrawGroupTitle(DrawParams)
+        Dim titleHeight As Integer = DrawGroupTitle(DrawParams)
 
         ' The body is also painted while animating, so a collapse can still show its shrinking
         ' contents.
@@ -740,29 +740,29 @@ Public Class ExplorerBarGroup
                     DrawParams.Graphics = gInner
                 End If
             End If
-            Me.PaintBackImage(DrawParams, GroupHeight)
+            Me.PaintBackImage(DrawParams, titleHeight)
 
-            Dim topOfItemWithoutScroll As Integer
+            Dim pos As Integer
             If DrawParams.ScrollShowing Then
-                topOfItemWithoutScroll = DrawParams.Top + Me.m_TitleHeightWithScroll
+                pos = DrawParams.Top + Me.m_TitleHeightWithScroll
             Else
-                topOfItemWithoutScroll = DrawParams.Top + Me.m_TitleHeightWithoutScroll
+                pos = DrawParams.Top + Me.m_TitleHeightWithoutScroll
             End If
 
-            Dim defaultTopOfItemsForDefaultScroll As Integer = topOfItemWithoutScroll
+            Dim titleBottom As Integer = pos
             ' These 4 pixels sit between the title and the first item. They come out of the 8
             ' pixels that MeasureHeight adds to the open height.
-            topOfItemWithoutScroll = defaultTopOfItemsForDefaultScroll + 4    'ItemGroupsMarginHeight = 4
+            pos = titleBottom + 4    'ItemGroupsMarginHeight = 4
 
             Dim topOfItems As Integer = 0
             If m_IsExpanding OrElse m_IsCollapsing Then
-                topOfItemWithoutScroll += m_AnimationOffset
-                topOfItems = topOfItemWithoutScroll
+                pos += m_AnimationOffset
+                topOfItems = pos
                 ' Item tops become bitmap-relative here, beginning at m_AnimationOffset instead of the bar
                 ' position.
                 DrawParams.Top = m_AnimationOffset
             Else
-                DrawParams.Top = topOfItemWithoutScroll
+                DrawParams.Top = pos
             End If
 
             ' Draw all items.
@@ -770,16 +770,16 @@ Public Class ExplorerBarGroup
                 Dim Item As ExplorerBarItem = m_Items(ixItem)
                 Item.Arrange(DrawParams)
                 If DrawParams.ScrollShowing Then
-                    topOfItemWithoutScroll = DrawParams.Top + Item.HeightWithScroll
+                    pos = DrawParams.Top + Item.HeightWithScroll
                 Else
-                    topOfItemWithoutScroll = DrawParams.Top + Item.HeightWithoutScroll
+                    pos = DrawParams.Top + Item.HeightWithoutScroll
                 End If
                 Item = Nothing
                 ' Each item advances the running top by its height plus ItemsVerticalMargin. With
                 ' items 20 and 30 pixels high and a margin of 2 from top T, the tops are T and T +
                 ' 22, and the loop ends at T + 54. Dropping the trailing margin then leaves T +
                 ' 52.
-                DrawParams.Top = topOfItemWithoutScroll + m_ExplorerBar.ItemsVerticalMargin
+                DrawParams.Top = pos + m_ExplorerBar.ItemsVerticalMargin
             Next
 
             ' Do not add margins to item paddings if this group contains no items.
@@ -794,9 +794,9 @@ Public Class ExplorerBarGroup
                 'bitmaps, so we must dispose the one we created.
                 Dim r As Rectangle
                 If DrawParams.ScrollShowing Then
-                    r = New Rectangle(Leftpadding, defaultTopOfItemsForDefaultScroll, DrawParams.WidthWithScroll - (2 * Leftpadding), m_HeightWithScroll - m_TitleHeightWithScroll + m_AnimationOffset)
+                    r = New Rectangle(Leftpadding, titleBottom, DrawParams.WidthWithScroll - (2 * Leftpadding), m_HeightWithScroll - m_TitleHeightWithScroll + m_AnimationOffset)
                 Else
-                    r = New Rectangle(Leftpadding, defaultTopOfItemsForDefaultScroll, DrawParams.WidthWithoutScroll - (2 * Leftpadding), m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_AnimationOffset)
+                    r = New Rectangle(Leftpadding, titleBottom, DrawParams.WidthWithoutScroll - (2 * Leftpadding), m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_AnimationOffset)
                 End If
 
                 ' This color matrix keeps RGB and scales only alpha by m_Alpha / 255. For example,
