@@ -285,7 +285,7 @@ Namespace Brarevia.NetExplorerBar
 
                 If oDp.RightToLeft Then
 
-                    Dim rPic As New Rectangle(r.Right - 4 - ImageSize, r.Top + iImageY, ImageSize, ImageSize)
+                    Dim rPic As New Rectangle(r.Right - PaddingX - ImageSize, r.Top + iImageY, ImageSize, ImageSize)
 
                     ' In right-to-left the chevron sits at the left, so the icon is drawn only if
                     ' more than 24 px remain left of it. Width then shrinks by 24 (16 icon + 4
@@ -297,26 +297,26 @@ Namespace Brarevia.NetExplorerBar
 
                     Else
 
-                        r.Width -= 4
+                        r.Width -= PaddingX
 
                     End If
 
                 Else
 
-                    Dim rPic As New Rectangle(r.Left + 4, r.Top + iImageY, ImageSize, ImageSize)
+                    Dim rPic As New Rectangle(r.Left + PaddingX, r.Top + iImageY, ImageSize, ImageSize)
 
                     ' In left-to-right the chevron sits at the right, so the icon is drawn only
                     ' when there is room left before it. The text then starts 4 px after the icon.
                     If rPic.Right < r.Width - ImageSize - 8 Then
 
                         oDp.Graphics.DrawImage(m_TitleImage, rPic)
-                        r.X = rPic.Right + 4
+                        r.X = rPic.Right + PaddingX
                         r.Width -= rPic.Right
 
                     Else
 
-                        r.X = r.X + 4
-                        r.Width -= 4
+                        r.X = r.X + PaddingX
+                        r.Width -= PaddingX
 
                     End If
 
@@ -326,12 +326,12 @@ Namespace Brarevia.NetExplorerBar
 
                 If oDp.RightToLeft Then
 
-                    r.Width -= 4
+                    r.Width -= PaddingX
 
                 Else
 
-                    r.X = r.X + 4
-                    r.Width -= 4
+                    r.X = r.X + PaddingX
+                    r.Width -= PaddingX
 
                 End If
 
@@ -434,12 +434,12 @@ Namespace Brarevia.NetExplorerBar
 
             If bRightToLeft Then
 
-                rIcon.X = rIcon.X + 4
+                rIcon.X = rIcon.X + PaddingX
                 rIcon.Width = ImageSize
 
             Else
 
-                rIcon.X = rIcon.Right - ImageSize - 4
+                rIcon.X = rIcon.Right - ImageSize - PaddingX
                 rIcon.Width = ImageSize
 
             End If
