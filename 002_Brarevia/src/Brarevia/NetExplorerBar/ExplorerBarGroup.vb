@@ -1666,7 +1666,7 @@ Public Class ExplorerBarGroup
             Return m_TitleGradientEnabled
         End Get
         Set(ByVal value As Boolean)
-            If CBool(Me.m_TitleGradientEnabled <> value) Then
+            If Me.m_TitleGradientEnabled <> value Then
                 m_TitleGradientEnabled = value
                 InvalidateBar()
             End If
