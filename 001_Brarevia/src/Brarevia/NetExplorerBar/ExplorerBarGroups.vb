@@ -37,52 +37,52 @@ Namespace Brarevia.NetExplorerBar
             Return Me.m_oNetExplorerBar
         End Function
         Friend Function FindGroupByItem(ByVal oItem As ExplorerBarItem) As ExplorerBarGroup
-            Dim oIteratorGroup As ExplorerBarGroup = Nothing
+            Dim oFoundGroup As ExplorerBarGroup = Nothing
             ' Returns the first group that holds the item, or Nothing when no group does.
-            For Each oNextGroup As ExplorerBarGroup In Me.InnerList
-                If oNextGroup.Items.Contains(oItem) Then
-                    oIteratorGroup = oNextGroup
+            For Each oCurrentGroup As ExplorerBarGroup In Me.InnerList
+                If oCurrentGroup.Items.Contains(oItem) Then
+                    oFoundGroup = oCurrentGroup
                     Exit For
                 End If
             Next
-            Return oIteratorGroup
+            Return oFoundGroup
         End Function
         Friend Function GetNextGroup(ByVal oGroup As ExplorerBarGroup) As ExplorerBarGroup
             Dim nGroupIndex As Integer
-            Dim oNextGroup As ExplorerBarGroup
-            Dim oIteratorGroup As ExplorerBarGroup = Nothing
+            Dim oCurrentGroup As ExplorerBarGroup
+            Dim oNextGroup As ExplorerBarGroup = Nothing
             For nGroupIndex = 0 To Me.InnerList.Count - 1
-                oNextGroup = CType(Me.InnerList(nGroupIndex), ExplorerBarGroup)
+                oCurrentGroup = CType(Me.InnerList(nGroupIndex), ExplorerBarGroup)
                 ' Groups are matched by reference. Nothing is returned when the group is absent or
                 ' is the last one.
-                If Not oNextGroup Is oGroup Then
+                If Not oCurrentGroup Is oGroup Then
                     Continue For
                 Else
                     If nGroupIndex < Me.InnerList.Count - 1 Then
-                        oIteratorGroup = CType(Me.InnerList(nGroupIndex + 1), ExplorerBarGroup)
+                        oNextGroup = CType(Me.InnerList(nGroupIndex + 1), ExplorerBarGroup)
                     End If
                     Exit For
                 End If
             Next
-            Return oIteratorGroup
+            Return oNextGroup
         End Function
         Friend Function GetPreviousGroup(ByVal oGroup As ExplorerBarGroup) As ExplorerBarGroup
             Dim nGroupIndex As Integer
-            Dim oNextGroup As ExplorerBarGroup
-            Dim oIteratorGroup As ExplorerBarGroup = Nothing
+            Dim oCurrentGroup As ExplorerBarGroup
+            Dim oPreviousGroup As ExplorerBarGroup = Nothing
             For nGroupIndex = 0 To Me.InnerList.Count - 1
-                oNextGroup = CType(Me.InnerList(nGroupIndex), ExplorerBarGroup)
-                If Not oNextGroup Is oGroup Then
+                oCurrentGroup = CType(Me.InnerList(nGroupIndex), ExplorerBarGroup)
+                If Not oCurrentGroup Is oGroup Then
                     Continue For
                 Else
                     ' Nothing is returned when the group is absent or is the first one.
                     If nGroupIndex > 0 Then
-                        oIteratorGroup = CType(Me.InnerList(nGroupIndex - 1), ExplorerBarGroup)
+                        oPreviousGroup = CType(Me.InnerList(nGroupIndex - 1), ExplorerBarGroup)
                     End If
                     Exit For
                 End If
             Next
-            Return oIteratorGroup
+            Return oPreviousGroup
         End Function
         Public Function IndexOf(ByVal oGroup As ExplorerBarGroup) As Integer
             Return Me.InnerList.IndexOf(oGroup)
@@ -138,17 +138,17 @@ Namespace Brarevia.NetExplorerBar
             Loop
         End Sub
         Public Sub Dispose() Implements IDisposable.Dispose
-            Me.m_Dispose()
+            Me.PerformDispose()
             GC.SuppressFinalize(Me)
         End Sub
         Public Sub InsertAfter(ByVal oGroup As ExplorerBarGroup, ByVal oNewGroup As ExplorerBarGroup)
-            Dim nItemIndex As Integer = Me.InnerList.IndexOf(oGroup)
-            If nItemIndex > -1 Then
+            Dim nGroupIndex As Integer = Me.InnerList.IndexOf(oGroup)
+            If nGroupIndex > -1 Then
                 ' When the anchor is the last group, the new group is appended through Add.
-                If nItemIndex = Me.InnerList.Count - 1 Then
+                If nGroupIndex = Me.InnerList.Count - 1 Then
                     Me.Add(oNewGroup)
                 Else
-                    Me.InnerList.Insert(nItemIndex + 1, oNewGroup)
+                    Me.InnerList.Insert(nGroupIndex + 1, oNewGroup)
                     oNewGroup.SetParentBar(Me.m_oNetExplorerBar)
                 End If
             Else
@@ -156,9 +156,9 @@ Namespace Brarevia.NetExplorerBar
             End If
         End Sub
         Public Sub InsertBefore(ByVal oGroup As ExplorerBarGroup, ByVal oNewGroup As ExplorerBarGroup)
-            Dim nItemIndex As Integer = Me.InnerList.IndexOf(oGroup)
-            If nItemIndex > -1 Then
-                Me.InnerList.Insert(nItemIndex, oNewGroup)
+            Dim nGroupIndex As Integer = Me.InnerList.IndexOf(oGroup)
+            If nGroupIndex > -1 Then
+                Me.InnerList.Insert(nGroupIndex, oNewGroup)
                 oNewGroup.SetParentBar(Me.m_oNetExplorerBar)
             Else
                 Throw New ArgumentException("Group is not defined in collection.")
@@ -199,7 +199,7 @@ Namespace Brarevia.NetExplorerBar
                 ByVal OldValue As Object, ByVal NewValue As Object)
             CType(NewValue, ExplorerBarGroup).SetParentBar(Me.m_oNetExplorerBar)
         End Sub
-        Private Sub m_Dispose()
+        Private Sub PerformDispose()
             If Not Me.m_oNetExplorerBar Is Nothing Then
                 ' The bar is released before Clear, so groups disposed during Clear no longer
                 ' reach it.

@@ -42,17 +42,17 @@ Public Class ExplorerBarGroups
     End Function
 
     Friend Function FindGroupByItem(ByVal oItem As ExplorerBarItem) As ExplorerBarGroup
-        Dim oExpGr As ExplorerBarGroup = Nothing
+        Dim oFoundGr As ExplorerBarGroup = Nothing
 
         ' Returns the first group whose Items holds oItem, or Nothing when no group does.
         For Each oGr As ExplorerBarGroup In InnerList
             If oGr.Items.Contains(oItem) = True Then
-                oExpGr = oGr
+                oFoundGr = oGr
                 Exit For
             End If
         Next
 
-        Return oExpGr
+        Return oFoundGr
     End Function
 
 
@@ -193,7 +193,7 @@ Public Class ExplorerBarGroups
 
     Public Sub Dispose() Implements IDisposable.Dispose
         ' This empties the collection, so every group still held is disposed.
-        DisposeExp()
+        PerformDispose()
         GC.SuppressFinalize(Me)
     End Sub
 
@@ -312,7 +312,7 @@ Public Class ExplorerBarGroups
         DirectCast(NewValue, ExplorerBarGroup).SetParent(m_oExporerBarContainer)
     End Sub
 
-    Private Sub DisposeExp()
+    Private Sub PerformDispose()
         ' The panel reference is dropped before clearing, so any later OnClearComplete sees
         ' Nothing and skips the relayout.
         If Not m_oExporerBarContainer Is Nothing Then
