@@ -19,8 +19,8 @@ Public Class DrawParams : Implements IDisposable
   Private m_bShowFocusCues As Boolean
   Private m_bShowKeyboardCues As Boolean
   Private m_iTop As Integer
-  Private m_iWidth As Integer
-  Private m_iHeight As Integer
+  Private m_iWidthWithoutScroll As Integer
+  Private m_iWidthWithScroll As Integer
 #End Region
 
 #Region "Constructors"
@@ -30,8 +30,8 @@ Public Class DrawParams : Implements IDisposable
   ''' </summary>
   ''' <param name="oGraphics">The graphics.</param>
   ''' <param name="fDefaultFont">The default font.</param>
-  ''' <param name="iWidth">The width.</param>
-  ''' <param name="iHeight">The height.</param>
+  ''' <param name="iWidthWithoutScroll">The width without the scrollbar.</param>
+  ''' <param name="iWidthWithScroll">The width with the scrollbar showing.</param>
   ''' <param name="bScrollShowing">if set to <c>true</c> [b scroll showing].</param>
   ''' <param name="bDrawGroupsBackground">if set to <c>true</c> [b draw groups background].</param>
   ''' <param name="bRightToLeft">if set to <c>true</c> [b right to left].</param>
@@ -41,8 +41,8 @@ Public Class DrawParams : Implements IDisposable
   ''' <param name="bShowKeyboardCues">if set to <c>true</c> [b show keyboard cues].</param>
   Friend Sub New(ByVal oGraphics As Graphics, _
                  ByVal fDefaultFont As Font, _
-                 ByVal iWidth As Integer, _
-                 ByVal iHeight As Integer, _
+                 ByVal iWidthWithoutScroll As Integer, _
+                 ByVal iWidthWithScroll As Integer, _
                  ByVal bScrollShowing As Boolean, _
                  ByVal bDrawGroupsBackground As Boolean, _
                  ByVal bRightToLeft As Boolean, _
@@ -62,8 +62,8 @@ Public Class DrawParams : Implements IDisposable
     Me.m_bShowFocusCues = bShowFocusCues
     Me.m_bShowKeyboardCues = bShowKeyboardCues
     Me.m_iTop = iTop
-    Me.m_iHeight = iHeight
-    Me.m_iWidth = iWidth
+    Me.m_iWidthWithScroll = iWidthWithScroll
+    Me.m_iWidthWithoutScroll = iWidthWithoutScroll
   End Sub
 
 #End Region
@@ -134,16 +134,16 @@ Public Class DrawParams : Implements IDisposable
   End Property
 
   ''' <summary>
-  ''' Returns the iWidth passed to the constructor, unchanged.
+  ''' Returns the iWidthWithoutScroll passed to the constructor, unchanged.
   ''' </summary>
   Friend ReadOnly Property ItemWidth() As Integer
     Get
-      Return Me.m_iWidth
+      Return Me.m_iWidthWithoutScroll
     End Get
   End Property
   Friend ReadOnly Property ItemHeight() As Integer
     Get
-      Return Me.m_iHeight
+      Return Me.m_iWidthWithScroll
     End Get
   End Property
 #End Region
