@@ -26,23 +26,23 @@ Namespace Brarevia.NetExplorerBar
 
         <NonSerialized()> Friend _isInitialized As Boolean = False
 
-        <NonSerialized()> Private m_FadeStep As Integer = 255
-        <NonSerialized()> Private m_FadeStepMult As Integer = 0
-        <NonSerialized()> Private m_IsFading As Boolean = False
-        <NonSerialized()> Private m_IsFadingGroup As Boolean = False
+        <NonSerialized()> Private m_Alpha As Integer = 255
+        <NonSerialized()> Private m_AnimationOffset As Integer = 0
+        <NonSerialized()> Private m_IsCollapsing As Boolean = False
+        <NonSerialized()> Private m_IsExpanding As Boolean = False
         <NonSerialized()> Private m_Explorerbar As ExplorerBar = Nothing
         <NonSerialized()> Private m_Focused As Boolean = False
-        <NonSerialized()> Private m_HeightExpanded As Integer = 12
-        <NonSerialized()> Private m_HeightNormal As Integer = 12
+        <NonSerialized()> Private m_HeightWithoutScroll As Integer = 12
+        <NonSerialized()> Private m_HeightWithScroll As Integer = 12
         <NonSerialized()> Private m_MnemonicChar As Char = Chr(0)
         <NonSerialized()> Private m_MouseDown As Boolean = False
         <NonSerialized()> Private m_MouseOver As Boolean = False
         <NonSerialized()> Private m_ProcessedBackgroundImage As Image = Nothing
         <NonSerialized()> Private m_Tag As Object = Nothing
-        <NonSerialized()> Private m_TitleHeightExpanded As Integer = 24
-        <NonSerialized()> Private m_TitleHeightNormal As Integer = 24
-        <NonSerialized()> Private m_TitleHeightExpandedLast As Integer = 24
-        <NonSerialized()> Private m_TitleHeightNormalLast As Integer = 24
+        <NonSerialized()> Private m_TitleHeightWithoutScroll As Integer = 24
+        <NonSerialized()> Private m_TitleHeightWithScroll As Integer = 24
+        <NonSerialized()> Private m_TitleTextHeightWithoutScroll As Integer = 24
+        <NonSerialized()> Private m_TitleTextHeightWithScroll As Integer = 24
         <NonSerialized()> Private m_Top As Integer = 0
 
 #End Region
@@ -121,9 +121,9 @@ Namespace Brarevia.NetExplorerBar
             Group.SetParentBar(m_Explorerbar)
 
             'Items
-            For Each IExBarItem As ExplorerBarItem In m_Items
+            For Each BarItem As ExplorerBarItem In m_Items
 
-                Dim NewItem As ExplorerBarItem = CType(IExBarItem.Clone, ExplorerBarItem)
+                Dim NewItem As ExplorerBarItem = CType(BarItem.Clone, ExplorerBarItem)
                 Group.Items.Add(NewItem)
 
             Next
@@ -184,7 +184,7 @@ Namespace Brarevia.NetExplorerBar
         ''' </summary>
         Friend Function IsAnimating() As Boolean
 
-            If Not m_IsFadingGroup AndAlso Not m_IsFading Then
+            If Not m_IsExpanding AndAlso Not m_IsCollapsing Then
 
                 Return False
 
@@ -199,9 +199,9 @@ Namespace Brarevia.NetExplorerBar
         ''' </summary>
         Public Function CanAnimateGroup() As Boolean
 
-            For Each IBarItem As ExplorerBarItem In m_Items
+            For Each BarItem As ExplorerBarItem In m_Items
 
-                If IBarItem.ItemType = ExplorerBarItemTypeEnum.Control Then Return False
+                If BarItem.ItemType = ExplorerBarItemTypeEnum.Control Then Return False
 
             Next
 
@@ -235,11 +235,11 @@ Namespace Brarevia.NetExplorerBar
 
             If oDp.ScrollShowing Then
 
-                r = New Rectangle(XMargin, oDp.Top, oDp.ItemHeight - (XMargin * 2), m_TitleHeightNormal)
+                r = New Rectangle(XMargin, oDp.Top, oDp.ItemHeight - (XMargin * 2), m_TitleHeightWithScroll)
 
             Else
 
-                r = New Rectangle(XMargin, oDp.Top, oDp.ItemWidth - (XMargin * 2), m_TitleHeightExpanded)
+                r = New Rectangle(XMargin, oDp.Top, oDp.ItemWidth - (XMargin * 2), m_TitleHeightWithoutScroll)
 
             End If
 
@@ -281,11 +281,11 @@ Namespace Brarevia.NetExplorerBar
 
                 ' Centres the 16 px icon vertically. For example, a 24 px title gives an offset of
                 ' 12 - 8 = 4.
-                Dim Top As Integer = (r.Height \ 2) - (ImageSize \ 2)
+                Dim iImageY As Integer = (r.Height \ 2) - (ImageSize \ 2)
 
                 If oDp.RightToLeft Then
 
-                    Dim rPic As New Rectangle(r.Right - 4 - ImageSize, r.Top + Top, ImageSize, ImageSize)
+                    Dim rPic As New Rectangle(r.Right - PaddingX - ImageSize, r.Top + iImageY, ImageSize, ImageSize)
 
                     ' In right-to-left the chevron sits at the left, so the icon is drawn only if
                     ' more than 24 px remain left of it. Width then shrinks by 24 (16 icon + 4
@@ -297,26 +297,26 @@ Namespace Brarevia.NetExplorerBar
 
                     Else
 
-                        r.Width -= 4
+                        r.Width -= PaddingX
 
                     End If
 
                 Else
 
-                    Dim rPic As New Rectangle(r.Left + 4, r.Top + Top, ImageSize, ImageSize)
+                    Dim rPic As New Rectangle(r.Left + PaddingX, r.Top + iImageY, ImageSize, ImageSize)
 
                     ' In left-to-right the chevron sits at the right, so the icon is drawn only
                     ' when there is room left before it. The text then starts 4 px after the icon.
                     If rPic.Right < r.Width - ImageSize - 8 Then
 
                         oDp.Graphics.DrawImage(m_TitleImage, rPic)
-                        r.X = rPic.Right + 4
+                        r.X = rPic.Right + PaddingX
                         r.Width -= rPic.Right
 
                     Else
 
-                        r.X = r.X + 4
-                        r.Width -= 4
+                        r.X = r.X + PaddingX
+                        r.Width -= PaddingX
 
                     End If
 
@@ -326,12 +326,12 @@ Namespace Brarevia.NetExplorerBar
 
                 If oDp.RightToLeft Then
 
-                    r.Width -= 4
+                    r.Width -= PaddingX
 
                 Else
 
-                    r.X = r.X + 4
-                    r.Width -= 4
+                    r.X = r.X + PaddingX
+                    r.Width -= PaddingX
 
                 End If
 
@@ -434,12 +434,12 @@ Namespace Brarevia.NetExplorerBar
 
             If bRightToLeft Then
 
-                rIcon.X = rIcon.X + 4
+                rIcon.X = rIcon.X + PaddingX
                 rIcon.Width = ImageSize
 
             Else
 
-                rIcon.X = rIcon.Right - ImageSize - 4
+                rIcon.X = rIcon.Right - ImageSize - PaddingX
                 rIcon.Width = ImageSize
 
             End If
@@ -547,27 +547,27 @@ Namespace Brarevia.NetExplorerBar
         End Function
 
         ''' <summary>
-        ''' Height when the vertical scrollbar is hidden. While fading it is m_HeightExpanded +
-        ''' m_FadeStepMult whatever Expanded says. For example, 120 with m_FadeStepMult -40 reports
+        ''' Height when the vertical scrollbar is hidden. While fading it is m_HeightWithoutScroll +
+        ''' m_AnimationOffset whatever Expanded says. For example, 120 with m_AnimationOffset -40 reports
         ''' 80. When collapsed it is the title height alone.
         ''' </summary>
         Friend Function GetHeightWithoutScroll() As Integer
 
             Dim iRes As Integer = 0
 
-            If m_IsFading OrElse m_IsFadingGroup Then
+            If m_IsCollapsing OrElse m_IsExpanding Then
 
-                iRes = m_HeightExpanded + m_FadeStepMult
+                iRes = m_HeightWithoutScroll + m_AnimationOffset
 
             Else
 
                 If m_Expanded Then
 
-                    iRes = m_HeightExpanded
+                    iRes = m_HeightWithoutScroll
 
                 Else
 
-                    iRes = m_TitleHeightExpanded
+                    iRes = m_TitleHeightWithoutScroll
 
                 End If
 
@@ -578,25 +578,25 @@ Namespace Brarevia.NetExplorerBar
         End Function
 
         ''' <summary>
-        ''' Same rule as GetHeightWithoutScroll, using the "Normal" (scrollbar showing) heights.
+        ''' Same rule as GetHeightWithoutScroll, using the heights measured with the scrollbar showing.
         ''' </summary>
         Friend Function GetHeightWithScroll() As Integer
 
             Dim iRes As Integer = 0
 
-            If m_IsFadingGroup OrElse m_IsFading Then
+            If m_IsExpanding OrElse m_IsCollapsing Then
 
-                iRes = m_HeightNormal + m_FadeStepMult
+                iRes = m_HeightWithScroll + m_AnimationOffset
 
             Else
 
                 If m_Expanded Then
 
-                    iRes = m_HeightNormal
+                    iRes = m_HeightWithScroll
 
                 Else
 
-                    iRes = m_TitleHeightNormal
+                    iRes = m_TitleHeightWithScroll
 
                 End If
 
@@ -617,25 +617,25 @@ Namespace Brarevia.NetExplorerBar
 
             Dim bRes As Boolean = False
             Dim XMargin As Integer = m_Explorerbar.GroupsHorizontalMargin
-            Dim XSize As Integer = m_Explorerbar.ClientSize.Width - XMargin
-            Dim Py As Integer
-            Dim Hgt As Integer
+            Dim XRight As Integer = m_Explorerbar.ClientSize.Width - XMargin
+            Dim TitleTop As Integer
+            Dim TitleHeight As Integer
 
             If m_Explorerbar.VScrollBar.Visible Then
 
-                Hgt = m_TitleHeightNormalLast
+                TitleHeight = m_TitleTextHeightWithScroll
                 ' With the scrollbar visible, the clickable width loses the scrollbar's width.
-                XSize = XSize - m_Explorerbar.VScrollBar.Width
-                Py = m_Top + (m_TitleHeightNormal - m_TitleHeightNormalLast)
+                XRight = XRight - m_Explorerbar.VScrollBar.Width
+                TitleTop = m_Top + (m_TitleHeightWithScroll - m_TitleTextHeightWithScroll)
 
             Else
 
-                Hgt = m_TitleHeightExpanded
-                Py = m_Top + (m_TitleHeightExpanded - m_TitleHeightExpandedLast)
+                TitleHeight = m_TitleHeightWithoutScroll
+                TitleTop = m_Top + (m_TitleHeightWithoutScroll - m_TitleTextHeightWithoutScroll)
 
             End If
 
-            If oPt.Y >= Py AndAlso oPt.Y <= Py + Hgt AndAlso oPt.X >= XMargin AndAlso oPt.X <= XSize Then
+            If oPt.Y >= TitleTop AndAlso oPt.Y <= TitleTop + TitleHeight AndAlso oPt.X >= XMargin AndAlso oPt.X <= XRight Then
 
                 bRes = True
 
@@ -647,13 +647,13 @@ Namespace Brarevia.NetExplorerBar
 
         Friend Function GetCollapsedHeight() As Integer
 
-            Return m_TitleHeightExpanded
+            Return m_TitleHeightWithoutScroll
 
         End Function
 
         Friend Function GetCollapsedHeightWithScroll() As Integer
 
-            Return m_TitleHeightNormal
+            Return m_TitleHeightWithScroll
 
         End Function
 
@@ -692,44 +692,44 @@ Namespace Brarevia.NetExplorerBar
 
         End Sub
 
-        Private Sub DrawBackground(ByVal oDp As DrawParams, ByVal iCaptBkgHeight As Integer)
+        Private Sub DrawBackground(ByVal oDp As DrawParams, ByVal iTitleHeight As Integer)
 
             If m_Explorerbar Is Nothing Then Exit Sub
 
             Dim iTop As Integer = 0
-            Dim iHeightNormal As Integer = 0
-            Dim iHeightExpanded As Integer = 0
+            Dim iBodyHeightWithScroll As Integer = 0
+            Dim iBodyHeightWithoutScroll As Integer = 0
             Dim XMargin As Integer = m_Explorerbar.GroupsHorizontalMargin
 
             ' While fading, iTop stays 0 because the body goes into the animation bitmap, whose
             ' row 0 maps to the bottom of the title.
-            If Not m_IsFadingGroup AndAlso Not m_IsFading Then
+            If Not m_IsExpanding AndAlso Not m_IsCollapsing Then
 
-                iTop = oDp.Top + iCaptBkgHeight
+                iTop = oDp.Top + iTitleHeight
 
             End If
 
             Dim rGrBkg As Rectangle = Rectangle.Empty
             ' Body height is total height minus title height. A group without items is measured to
             ' title height only, so these are 0 and no body is drawn.
-            iHeightNormal = m_HeightNormal - iCaptBkgHeight
-            iHeightExpanded = m_HeightExpanded - iCaptBkgHeight
+            iBodyHeightWithScroll = m_HeightWithScroll - iTitleHeight
+            iBodyHeightWithoutScroll = m_HeightWithoutScroll - iTitleHeight
 
             If oDp.ScrollShowing Then
 
                 If oDp.ScrollShowing Then
 
-                    If iHeightNormal > 0 Then
+                    If iBodyHeightWithScroll > 0 Then
 
-                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemHeight - (XMargin * 2), iHeightNormal)
+                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemHeight - (XMargin * 2), iBodyHeightWithScroll)
 
                     End If
 
                 Else
 
-                    If iHeightExpanded > 0 Then
+                    If iBodyHeightWithoutScroll > 0 Then
 
-                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemHeight - (XMargin * 2), iHeightExpanded)
+                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemHeight - (XMargin * 2), iBodyHeightWithoutScroll)
 
                     End If
 
@@ -739,17 +739,17 @@ Namespace Brarevia.NetExplorerBar
 
                 If oDp.ScrollShowing Then
 
-                    If iHeightNormal > 0 Then
+                    If iBodyHeightWithScroll > 0 Then
 
-                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemWidth - (XMargin * 2), iHeightNormal)
+                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemWidth - (XMargin * 2), iBodyHeightWithScroll)
 
                     End If
 
                 Else
 
-                    If iHeightExpanded > 0 Then
+                    If iBodyHeightWithoutScroll > 0 Then
 
-                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemWidth - (XMargin * 2), iHeightExpanded)
+                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemWidth - (XMargin * 2), iBodyHeightWithoutScroll)
 
                     End If
 
@@ -759,11 +759,11 @@ Namespace Brarevia.NetExplorerBar
 
             If Not rGrBkg.IsEmpty Then
 
-                If m_IsFadingGroup OrElse m_IsFading Then
+                If m_IsExpanding OrElse m_IsCollapsing Then
 
-                    ' During a fade the body grows or shrinks by m_FadeStepMult, matching
+                    ' During a fade the body grows or shrinks by m_AnimationOffset, matching
                     ' GetHeightWithScroll and GetHeightWithoutScroll.
-                    rGrBkg.Height = rGrBkg.Height + m_FadeStepMult
+                    rGrBkg.Height = rGrBkg.Height + m_AnimationOffset
 
                 End If
 
@@ -829,54 +829,54 @@ Namespace Brarevia.NetExplorerBar
 
             m_Top = oDp.Top
 
-            Dim iCaptBkgHeight As Integer = DoDraw(oDp)
+            Dim iTitleHeight As Integer = DoDraw(oDp)
 
-            If m_Expanded OrElse m_IsFadingGroup OrElse m_IsFading Then
+            If m_Expanded OrElse m_IsExpanding OrElse m_IsCollapsing Then
 
                 Dim g As Graphics = oDp.Graphics
-                Dim gg As Graphics = g
+                Dim gInner As Graphics = g
 
                 ' While fading, the body and items are drawn into the animation bitmap instead of
                 ' the screen. Items draw through oDp.Graphics, so swapping it redirects them too.
                 ' Without a bitmap, everything is drawn straight to the screen and no alpha is
                 ' applied.
-                If m_IsFadingGroup OrElse m_IsFading Then
+                If m_IsExpanding OrElse m_IsCollapsing Then
 
                     If Not oDp.AnimationBitmap Is Nothing Then
 
-                        gg = Graphics.FromImage(oDp.AnimationBitmap)
-                        oDp.Graphics = gg
+                        gInner = Graphics.FromImage(oDp.AnimationBitmap)
+                        oDp.Graphics = gInner
 
                     End If
 
                 End If
 
-                DrawBackground(oDp, iCaptBkgHeight)
+                DrawBackground(oDp, iTitleHeight)
 
                 Dim Pos As Integer
 
                 If oDp.ScrollShowing Then
 
-                    Pos = oDp.Top + m_TitleHeightNormal
+                    Pos = oDp.Top + m_TitleHeightWithScroll
 
                 Else
 
-                    Pos = oDp.Top + m_TitleHeightExpanded
+                    Pos = oDp.Top + m_TitleHeightWithoutScroll
 
                 End If
 
-                Dim iBottom As Integer = Pos
+                Dim iTitleBottom As Integer = Pos
                 ' This 4 px gap above the first item is part of the 8 px that Measure adds per
                 ' group.
                 Pos = Pos + 4
 
-                Dim iTempHeight As Integer = 0
+                Dim iItemsTop As Integer = 0
 
-                If m_IsFadingGroup OrElse m_IsFading Then
+                If m_IsExpanding OrElse m_IsCollapsing Then
 
-                    Pos += m_FadeStepMult
-                    iTempHeight = Pos
-                    oDp.Top = m_FadeStepMult
+                    Pos += m_AnimationOffset
+                    iItemsTop = Pos
+                    oDp.Top = m_AnimationOffset
 
                 Else
 
@@ -916,13 +916,13 @@ Namespace Brarevia.NetExplorerBar
 
                 End If
 
-                If m_IsFadingGroup OrElse m_IsFading Then
+                If m_IsExpanding OrElse m_IsCollapsing Then
 
-                    oDp.Top += iTempHeight
+                    oDp.Top += iItemsTop
 
                 End If
 
-                If Not gg Is g Then
+                If Not gInner Is g Then
 
                     Dim rgClip As Rectangle
 
@@ -930,11 +930,11 @@ Namespace Brarevia.NetExplorerBar
 
                         If oDp.ScrollShowing Then
 
-                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemHeight - XMargin * 2, m_HeightNormal - m_TitleHeightNormal + m_FadeStepMult)
+                            rgClip = New Rectangle(XMargin, iTitleBottom, oDp.ItemHeight - XMargin * 2, m_HeightWithScroll - m_TitleHeightWithScroll + m_AnimationOffset)
 
                         Else
 
-                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemHeight - XMargin * 2, m_HeightExpanded - m_TitleHeightExpanded + m_FadeStepMult)
+                            rgClip = New Rectangle(XMargin, iTitleBottom, oDp.ItemHeight - XMargin * 2, m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_AnimationOffset)
 
                         End If
 
@@ -942,11 +942,11 @@ Namespace Brarevia.NetExplorerBar
 
                         If oDp.ScrollShowing Then
 
-                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemWidth - XMargin * 2, m_HeightNormal - m_TitleHeightNormal + m_FadeStepMult)
+                            rgClip = New Rectangle(XMargin, iTitleBottom, oDp.ItemWidth - XMargin * 2, m_HeightWithScroll - m_TitleHeightWithScroll + m_AnimationOffset)
 
                         Else
 
-                            rgClip = New Rectangle(XMargin, iBottom, oDp.ItemWidth - XMargin * 2, m_HeightExpanded - m_TitleHeightExpanded + m_FadeStepMult)
+                            rgClip = New Rectangle(XMargin, iTitleBottom, oDp.ItemWidth - XMargin * 2, m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_AnimationOffset)
 
                         End If
 
@@ -955,9 +955,9 @@ Namespace Brarevia.NetExplorerBar
                     ' The 5x5 ColorMatrix that will be applied to the image.
                     Dim cm As ColorMatrix
 
-                    ' Identity matrix except the alpha scale m_FadeStep / 255. For example, 255
+                    ' Identity matrix except the alpha scale m_Alpha / 255. For example, 255
                     ' draws the body opaque, 0 hides it, and 128 gives about half opacity.
-                    cm = New ColorMatrix(New Single()() {New Single() {1, 0, 0, 0, 0}, New Single() {0, 1, 0, 0, 0}, New Single() {0, 0, 1, 0, 0}, New Single() {0, 0, 0, m_FadeStep / 255.0F, 0}, New Single() {0, 0, 0, 0, 1}})
+                    cm = New ColorMatrix(New Single()() {New Single() {1, 0, 0, 0, 0}, New Single() {0, 1, 0, 0, 0}, New Single() {0, 0, 1, 0, 0}, New Single() {0, 0, 0, m_Alpha / 255.0F, 0}, New Single() {0, 0, 0, 0, 1}})
 
                     ' The ImageAttributes object that will be passed to the drawing method.
                     Dim ia As New ImageAttributes()
@@ -966,7 +966,7 @@ Namespace Brarevia.NetExplorerBar
 
                         ia.SetColorMatrix(cm, ColorMatrixFlag.Default, ColorAdjustType.Bitmap)
 
-                        ' Source row 0 of the bitmap is drawn at iBottom, the title's lower edge.
+                        ' Source row 0 of the bitmap is drawn at iTitleBottom, the title's lower edge.
                         ' This is why DrawBackground starts the body at 0 while fading.
                         g.DrawImage(oDp.AnimationBitmap, rgClip, rgClip.Left, 0, rgClip.Width, rgClip.Height, GraphicsUnit.Pixel, ia)
 
@@ -980,12 +980,12 @@ Namespace Brarevia.NetExplorerBar
                     ' Restore the caller's Graphics before disposing the bitmap Graphics, so oDp
                     ' never holds a disposed object.
                     oDp.Graphics = g
-                    gg.Dispose()
+                    gInner.Dispose()
 
                 End If
 
                 g = Nothing
-                gg = Nothing
+                gInner = Nothing
 
             End If
 
@@ -1008,19 +1008,19 @@ Namespace Brarevia.NetExplorerBar
 
             For Idx As Integer = 0 To m_Items.Count - 1
 
-                Dim IItem As ExplorerBarItem = m_Items(Idx)
+                Dim BarItem As ExplorerBarItem = m_Items(Idx)
 
-                If IItem.ItemType = ExplorerBarItemTypeEnum.Control Then
+                If BarItem.ItemType = ExplorerBarItemTypeEnum.Control Then
 
-                    If Not IItem.Control Is Nothing Then
+                    If Not BarItem.Control Is Nothing Then
 
                         If Not m_Expanded OrElse bValue Then
 
-                            IItem.Control.Visible = bValue
+                            BarItem.Control.Visible = bValue
 
                         Else
 
-                            IItem.Control.Top = Integer.MinValue
+                            BarItem.Control.Top = Integer.MinValue
 
                         End If
 
@@ -1030,7 +1030,7 @@ Namespace Brarevia.NetExplorerBar
 
                 If Not bValue Then
 
-                    IItem.Top = Integer.MinValue
+                    BarItem.Top = Integer.MinValue
 
                 End If
 
@@ -1045,7 +1045,7 @@ Namespace Brarevia.NetExplorerBar
         End Sub
 
         ''' <summary>
-        ''' Fills m_HeightNormal (scrollbar showing) and m_HeightExpanded (scrollbar hidden). A
+        ''' Fills m_HeightWithScroll and m_HeightWithoutScroll. A
         ''' group with no background drawing and empty text gets a zero-height title.
         ''' </summary>
         Friend Sub Measure(ByVal oMp As MeasureItemParams)
@@ -1055,16 +1055,16 @@ Namespace Brarevia.NetExplorerBar
             If Not oMp.DrawGroupsBackground AndAlso _
                 m_Text.Length = 0 Then
 
-                m_TitleHeightNormal = 0
-                m_TitleHeightExpanded = 0
-                m_HeightNormal = 0
-                m_HeightExpanded = 0
+                m_TitleHeightWithScroll = 0
+                m_TitleHeightWithoutScroll = 0
+                m_HeightWithScroll = 0
+                m_HeightWithoutScroll = 0
 
             Else
 
                 CalcHeights(oMp)
-                m_HeightNormal = m_TitleHeightNormal
-                m_HeightExpanded = m_TitleHeightExpanded
+                m_HeightWithScroll = m_TitleHeightWithScroll
+                m_HeightWithoutScroll = m_TitleHeightWithoutScroll
 
             End If
 
@@ -1074,14 +1074,14 @@ Namespace Brarevia.NetExplorerBar
 
                     For Idx As Integer = 0 To m_Items.Count - 1
 
-                        Dim IBarItem As ExplorerBarItem = m_Items(Idx)
+                        Dim BarItem As ExplorerBarItem = m_Items(Idx)
 
-                        IBarItem.MeasureItem(oMp)
-                        m_HeightNormal = m_HeightNormal + IBarItem.HeightWithScroll
-                        m_HeightExpanded = m_HeightExpanded + IBarItem.HeightWithoutScroll
-                        m_HeightNormal = m_HeightNormal + m_Explorerbar.ItemsVerticalMargin
-                        m_HeightExpanded = m_HeightExpanded + m_Explorerbar.ItemsVerticalMargin
-                        IBarItem = Nothing
+                        BarItem.MeasureItem(oMp)
+                        m_HeightWithScroll = m_HeightWithScroll + BarItem.HeightWithScroll
+                        m_HeightWithoutScroll = m_HeightWithoutScroll + BarItem.HeightWithoutScroll
+                        m_HeightWithScroll = m_HeightWithScroll + m_Explorerbar.ItemsVerticalMargin
+                        m_HeightWithoutScroll = m_HeightWithoutScroll + m_Explorerbar.ItemsVerticalMargin
+                        BarItem = Nothing
 
                     Next
 
@@ -1089,8 +1089,8 @@ Namespace Brarevia.NetExplorerBar
                     ' swapped for 8 px, giving 4 px above the first item and 4 px below the last.
                     ' For example, title 24, two items of 20 and margin 2 give 24+20+2+20+2+6 =
                     ' 74.
-                    m_HeightNormal = m_HeightNormal + (8 - m_Explorerbar.ItemsVerticalMargin)
-                    m_HeightExpanded = m_HeightExpanded + (8 - m_Explorerbar.ItemsVerticalMargin)
+                    m_HeightWithScroll = m_HeightWithScroll + (8 - m_Explorerbar.ItemsVerticalMargin)
+                    m_HeightWithoutScroll = m_HeightWithoutScroll + (8 - m_Explorerbar.ItemsVerticalMargin)
 
                 End If
 
@@ -1099,23 +1099,23 @@ Namespace Brarevia.NetExplorerBar
         End Sub
 
         ''' <summary>
-        ''' Title height without scrollbar (m_TitleHeightExpanded) and with scrollbar
-        ''' (m_TitleHeightNormal). Both are never less than 24.
+        ''' Title height without scrollbar (m_TitleHeightWithoutScroll) and with scrollbar
+        ''' (m_TitleHeightWithScroll). Both are never less than 24.
         ''' </summary>
         Private Sub CalcHeights(ByVal oMp As MeasureItemParams)
 
             If m_Explorerbar Is Nothing Then Exit Sub
 
             Const Limit As Integer = 512
-            Dim iHeightNormal As Integer = GetHeightWithScroll()
-            Dim iHeightExpanded As Integer = GetHeightWithoutScroll()
-            Dim BorderImageMinNormal As Integer = 0
-            Dim BorderImageMinExpanded As Integer = 0
+            Dim iHeightWithScroll As Integer = GetHeightWithScroll()
+            Dim iHeightWithoutScroll As Integer = GetHeightWithoutScroll()
+            Dim iTitleHeightWithScroll As Integer = 0
+            Dim iTitleHeightWithoutScroll As Integer = 0
 
             If oMp.DrawGroupsBackground Then
 
-                BorderImageMinNormal = ImageSize
-                BorderImageMinExpanded = BorderImageMinNormal
+                iTitleHeightWithScroll = ImageSize
+                iTitleHeightWithoutScroll = iTitleHeightWithScroll
 
             Else
 
@@ -1147,30 +1147,30 @@ Namespace Brarevia.NetExplorerBar
 
                     r.Width = r.Width - 8
 
-                    Dim iWmin As Integer = r.Width
-                    Dim IFontSize As SizeF = oMp.Graphics.MeasureString(m_Text, oFont, iWmin)
+                    Dim iTextWidth As Integer = r.Width
+                    Dim oTextSize As SizeF = oMp.Graphics.MeasureString(m_Text, oFont, iTextWidth)
                     ' Wrapped text height plus 8 px padding. For example, one 15 px line gives 23,
                     ' raised to 24 below, and two lines give 38.
-                    BorderImageMinExpanded = CInt(IFontSize.Height) + 8
+                    iTitleHeightWithoutScroll = CInt(oTextSize.Height) + 8
                     ' The scrollbar-showing width is adjusted by the difference between the two
-                    ' client widths. Text that wraps to more lines there gives a taller Normal
-                    ' title.
-                    iWmin = iWmin - (oMp.WidthWithoutScroll - oMp.WidthWithScroll)
-                    IFontSize = oMp.Graphics.MeasureString(m_Text, oFont, iWmin)
-                    BorderImageMinNormal = CInt(IFontSize.Height) + 8
+                    ' client widths. Text that wraps to more lines there gives a taller
+                    ' title with the scrollbar showing.
+                    iTextWidth = iTextWidth - (oMp.WidthWithoutScroll - oMp.WidthWithScroll)
+                    oTextSize = oMp.Graphics.MeasureString(m_Text, oFont, iTextWidth)
+                    iTitleHeightWithScroll = CInt(oTextSize.Height) + 8
 
                 Else
 
-                    Dim IFontSize As SizeF
+                    Dim oTextSize As SizeF
 
                     Using oFormat As StringFormat = GetStringFormat(False)
 
-                        IFontSize = oMp.Graphics.MeasureString("W", oFont, oMp.WidthWithoutScroll, oFormat)
+                        oTextSize = oMp.Graphics.MeasureString("W", oFont, oMp.WidthWithoutScroll, oFormat)
 
                     End Using
 
-                    BorderImageMinExpanded = CInt(IFontSize.Height) + 8
-                    BorderImageMinNormal = BorderImageMinExpanded
+                    iTitleHeightWithoutScroll = CInt(oTextSize.Height) + 8
+                    iTitleHeightWithScroll = iTitleHeightWithoutScroll
 
                 End If
 
@@ -1183,41 +1183,41 @@ Namespace Brarevia.NetExplorerBar
 
             End If
 
-            If BorderImageMinExpanded < 24 Then
+            If iTitleHeightWithoutScroll < 24 Then
 
-                BorderImageMinExpanded = 24
+                iTitleHeightWithoutScroll = 24
 
             End If
 
-            If BorderImageMinNormal < 24 Then
+            If iTitleHeightWithScroll < 24 Then
 
-                BorderImageMinNormal = 24
+                iTitleHeightWithScroll = 24
 
             End If
 
             ' Stored before the title-image minimum is applied. IsPointInTitle offsets by the
             ' difference between these and the final heights.
-            m_TitleHeightExpandedLast = BorderImageMinExpanded
-            m_TitleHeightNormalLast = BorderImageMinNormal
+            m_TitleTextHeightWithoutScroll = iTitleHeightWithoutScroll
+            m_TitleTextHeightWithScroll = iTitleHeightWithScroll
 
             If Not m_TitleImage Is Nothing Then
 
-                If BorderImageMinNormal < ImageSize Then
+                If iTitleHeightWithScroll < ImageSize Then
 
-                    BorderImageMinNormal = ImageSize
+                    iTitleHeightWithScroll = ImageSize
 
                 End If
 
-                If BorderImageMinExpanded < ImageSize Then
+                If iTitleHeightWithoutScroll < ImageSize Then
 
-                    BorderImageMinExpanded = ImageSize
+                    iTitleHeightWithoutScroll = ImageSize
 
                 End If
 
             End If
 
-            m_TitleHeightNormal = BorderImageMinNormal
-            m_TitleHeightExpanded = BorderImageMinExpanded
+            m_TitleHeightWithScroll = iTitleHeightWithScroll
+            m_TitleHeightWithoutScroll = iTitleHeightWithoutScroll
 
         End Sub
 
@@ -1318,21 +1318,21 @@ Namespace Brarevia.NetExplorerBar
 
         End Sub
 
-        Friend Sub SetAnimationState(ByVal bIsFadingGroup As Boolean, ByVal bIsFading As Boolean)
+        Friend Sub SetAnimationState(ByVal bIsExpanding As Boolean, ByVal bIsCollapsing As Boolean)
 
-            m_IsFadingGroup = bIsFadingGroup
-            m_IsFading = bIsFading
+            m_IsExpanding = bIsExpanding
+            m_IsCollapsing = bIsCollapsing
 
         End Sub
 
         ''' <summary>
-        ''' m_FadeStepMult is iFading + 1, so iFading 0 gives an offset of 1. iFadingBmp is divided
+        ''' m_AnimationOffset is iOffset + 1, so iOffset 0 gives an offset of 1. iAlpha is divided
         ''' by 255 in Draw, so 255 means opaque.
         ''' </summary>
-        Friend Sub SetPositionAndAlpha(ByVal iFading As Integer, ByVal iFadingBmp As Integer)
+        Friend Sub SetPositionAndAlpha(ByVal iOffset As Integer, ByVal iAlpha As Integer)
 
-            m_FadeStepMult = iFading + 1
-            m_FadeStep = iFadingBmp
+            m_AnimationOffset = iOffset + 1
+            m_Alpha = iAlpha
 
         End Sub
 

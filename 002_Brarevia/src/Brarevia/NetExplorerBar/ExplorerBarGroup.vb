@@ -30,20 +30,20 @@ Public Class ExplorerBarGroup
     ''' This is the opacity, 0 to 255, that Draw applies to the animation bitmap. SetIndent sets it.
     ''' </summary>
     <NonSerialized()> Private m_Alpha As Integer = 255
-    <NonSerialized()> Private m_Phase As Integer = 0
-    <NonSerialized()> Private m_IsAnimated As Boolean = False
-    <NonSerialized()> Private m_Flicker As Boolean = False
+    <NonSerialized()> Private m_AnimationOffset As Integer = 0
+    <NonSerialized()> Private m_IsCollapsing As Boolean = False
+    <NonSerialized()> Private m_IsExpanding As Boolean = False
     <NonSerialized()> Private m_ExplorerBar As ExplorerBar = Nothing
     <NonSerialized()> Private m_Focused As Boolean = False
 
     'Group Size Members
-    <NonSerialized()> Private m_OpenGroupExpandedHeight As Integer = 12
+    <NonSerialized()> Private m_HeightWithoutScroll As Integer = 12
     ''' <summary>
-    ''' This field and m_OpenGroupExpandedHeight hold the full height of the open group, title plus
-    ''' items. MeasureHeight builds the Collapsed one from each item's HeightWithScroll and the
-    ''' Expanded one from HeightWithoutScroll.
+    ''' This field and m_HeightWithoutScroll hold the full height of the open group, title plus
+    ''' items. MeasureHeight builds this one from each item's HeightWithScroll and the
+    ''' other one from HeightWithoutScroll.
     ''' </summary>
-    <NonSerialized()> Private m_OpenGroupCollapsedHeight As Integer = 12
+    <NonSerialized()> Private m_HeightWithScroll As Integer = 12
     <NonSerialized()> Private m_Mnemonic As Char = ControlChars.NullChar
     <NonSerialized()> Private m_MouseDown As Boolean = False
     <NonSerialized()> Private m_MouseOver As Boolean = False
@@ -52,17 +52,17 @@ Public Class ExplorerBarGroup
     <NonSerialized()> Private m_Tag As Object = Nothing
 
     ''' <summary>
-    ''' These two hold the title height only. The Expanded one is measured at WidthWithoutScroll;
-    ''' the Collapsed one is used whenever the scroll bar is showing.
+    ''' These two hold the title height only. The WithoutScroll one is measured at WidthWithoutScroll;
+    ''' the WithScroll one is used whenever the scroll bar is showing.
     ''' </summary>
-    <NonSerialized()> Private m_CollapsedGroupExpandedHeight As Integer = 24
-    <NonSerialized()> Private m_CollapsedGroupCollapsedHeight As Integer = 24
+    <NonSerialized()> Private m_TitleHeightWithoutScroll As Integer = 24
+    <NonSerialized()> Private m_TitleHeightWithScroll As Integer = 24
     ''' <summary>
     ''' These hold the title text band heights, saved by CalculateGroupSizes before the title-image
     ''' clamp. HitTestTitle reads them.
     ''' </summary>
-    <NonSerialized()> Private m_OpenGroupExpandedTextHeight As Integer = 24
-    <NonSerialized()> Private m_OpenGroupCollapsedTextHeight As Integer = 24
+    <NonSerialized()> Private m_TitleTextHeightWithoutScroll As Integer = 24
+    <NonSerialized()> Private m_TitleTextHeightWithScroll As Integer = 24
     ''' <summary>
     ''' Draw sets this to the title's top on every paint. SetItemsVisible(False) parks it at
     ''' Integer.MinValue so HitTestTitle misses until the next Draw.
@@ -150,7 +150,7 @@ Public Class ExplorerBarGroup
 
 #Region "IsIdle"
     Friend Function IsIdle() As Boolean
-        If m_Flicker OrElse m_IsAnimated Then Return True
+        If m_IsExpanding OrElse m_IsCollapsing Then Return True
         Return False
     End Function
 #End Region
@@ -244,7 +244,7 @@ Public Class ExplorerBarGroup
         If Me.m_ExplorerBar Is Nothing Then Return 0
 
         Dim NewFont As Font
-        Dim OldFont As Boolean
+        Dim NeedCloseFont As Boolean
         Dim StringFormat As StringFormat
         Dim Leftpadding As Integer
 
@@ -255,9 +255,9 @@ Public Class ExplorerBarGroup
         If DrawParams.ScrollShowing Then
             ' When the scroll bar shows, the narrower width and the title height measured for that
             ' case are used.
-            r = New Rectangle(Leftpadding, DrawParams.Top, DrawParams.WidthWithScroll - (Leftpadding * 2), m_CollapsedGroupCollapsedHeight)
+            r = New Rectangle(Leftpadding, DrawParams.Top, DrawParams.WidthWithScroll - (Leftpadding * 2), m_TitleHeightWithScroll)
         Else
-            r = New Rectangle(Leftpadding, DrawParams.Top, DrawParams.WidthWithoutScroll - (Leftpadding * 2), m_CollapsedGroupExpandedHeight)
+            r = New Rectangle(Leftpadding, DrawParams.Top, DrawParams.WidthWithoutScroll - (Leftpadding * 2), m_TitleHeightWithoutScroll)
         End If
 
         Dim NeedHeight As Integer = 0
@@ -324,10 +324,10 @@ Public Class ExplorerBarGroup
 
         'gets the font used 
         NewFont = Me.m_Font
-        OldFont = False
+        NeedCloseFont = False
         If NewFont Is Nothing Then
             NewFont = New Font(DrawParams.DefaultFont.FontFamily.Name, DrawParams.DefaultFont.Size, DrawParams.DefaultFont.Style Or FontStyle.Bold)
-            OldFont = True
+            NeedCloseFont = True
         End If
 
         StringFormat = Me.GetStringFormat(DrawParams.RightToLeft)
@@ -362,7 +362,7 @@ Public Class ExplorerBarGroup
         End If
         StringFormat.Dispose()
         ' Only a fallback font created above is disposed. m_Font belongs to the group.
-        If OldFont = True Then NewFont.Dispose()
+        If NeedCloseFont = True Then NewFont.Dispose()
 
         ' Only the width and X of r change above, so this is the full title height.
         Return r.Height
@@ -375,7 +375,7 @@ Public Class ExplorerBarGroup
     ''' flat color when the gradient is off, then draws the border and the arrow button. It returns
     ''' rect.Height unchanged.
     ''' </summary>
-    Private Function DrawRectangleGradientFill(ByVal g As Graphics, ByVal rect As Rectangle, ByVal rightToLeft As Boolean, ByVal expandedState As Boolean, ByVal mouseOver As Boolean, ByVal selected As Boolean, ByVal drawBackground As Boolean) As Integer
+    Private Function DrawRectangleGradientFill(ByVal g As Graphics, ByVal rect As Rectangle, ByVal rightToLeft As Boolean, ByVal expandedState As Boolean, ByVal mouseOver As Boolean, ByVal mouseDown As Boolean, ByVal drawBackground As Boolean) As Integer
 
         ' Draw the gradient background for the group
         If drawBackground Then
@@ -477,7 +477,7 @@ Public Class ExplorerBarGroup
             If mouseOver Then
                 ' The button is sunken while pressed and raised while only hovered. It has no
                 ' border when the mouse is elsewhere.
-                If selected Then
+                If mouseDown Then
                     ControlPaint.DrawBorder3D(g, buttonRect, Border3DStyle.Sunken, Border3DSide.Left Or Border3DSide.Top Or Border3DSide.Right Or Border3DSide.Bottom)
                 Else
                     ControlPaint.DrawBorder3D(g, buttonRect, Border3DStyle.Raised, Border3DSide.Left Or Border3DSide.Top Or Border3DSide.Right Or Border3DSide.Bottom)
@@ -524,18 +524,18 @@ Public Class ExplorerBarGroup
 #Region "GetExpandedHeight"
     ''' <summary>
     ''' This is the height used while the scroll bar shows: the open height when expanded, the title
-    ''' height when collapsed. In either animation mode it returns the open height plus m_Phase.
+    ''' height when collapsed. In either animation mode it returns the open height plus m_AnimationOffset.
     ''' </summary>
     Friend Function GetExpandedHeight() As Integer
-        Dim IncExpinBarHeight As Integer = 0
-        If Me.m_Flicker OrElse Me.m_IsAnimated Then
-            IncExpinBarHeight = Me.m_OpenGroupCollapsedHeight + Me.m_Phase
+        Dim height As Integer = 0
+        If Me.m_IsExpanding OrElse Me.m_IsCollapsing Then
+            height = Me.m_HeightWithScroll + Me.m_AnimationOffset
         ElseIf Me.m_Expanded Then
-            IncExpinBarHeight = Me.m_OpenGroupCollapsedHeight
+            height = Me.m_HeightWithScroll
         Else
-            IncExpinBarHeight = Me.m_CollapsedGroupCollapsedHeight
+            height = Me.m_TitleHeightWithScroll
         End If
-        Return IncExpinBarHeight
+        Return height
     End Function
 #End Region
 
@@ -544,15 +544,15 @@ Public Class ExplorerBarGroup
     ''' This is the same as GetExpandedHeight, but with the heights measured for no scroll bar.
     ''' </summary>
     Friend Function GetHeight() As Integer
-        Dim IncExpinBarHeight As Integer = 0
-        If Me.m_IsAnimated OrElse Me.m_Flicker Then
-            IncExpinBarHeight = Me.m_OpenGroupExpandedHeight + Me.m_Phase
+        Dim height As Integer = 0
+        If Me.m_IsCollapsing OrElse Me.m_IsExpanding Then
+            height = Me.m_HeightWithoutScroll + Me.m_AnimationOffset
         ElseIf Me.m_Expanded Then
-            IncExpinBarHeight = Me.m_OpenGroupExpandedHeight
+            height = Me.m_HeightWithoutScroll
         Else
-            IncExpinBarHeight = Me.m_CollapsedGroupExpandedHeight
+            height = Me.m_TitleHeightWithoutScroll
         End If
-        Return IncExpinBarHeight
+        Return height
     End Function
 #End Region
 
@@ -567,22 +567,22 @@ Public Class ExplorerBarGroup
         If Me.m_ExplorerBar Is Nothing Then Return False
         Dim Result As Boolean = False
         Dim LeftPadding As Integer = Me.m_ExplorerBar.GroupsHorizontalMargin
-        Dim ySkip As Integer = 0
-        Dim RightPadding As Integer = Me.m_ExplorerBar.ClientSize.Width - LeftPadding
+        Dim titleHeight As Integer = 0
+        Dim rightEdge As Integer = Me.m_ExplorerBar.ClientSize.Width - LeftPadding
         ' With the scroll bar visible, the hit band is the text band at the bottom of the title,
         ' and the right edge excludes the scroll bar. Both ends of the band are inclusive. For
         ' example, m_Top 100 with a 24-pixel title and 24-pixel text band hits rows 100 to 124.
         If Me.m_ExplorerBar.VerticalScrollBar.Visible Then
-            ySkip = m_OpenGroupCollapsedTextHeight
-            RightPadding -= Me.m_ExplorerBar.VerticalScrollBar.Width
-            Dim y As Integer = Me.m_Top + (Me.m_CollapsedGroupCollapsedHeight - Me.m_OpenGroupCollapsedTextHeight)
-            If pt.Y >= y AndAlso pt.Y <= (y + ySkip) AndAlso pt.X >= LeftPadding AndAlso pt.X <= RightPadding Then
+            titleHeight = m_TitleTextHeightWithScroll
+            rightEdge -= Me.m_ExplorerBar.VerticalScrollBar.Width
+            Dim titleTop As Integer = Me.m_Top + (Me.m_TitleHeightWithScroll - Me.m_TitleTextHeightWithScroll)
+            If pt.Y >= titleTop AndAlso pt.Y <= (titleTop + titleHeight) AndAlso pt.X >= LeftPadding AndAlso pt.X <= rightEdge Then
                 Result = True
             End If
         Else
-            ySkip = Me.m_CollapsedGroupExpandedHeight
-            Dim y As Integer = Me.m_Top + (Me.m_CollapsedGroupExpandedHeight - Me.m_OpenGroupExpandedTextHeight)
-            If pt.Y >= y AndAlso pt.Y <= (y + ySkip) AndAlso pt.X >= LeftPadding AndAlso pt.X <= (RightPadding) Then
+            titleHeight = Me.m_TitleHeightWithoutScroll
+            Dim titleTop As Integer = Me.m_Top + (Me.m_TitleHeightWithoutScroll - Me.m_TitleTextHeightWithoutScroll)
+            If pt.Y >= titleTop AndAlso pt.Y <= (titleTop + titleHeight) AndAlso pt.X >= LeftPadding AndAlso pt.X <= (rightEdge) Then
                 Result = True
             End If
         End If
@@ -596,13 +596,13 @@ Public Class ExplorerBarGroup
     ''' returns the scroll-bar case.
     ''' </summary>
     Friend Function GetCollapsedHeight() As Integer
-        Return Me.m_CollapsedGroupExpandedHeight
+        Return Me.m_TitleHeightWithoutScroll
     End Function
 #End Region
 
 #Region "GetCollapsedHeightWithScroll"
     Friend Function GetCollapsedHeightWithScroll() As Integer
-        Return Me.m_CollapsedGroupCollapsedHeight
+        Return Me.m_TitleHeightWithScroll
     End Function
 #End Region
 
@@ -618,10 +618,10 @@ Public Class ExplorerBarGroup
     Private Sub InitMnemonic()
         ' The mnemonic is the character right after the first marker character in m_Text. A marker
         ' in last position, or no marker, gives NullChar.
-        Dim c As Integer = m_Text.IndexOf(ChrW(45))
+        Dim pos As Integer = m_Text.IndexOf(ChrW(45))
 
-        If (c > -1) AndAlso (c < m_Text.Length - 1) Then
-            m_Mnemonic = m_Text.Substring(c + 1, 1).ToCharArray()(0)
+        If (pos > -1) AndAlso (pos < m_Text.Length - 1) Then
+            m_Mnemonic = m_Text.Substring(pos + 1, 1).ToCharArray()(0)
         Else
             m_Mnemonic = ControlChars.NullChar
         End If
@@ -630,7 +630,7 @@ Public Class ExplorerBarGroup
 #End Region
 
 #Region "PaintBackImage"
-    Private Sub PaintBackImage(ByVal DrawParams As DrawParams, ByVal IncreasedHeight As Integer)
+    Private Sub PaintBackImage(ByVal DrawParams As DrawParams, ByVal titleHeight As Integer)
 
         If m_ExplorerBar Is Nothing Then Return
 
@@ -641,8 +641,8 @@ Public Class ExplorerBarGroup
 
         ' While animating, the body is drawn into the animation bitmap starting at row 0, not at
         ' the bar position.
-        If Not Me.m_Flicker AndAlso Not Me.m_IsAnimated Then
-            itemTop = DrawParams.Top + IncreasedHeight
+        If Not Me.m_IsExpanding AndAlso Not Me.m_IsCollapsing Then
+            itemTop = DrawParams.Top + titleHeight
         End If
 
         ' rect stays Empty when the body height is zero or negative. In that case no fill, border
@@ -651,22 +651,22 @@ Public Class ExplorerBarGroup
 
         ' Determine the display rectangle, accounting for the margins 
         ' of the group container.
-        Dim normalHeight As Integer = m_OpenGroupCollapsedHeight - IncreasedHeight
+        Dim bodyHeightWithScroll As Integer = m_HeightWithScroll - titleHeight
         ' The body height is the open height minus the title height. For example, 74 - 24 = 50.
-        Dim expandedHeight As Integer = m_OpenGroupExpandedHeight - IncreasedHeight
+        Dim bodyHeightWithoutScroll As Integer = m_HeightWithoutScroll - titleHeight
 
         If (DrawParams.ScrollShowing) Then
-            If (normalHeight > 0) Then
-                rect = New Rectangle(iframe, itemTop, DrawParams.WidthWithScroll - (iframe * 2), normalHeight)
+            If (bodyHeightWithScroll > 0) Then
+                rect = New Rectangle(iframe, itemTop, DrawParams.WidthWithScroll - (iframe * 2), bodyHeightWithScroll)
             End If
-        ElseIf (expandedHeight > 0) Then
-            rect = New Rectangle(iframe, itemTop, DrawParams.WidthWithoutScroll - (iframe * 2), expandedHeight)
+        ElseIf (bodyHeightWithoutScroll > 0) Then
+            rect = New Rectangle(iframe, itemTop, DrawParams.WidthWithoutScroll - (iframe * 2), bodyHeightWithoutScroll)
         End If
 
         If rect.IsEmpty = False Then
-            If m_Flicker OrElse m_IsAnimated Then
-                ' While animating, the body grows by m_Phase to match GetHeight.
-                rect.Height += m_Phase
+            If m_IsExpanding OrElse m_IsCollapsing Then
+                ' While animating, the body grows by m_AnimationOffset to match GetHeight.
+                rect.Height += m_AnimationOffset
             End If
         End If
 
@@ -722,16 +722,16 @@ Public Class ExplorerBarGroup
         m_Top = DrawParams.Top
         ' DrawGroupTitle returns the title height. PaintBackImage then places the body directly
         ' below it.
-        Dim GroupHeight As Integer = DrawGroupTitle(DrawParams)
+        Dim titleHeight As Integer = DrawGroupTitle(DrawParams)
 
         ' The body is also painted while animating, so a collapse can still show its shrinking
         ' contents.
-        If Me.m_Expanded OrElse Me.m_Flicker OrElse Me.m_IsAnimated Then
+        If Me.m_Expanded OrElse Me.m_IsExpanding OrElse Me.m_IsCollapsing Then
 
             Dim g As Graphics = DrawParams.Graphics
             Dim gInner As Graphics = g
 
-            If (m_Flicker OrElse m_IsAnimated) Then
+            If (m_IsExpanding OrElse m_IsCollapsing) Then
                 If (DrawParams.AnimationBitmap IsNot Nothing) Then
                     ' While animating, the body and items go into AnimationBitmap through a
                     ' Graphics swapped into DrawParams. That way PaintBackImage and Item.Arrange
@@ -740,29 +740,29 @@ Public Class ExplorerBarGroup
                     DrawParams.Graphics = gInner
                 End If
             End If
-            Me.PaintBackImage(DrawParams, GroupHeight)
+            Me.PaintBackImage(DrawParams, titleHeight)
 
-            Dim topOfItemWithoutScroll As Integer
+            Dim pos As Integer
             If DrawParams.ScrollShowing Then
-                topOfItemWithoutScroll = DrawParams.Top + Me.m_CollapsedGroupCollapsedHeight
+                pos = DrawParams.Top + Me.m_TitleHeightWithScroll
             Else
-                topOfItemWithoutScroll = DrawParams.Top + Me.m_CollapsedGroupExpandedHeight
+                pos = DrawParams.Top + Me.m_TitleHeightWithoutScroll
             End If
 
-            Dim defaultTopOfItemsForDefaultScroll As Integer = topOfItemWithoutScroll
+            Dim titleBottom As Integer = pos
             ' These 4 pixels sit between the title and the first item. They come out of the 8
             ' pixels that MeasureHeight adds to the open height.
-            topOfItemWithoutScroll = defaultTopOfItemsForDefaultScroll + 4    'ItemGroupsMarginHeight = 4
+            pos = titleBottom + 4    'ItemGroupsMarginHeight = 4
 
             Dim topOfItems As Integer = 0
-            If m_Flicker OrElse m_IsAnimated Then
-                topOfItemWithoutScroll += m_Phase
-                topOfItems = topOfItemWithoutScroll
-                ' Item tops become bitmap-relative here, beginning at m_Phase instead of the bar
+            If m_IsExpanding OrElse m_IsCollapsing Then
+                pos += m_AnimationOffset
+                topOfItems = pos
+                ' Item tops become bitmap-relative here, beginning at m_AnimationOffset instead of the bar
                 ' position.
-                DrawParams.Top = m_Phase
+                DrawParams.Top = m_AnimationOffset
             Else
-                DrawParams.Top = topOfItemWithoutScroll
+                DrawParams.Top = pos
             End If
 
             ' Draw all items.
@@ -770,16 +770,16 @@ Public Class ExplorerBarGroup
                 Dim Item As ExplorerBarItem = m_Items(ixItem)
                 Item.Arrange(DrawParams)
                 If DrawParams.ScrollShowing Then
-                    topOfItemWithoutScroll = DrawParams.Top + Item.HeightWithScroll
+                    pos = DrawParams.Top + Item.HeightWithScroll
                 Else
-                    topOfItemWithoutScroll = DrawParams.Top + Item.HeightWithoutScroll
+                    pos = DrawParams.Top + Item.HeightWithoutScroll
                 End If
                 Item = Nothing
                 ' Each item advances the running top by its height plus ItemsVerticalMargin. With
                 ' items 20 and 30 pixels high and a margin of 2 from top T, the tops are T and T +
                 ' 22, and the loop ends at T + 54. Dropping the trailing margin then leaves T +
                 ' 52.
-                DrawParams.Top = topOfItemWithoutScroll + m_ExplorerBar.ItemsVerticalMargin
+                DrawParams.Top = pos + m_ExplorerBar.ItemsVerticalMargin
             Next
 
             ' Do not add margins to item paddings if this group contains no items.
@@ -787,16 +787,16 @@ Public Class ExplorerBarGroup
 
             ' This turns the bitmap-relative running top back into bar coordinates by adding the
             ' screen offset of the item area.
-            If (Me.m_Flicker OrElse Me.m_IsAnimated) Then DrawParams.Top = DrawParams.Top + topOfItems
+            If (Me.m_IsExpanding OrElse Me.m_IsCollapsing) Then DrawParams.Top = DrawParams.Top + topOfItems
 
             If gInner IsNot g Then
                 'GDI+ doesn't like us to share the same Graphics between two different
                 'bitmaps, so we must dispose the one we created.
                 Dim r As Rectangle
                 If DrawParams.ScrollShowing Then
-                    r = New Rectangle(Leftpadding, defaultTopOfItemsForDefaultScroll, DrawParams.WidthWithScroll - (2 * Leftpadding), m_OpenGroupCollapsedHeight - m_CollapsedGroupCollapsedHeight + m_Phase)
+                    r = New Rectangle(Leftpadding, titleBottom, DrawParams.WidthWithScroll - (2 * Leftpadding), m_HeightWithScroll - m_TitleHeightWithScroll + m_AnimationOffset)
                 Else
-                    r = New Rectangle(Leftpadding, defaultTopOfItemsForDefaultScroll, DrawParams.WidthWithoutScroll - (2 * Leftpadding), m_OpenGroupExpandedHeight - m_CollapsedGroupExpandedHeight + m_Phase)
+                    r = New Rectangle(Leftpadding, titleBottom, DrawParams.WidthWithoutScroll - (2 * Leftpadding), m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_AnimationOffset)
                 End If
 
                 ' This color matrix keeps RGB and scales only alpha by m_Alpha / 255. For example,
@@ -878,14 +878,14 @@ Public Class ExplorerBarGroup
         If e.DrawGroupsBackground = False AndAlso m_Text.Length = 0 Then
             ' Without a drawn background and without text, the title takes no space at all, so
             ' only items occupy the group. This test needs m_Text to be non-Nothing.
-            m_CollapsedGroupCollapsedHeight = 0
-            m_CollapsedGroupExpandedHeight = 0
-            m_OpenGroupCollapsedHeight = 0
-            m_OpenGroupExpandedHeight = 0
+            m_TitleHeightWithScroll = 0
+            m_TitleHeightWithoutScroll = 0
+            m_HeightWithScroll = 0
+            m_HeightWithoutScroll = 0
         Else
             CalculateGroupSizes(e)
-            m_OpenGroupCollapsedHeight = m_CollapsedGroupCollapsedHeight
-            m_OpenGroupExpandedHeight = m_CollapsedGroupExpandedHeight
+            m_HeightWithScroll = m_TitleHeightWithScroll
+            m_HeightWithoutScroll = m_TitleHeightWithoutScroll
         End If
 
         ' With no items, the open heights equal the title heights. PaintBackImage then finds a
@@ -899,19 +899,19 @@ Public Class ExplorerBarGroup
                 Dim Item As ExplorerBarItem = m_Items(i)
                 Item.MeasureItem(e)
                 ' Add the height of the item.
-                m_OpenGroupCollapsedHeight += Item.HeightWithScroll
-                m_OpenGroupExpandedHeight += Item.HeightWithoutScroll
+                m_HeightWithScroll += Item.HeightWithScroll
+                m_HeightWithoutScroll += Item.HeightWithoutScroll
                 ' Add the explorer bar item margin.
-                m_OpenGroupCollapsedHeight += m_ExplorerBar.ItemsVerticalMargin
-                m_OpenGroupExpandedHeight += m_ExplorerBar.ItemsVerticalMargin
+                m_HeightWithScroll += m_ExplorerBar.ItemsVerticalMargin
+                m_HeightWithoutScroll += m_ExplorerBar.ItemsVerticalMargin
                 Item = Nothing
             Next
 
 
             ' The last item's margin is replaced by 8 pixels of padding. For example, a 24-pixel
             ' title, two 20-pixel items and margin 2 give 24 + 22 + 22 + 6 = 74.
-            m_OpenGroupCollapsedHeight += (8 - m_ExplorerBar.ItemsVerticalMargin)
-            m_OpenGroupExpandedHeight += (8 - m_ExplorerBar.ItemsVerticalMargin)
+            m_HeightWithScroll += (8 - m_ExplorerBar.ItemsVerticalMargin)
+            m_HeightWithoutScroll += (8 - m_ExplorerBar.ItemsVerticalMargin)
         End If
 
     End Sub
@@ -921,14 +921,14 @@ Public Class ExplorerBarGroup
     Private Sub CalculateGroupSizes(ByVal e As MeasureItemParams)
         If m_ExplorerBar Is Nothing Then Return
 
-        Dim bGroupHeightWithoutScroll As Integer = 0
-        Dim hGroupHeightWithScroll As Integer = 0
+        Dim nTitleHeightWithoutScroll As Integer = 0
+        Dim nTitleHeightWithScroll As Integer = 0
 
         ' With DrawGroupsBackground the title isn't measured. Its height starts at ImageSize, and
         ' the 24-pixel minimum below then applies.
         If e.DrawGroupsBackground Then
-            hGroupHeightWithScroll = ImageSize
-            bGroupHeightWithoutScroll = hGroupHeightWithScroll
+            nTitleHeightWithScroll = ImageSize
+            nTitleHeightWithoutScroll = nTitleHeightWithScroll
         Else
 
             Dim NeedCloseFont As Boolean
@@ -960,21 +960,21 @@ Public Class ExplorerBarGroup
                 ' The measured text height is rounded, then PaddingY is added above and below. For
                 ' example, a 30-pixel wrapped title gives 38; a 15-pixel one gives 23, which the
                 ' minimum raises to 24.
-                bGroupHeightWithoutScroll = CInt(oSize.Height) + PaddingY * 2
+                nTitleHeightWithoutScroll = CInt(oSize.Height) + PaddingY * 2
 
                 ' The title is measured a second time, with the width shifted by the difference
                 ' between the two widths, for the scroll-bar-showing height.
                 nWidth -= e.WidthWithoutScroll - e.WidthWithScroll
                 oSize = e.Graphics.MeasureString(m_Text, NewFont, nWidth)
 
-                hGroupHeightWithScroll = CInt(oSize.Height) + PaddingY * 2
+                nTitleHeightWithScroll = CInt(oSize.Height) + PaddingY * 2
 
             Else
                 Dim sf As StringFormat = GetStringFormat(False)
 
                 Try
                     Dim oSize As System.Drawing.SizeF = e.Graphics.MeasureString(ChrW(32), NewFont, e.WidthWithoutScroll, sf)
-                    bGroupHeightWithoutScroll = CInt(oSize.Height) + PaddingY * 2
+                    nTitleHeightWithoutScroll = CInt(oSize.Height) + PaddingY * 2
 
                 Finally
                     If sf IsNot Nothing Then
@@ -982,7 +982,7 @@ Public Class ExplorerBarGroup
                     End If
                 End Try
 
-                hGroupHeightWithScroll = bGroupHeightWithoutScroll
+                nTitleHeightWithScroll = nTitleHeightWithoutScroll
 
             End If
             If NeedCloseFont Then
@@ -992,21 +992,21 @@ Public Class ExplorerBarGroup
         End If
         ' Titles are never shorter than 24 pixels, so a short font still leaves room for the
         ' 16-pixel button plus padding.
-        If (bGroupHeightWithoutScroll < 24) Then
-            bGroupHeightWithoutScroll = 24
+        If (nTitleHeightWithoutScroll < 24) Then
+            nTitleHeightWithoutScroll = 24
         End If
 
-        If (hGroupHeightWithScroll < 24) Then
-            hGroupHeightWithScroll = 24
+        If (nTitleHeightWithScroll < 24) Then
+            nTitleHeightWithScroll = 24
         End If
-        m_OpenGroupExpandedTextHeight = bGroupHeightWithoutScroll
-        m_OpenGroupCollapsedTextHeight = hGroupHeightWithScroll
+        m_TitleTextHeightWithoutScroll = nTitleHeightWithoutScroll
+        m_TitleTextHeightWithScroll = nTitleHeightWithScroll
         If Me.m_TitleImage IsNot Nothing Then
-            If hGroupHeightWithScroll < ImageSize Then hGroupHeightWithScroll = ImageSize
-            If bGroupHeightWithoutScroll < ImageSize Then bGroupHeightWithoutScroll = ImageSize
+            If nTitleHeightWithScroll < ImageSize Then nTitleHeightWithScroll = ImageSize
+            If nTitleHeightWithoutScroll < ImageSize Then nTitleHeightWithoutScroll = ImageSize
         End If
-        m_CollapsedGroupCollapsedHeight = hGroupHeightWithScroll
-        m_CollapsedGroupExpandedHeight = bGroupHeightWithoutScroll
+        m_TitleHeightWithScroll = nTitleHeightWithScroll
+        m_TitleHeightWithoutScroll = nTitleHeightWithoutScroll
     End Sub
 #End Region
 
@@ -1083,17 +1083,17 @@ Public Class ExplorerBarGroup
     ''' <summary>
     ''' Either flag puts height reporting and drawing into animation mode.
     ''' </summary>
-    Friend Sub SetAnimationFlags(ByVal flicker As Boolean, ByVal isAnimated As Boolean)
-        Me.m_Flicker = flicker
-        m_IsAnimated = isAnimated
+    Friend Sub SetAnimationFlags(ByVal isExpanding As Boolean, ByVal isCollapsing As Boolean)
+        Me.m_IsExpanding = isExpanding
+        m_IsCollapsing = isCollapsing
     End Sub
 #End Region
 
 #Region "SetIndent"
-    Friend Sub SetIndent(ByVal ix As Integer, ByVal alphaValue As Integer)
-        ' m_Phase is ix + 1. GetHeight, GetExpandedHeight, PaintBackImage and Draw add it while
+    Friend Sub SetIndent(ByVal offset As Integer, ByVal alphaValue As Integer)
+        ' m_AnimationOffset is offset + 1. GetHeight, GetExpandedHeight, PaintBackImage and Draw add it while
         ' either animation flag is set.
-        m_Phase = ix + 1
+        m_AnimationOffset = offset + 1
         Me.m_Alpha = alphaValue
     End Sub
 #End Region
@@ -1666,7 +1666,7 @@ Public Class ExplorerBarGroup
             Return m_TitleGradientEnabled
         End Get
         Set(ByVal value As Boolean)
-            If CBool(Me.m_TitleGradientEnabled <> value) Then
+            If Me.m_TitleGradientEnabled <> value Then
                 m_TitleGradientEnabled = value
                 InvalidateBar()
             End If
