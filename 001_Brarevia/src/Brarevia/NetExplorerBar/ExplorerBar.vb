@@ -436,7 +436,7 @@ Public Class ExplorerBar
     ''' <summary>
     ''' Returns True only when focus came from the keyboard.
     ''' </summary>
-    Friend Function IsMouseFocus() As Boolean
+    Friend Function IsKeyboardFocusActive() As Boolean
         Return _focusSource = FocusSource.Keyboard
     End Function
 

@@ -257,7 +257,7 @@ Namespace Brarevia.NetExplorerBar
 
             End If
 
-            If m_Explorerbar.IsMouseFocus() Then
+            If m_Explorerbar.IsKeyboardFocusActive() Then
 
                 If m_Focused Then
 

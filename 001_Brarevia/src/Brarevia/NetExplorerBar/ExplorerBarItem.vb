@@ -583,7 +583,7 @@ Namespace Brarevia.NetExplorerBar
 
                             ' The focus rectangle is drawn only when the bar reports mouse focus.
                             ' Its size comes from the measured text, not from the whole row.
-                            If (m_Focused AndAlso m_ExplorerBar.IsMouseFocus()) Then
+                            If (m_Focused AndAlso m_ExplorerBar.IsKeyboardFocusActive()) Then
 
                                 Dim rectFocused As New Rectangle(rect.Location, TextSize.ToSize())
                                 ControlPaint.DrawFocusRectangle(dp.Graphics, rectFocused)
