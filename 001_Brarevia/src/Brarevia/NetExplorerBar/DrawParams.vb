@@ -136,12 +136,12 @@ Public Class DrawParams : Implements IDisposable
   ''' <summary>
   ''' Returns the iWidthWithoutScroll passed to the constructor, unchanged.
   ''' </summary>
-  Friend ReadOnly Property ItemWidth() As Integer
+  Friend ReadOnly Property WidthWithoutScroll() As Integer
     Get
       Return Me.m_iWidthWithoutScroll
     End Get
   End Property
-  Friend ReadOnly Property ItemHeight() As Integer
+  Friend ReadOnly Property WidthWithScroll() As Integer
     Get
       Return Me.m_iWidthWithScroll
     End Get

@@ -235,11 +235,11 @@ Namespace Brarevia.NetExplorerBar
 
             If oDp.ScrollShowing Then
 
-                r = New Rectangle(XMargin, oDp.Top, oDp.ItemHeight - (XMargin * 2), m_TitleHeightWithScroll)
+                r = New Rectangle(XMargin, oDp.Top, oDp.WidthWithScroll - (XMargin * 2), m_TitleHeightWithScroll)
 
             Else
 
-                r = New Rectangle(XMargin, oDp.Top, oDp.ItemWidth - (XMargin * 2), m_TitleHeightWithoutScroll)
+                r = New Rectangle(XMargin, oDp.Top, oDp.WidthWithoutScroll - (XMargin * 2), m_TitleHeightWithoutScroll)
 
             End If
 
@@ -721,7 +721,7 @@ Namespace Brarevia.NetExplorerBar
 
                     If iBodyHeightWithScroll > 0 Then
 
-                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemHeight - (XMargin * 2), iBodyHeightWithScroll)
+                        rGrBkg = New Rectangle(XMargin, iTop, oDp.WidthWithScroll - (XMargin * 2), iBodyHeightWithScroll)
 
                     End If
 
@@ -729,7 +729,7 @@ Namespace Brarevia.NetExplorerBar
 
                     If iBodyHeightWithoutScroll > 0 Then
 
-                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemHeight - (XMargin * 2), iBodyHeightWithoutScroll)
+                        rGrBkg = New Rectangle(XMargin, iTop, oDp.WidthWithScroll - (XMargin * 2), iBodyHeightWithoutScroll)
 
                     End If
 
@@ -741,7 +741,7 @@ Namespace Brarevia.NetExplorerBar
 
                     If iBodyHeightWithScroll > 0 Then
 
-                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemWidth - (XMargin * 2), iBodyHeightWithScroll)
+                        rGrBkg = New Rectangle(XMargin, iTop, oDp.WidthWithoutScroll - (XMargin * 2), iBodyHeightWithScroll)
 
                     End If
 
@@ -749,7 +749,7 @@ Namespace Brarevia.NetExplorerBar
 
                     If iBodyHeightWithoutScroll > 0 Then
 
-                        rGrBkg = New Rectangle(XMargin, iTop, oDp.ItemWidth - (XMargin * 2), iBodyHeightWithoutScroll)
+                        rGrBkg = New Rectangle(XMargin, iTop, oDp.WidthWithoutScroll - (XMargin * 2), iBodyHeightWithoutScroll)
 
                     End If
 
@@ -930,11 +930,11 @@ Namespace Brarevia.NetExplorerBar
 
                         If oDp.ScrollShowing Then
 
-                            rgClip = New Rectangle(XMargin, iTitleBottom, oDp.ItemHeight - XMargin * 2, m_HeightWithScroll - m_TitleHeightWithScroll + m_AnimationOffset)
+                            rgClip = New Rectangle(XMargin, iTitleBottom, oDp.WidthWithScroll - XMargin * 2, m_HeightWithScroll - m_TitleHeightWithScroll + m_AnimationOffset)
 
                         Else
 
-                            rgClip = New Rectangle(XMargin, iTitleBottom, oDp.ItemHeight - XMargin * 2, m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_AnimationOffset)
+                            rgClip = New Rectangle(XMargin, iTitleBottom, oDp.WidthWithScroll - XMargin * 2, m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_AnimationOffset)
 
                         End If
 
@@ -942,11 +942,11 @@ Namespace Brarevia.NetExplorerBar
 
                         If oDp.ScrollShowing Then
 
-                            rgClip = New Rectangle(XMargin, iTitleBottom, oDp.ItemWidth - XMargin * 2, m_HeightWithScroll - m_TitleHeightWithScroll + m_AnimationOffset)
+                            rgClip = New Rectangle(XMargin, iTitleBottom, oDp.WidthWithoutScroll - XMargin * 2, m_HeightWithScroll - m_TitleHeightWithScroll + m_AnimationOffset)
 
                         Else
 
-                            rgClip = New Rectangle(XMargin, iTitleBottom, oDp.ItemWidth - XMargin * 2, m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_AnimationOffset)
+                            rgClip = New Rectangle(XMargin, iTitleBottom, oDp.WidthWithoutScroll - XMargin * 2, m_HeightWithoutScroll - m_TitleHeightWithoutScroll + m_AnimationOffset)
 
                         End If
 

@@ -437,10 +437,10 @@ Namespace Brarevia.NetExplorerBar
             m_Control.Top = Me.Top
             m_Control.Left = Me.GetMargin()
             If (dp.ScrollShowing) Then
-                m_Control.Width = dp.ItemHeight - margin * 2
+                m_Control.Width = dp.WidthWithScroll - margin * 2
             Else
 
-                m_Control.Width = dp.ItemWidth - margin * 2
+                m_Control.Width = dp.WidthWithoutScroll - margin * 2
             End If
             m_Control.Visible = True
         End Sub
@@ -457,11 +457,11 @@ Namespace Brarevia.NetExplorerBar
 
             Dim rect As Rectangle
             If (dp.ScrollShowing) Then
-                rect = New Rectangle(margin, dp.Top, dp.ItemHeight - margin * 2, HeightWithScroll)
+                rect = New Rectangle(margin, dp.Top, dp.WidthWithScroll - margin * 2, HeightWithScroll)
 
             Else
 
-                rect = New Rectangle(margin, dp.Top, dp.ItemWidth - margin * 2, HeightWithoutScroll)
+                rect = New Rectangle(margin, dp.Top, dp.WidthWithoutScroll - margin * 2, HeightWithoutScroll)
             End If
 
             '  //Draw hotlight
