@@ -582,7 +582,7 @@ Partial Public Class ExplorerBar
         Dim endScroll As Integer = 0
 
         If oGrp.Expanded Then
-            If bVisible Then startScroll = oGrp.GetExpandedHeight() Else startScroll = oGrp.GetHeight()
+            If bVisible Then startScroll = oGrp.GetHeightWithScroll() Else startScroll = oGrp.GetHeightWithoutScroll()
             If bVisible Then
                 endScroll = oGrp.GetCollapsedHeightWithScroll()
             Else
@@ -593,7 +593,7 @@ Partial Public Class ExplorerBar
         Else
             If bVisible Then startScroll = oGrp.GetCollapsedHeightWithScroll() Else startScroll = oGrp.GetCollapsedHeight()
             oGrp.SetExpandedState(True)
-            If bVisible Then endScroll = oGrp.GetExpandedHeight() Else endScroll = oGrp.GetHeight()
+            If bVisible Then endScroll = oGrp.GetHeightWithScroll() Else endScroll = oGrp.GetHeightWithoutScroll()
         End If
 
         iSign = Math.Sign(endScroll - startScroll)
@@ -622,10 +622,10 @@ Partial Public Class ExplorerBar
                     iHeight = iHeight + iStep
                     If iSign > 0 Then
                         iAlpha = 255 * (iHeight - startScroll) \ (endScroll - startScroll)
-                        oGrp.SetIndent(iHeight - endScroll, iAlpha)
+                        oGrp.SetPositionAndAlpha(iHeight - endScroll, iAlpha)
                     Else
                         iAlpha = 255 * (iHeight - endScroll) \ (startScroll - endScroll)
-                        oGrp.SetIndent(iHeight - startScroll, iAlpha)
+                        oGrp.SetPositionAndAlpha(iHeight - startScroll, iAlpha)
                     End If
                     Me.Invalidate()
                     Me.Update()
@@ -707,9 +707,9 @@ Partial Public Class ExplorerBar
                 If (oGroup.Top < VerticalScrollBar.Position) Then
                     VerticalScrollBar.Position = oGroup.Top - m_iGroupsVerticalMargin
                     Me.Invalidate()
-                ElseIf oGroup.Top + oGroup.GetExpandedHeight() > Me.ClientRectangle.Height + VerticalScrollBar.Position Then
-                    If oGroup.GetExpandedHeight() < Me.ClientRectangle.Height Then
-                        VerticalScrollBar.Position = (oGroup.Top + oGroup.GetExpandedHeight()) - Me.ClientRectangle.Height
+                ElseIf oGroup.Top + oGroup.GetHeightWithScroll() > Me.ClientRectangle.Height + VerticalScrollBar.Position Then
+                    If oGroup.GetHeightWithScroll() < Me.ClientRectangle.Height Then
+                        VerticalScrollBar.Position = (oGroup.Top + oGroup.GetHeightWithScroll()) - Me.ClientRectangle.Height
                         Me.Invalidate()
                     Else
                         VerticalScrollBar.Position = oGroup.Top - m_iGroupsVerticalMargin
@@ -1104,9 +1104,9 @@ Partial Public Class ExplorerBar
             If Not m_bDrawGroupsBackground Then
                 For Each oGrp In m_Groupes
                     If oParams.ScrollShowing Then
-                        iHeight = iHeight + oGrp.GetExpandedHeight()
+                        iHeight = iHeight + oGrp.GetHeightWithScroll()
                     Else
-                        iHeight = iHeight + oGrp.GetHeight()
+                        iHeight = iHeight + oGrp.GetHeightWithoutScroll()
                     End If
                     iHeight = iHeight + m_iGroupsVerticalMargin
                 Next
@@ -1116,9 +1116,9 @@ Partial Public Class ExplorerBar
             For iIndex = 0 To m_Groupes.Count - 1
                 oGrp = m_Groupes(iIndex)
                 If oParams.ScrollShowing Then
-                    iHeight = oGrp.GetExpandedHeight()
+                    iHeight = oGrp.GetHeightWithScroll()
                 Else
-                    iHeight = oGrp.GetHeight()
+                    iHeight = oGrp.GetHeightWithoutScroll()
                 End If
                 If iTop < oRect.Height AndAlso iTop + iHeight >= 0 Then
                     oGrp.Draw(oParams)
@@ -1162,8 +1162,8 @@ Partial Public Class ExplorerBar
         If (m_Groupes IsNot Nothing) AndAlso (m_Groupes.Count > 0) Then
             For Each oGrp As ExplorerBarGroup In m_Groupes
                 If oGrp.Expanded Then
-                    iDrawHeight = iDrawHeight + oGrp.GetExpandedHeight()
-                    iDrawHeightWONS = iDrawHeightWONS + oGrp.GetHeight()
+                    iDrawHeight = iDrawHeight + oGrp.GetHeightWithScroll()
+                    iDrawHeightWONS = iDrawHeightWONS + oGrp.GetHeightWithoutScroll()
                 Else
                     iDrawHeight = iDrawHeight + oGrp.GetCollapsedHeightWithScroll()
                     iDrawHeightWONS = iDrawHeightWONS + oGrp.GetCollapsedHeight()

@@ -23,11 +23,11 @@ Public Class ExplorerBarGroup
     ''' <summary>
     ''' Binary deserialization doesn't run field initializers, so every NonSerialized field starts
     ''' as zero, False or Nothing on a deserialized group. That includes m_Alpha and the measured
-    ''' heights. SetParent, MeasureHeight, Draw and SetIndent fill these fields again.
+    ''' heights. SetParent, MeasureHeight, Draw and SetPositionAndAlpha fill these fields again.
     ''' </summary>
     <NonSerialized()> Friend _initialized As Boolean = False
     ''' <summary>
-    ''' This is the opacity, 0 to 255, that Draw applies to the animation bitmap. SetIndent sets it.
+    ''' This is the opacity, 0 to 255, that Draw applies to the animation bitmap. SetPositionAndAlpha sets it.
     ''' </summary>
     <NonSerialized()> Private m_Alpha As Integer = 255
     <NonSerialized()> Private m_AnimationOffset As Integer = 0
@@ -148,8 +148,8 @@ Public Class ExplorerBarGroup
 #Enable Warning BC42019
 #End Region
 
-#Region "IsIdle"
-    Friend Function IsIdle() As Boolean
+#Region "IsAnimating"
+    Friend Function IsAnimating() As Boolean
         If m_IsExpanding OrElse m_IsCollapsing Then Return True
         Return False
     End Function
@@ -521,12 +521,12 @@ Public Class ExplorerBarGroup
     End Function
 #End Region
 
-#Region "GetExpandedHeight"
+#Region "GetHeightWithScroll"
     ''' <summary>
     ''' This is the height used while the scroll bar shows: the open height when expanded, the title
     ''' height when collapsed. In either animation mode it returns the open height plus m_AnimationOffset.
     ''' </summary>
-    Friend Function GetExpandedHeight() As Integer
+    Friend Function GetHeightWithScroll() As Integer
         Dim height As Integer = 0
         If Me.m_IsExpanding OrElse Me.m_IsCollapsing Then
             height = Me.m_HeightWithScroll + Me.m_AnimationOffset
@@ -539,11 +539,11 @@ Public Class ExplorerBarGroup
     End Function
 #End Region
 
-#Region "GetHeight"
+#Region "GetHeightWithoutScroll"
     ''' <summary>
-    ''' This is the same as GetExpandedHeight, but with the heights measured for no scroll bar.
+    ''' This is the same as GetHeightWithScroll, but with the heights measured for no scroll bar.
     ''' </summary>
-    Friend Function GetHeight() As Integer
+    Friend Function GetHeightWithoutScroll() As Integer
         Dim height As Integer = 0
         If Me.m_IsCollapsing OrElse Me.m_IsExpanding Then
             height = Me.m_HeightWithoutScroll + Me.m_AnimationOffset
@@ -665,7 +665,7 @@ Public Class ExplorerBarGroup
 
         If rect.IsEmpty = False Then
             If m_IsExpanding OrElse m_IsCollapsing Then
-                ' While animating, the body grows by m_AnimationOffset to match GetHeight.
+                ' While animating, the body grows by m_AnimationOffset to match GetHeightWithoutScroll.
                 rect.Height += m_AnimationOffset
             End If
         End If
@@ -1089,9 +1089,9 @@ Public Class ExplorerBarGroup
     End Sub
 #End Region
 
-#Region "SetIndent"
-    Friend Sub SetIndent(ByVal offset As Integer, ByVal alphaValue As Integer)
-        ' m_AnimationOffset is offset + 1. GetHeight, GetExpandedHeight, PaintBackImage and Draw add it while
+#Region "SetPositionAndAlpha"
+    Friend Sub SetPositionAndAlpha(ByVal offset As Integer, ByVal alphaValue As Integer)
+        ' m_AnimationOffset is offset + 1. GetHeightWithoutScroll, GetHeightWithScroll, PaintBackImage and Draw add it while
         ' either animation flag is set.
         m_AnimationOffset = offset + 1
         Me.m_Alpha = alphaValue
