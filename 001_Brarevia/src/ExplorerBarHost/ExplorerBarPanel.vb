@@ -81,7 +81,7 @@ Partial Friend Class ExplorerBarPanel
     MyBase.OnGotFocus(e)
 
     If Me.m_oExplorerBar Is Nothing = False Then
-      ' Gaining focus is reported to the bar as a click on this host.
+      ' Gaining focus is reported to the bar, which picks the element to focus.
       Me.m_oExplorerBar.HandleHostFocus(Me)
     End If
 

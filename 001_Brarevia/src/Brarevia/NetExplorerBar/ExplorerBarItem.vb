@@ -981,7 +981,7 @@ Namespace Brarevia.NetExplorerBar
                     If (Not m_Control Is Nothing) Then
                         If (m_Control.CanFocus) Then
 
-                            Dim bRet As Boolean = m_Control.Focus()
+                            m_Control.Focus()
                         End If
                     End If
                 End If

@@ -897,9 +897,9 @@ Namespace Brarevia.NetExplorerBar
             MyBase.OnMouseWheel(e)
             Dim horizontal As Boolean = (SmTrackBarOrientation = Orientation.Horizontal)
             If e.Delta > 0 Then
-                Dim b As Boolean = ProcessDialogKey(If(horizontal, Keys.Left, Keys.Up))
+                ProcessDialogKey(If(horizontal, Keys.Left, Keys.Up))
             ElseIf e.Delta < 0 Then
-                Dim b As Boolean = ProcessDialogKey(If(horizontal, Keys.Right, Keys.Down))
+                ProcessDialogKey(If(horizontal, Keys.Right, Keys.Down))
             End If
         End Sub
 

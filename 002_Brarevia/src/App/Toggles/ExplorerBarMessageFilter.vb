@@ -56,7 +56,7 @@ Friend Class ExplorerBarMessageFilter
                     ' SendMessage runs the bar's handler synchronously. Returning True stops
                     ' normal dispatch, so the wheel is not handled twice. Other messages fall
                     ' through with the default False.
-                    Dim res As Integer = SendMessage(_Bar.Handle, m.Msg, m.WParam, m.LParam)
+                    SendMessage(_Bar.Handle, m.Msg, m.WParam, m.LParam)
                     Return True
                 End If
             End If
