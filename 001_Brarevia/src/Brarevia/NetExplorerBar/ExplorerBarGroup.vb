@@ -24,7 +24,7 @@ Namespace Brarevia.NetExplorerBar
         Private Const PaddingX As Integer = 4
         Private Const PaddingY As Integer = 4
 
-        <NonSerialized()> Friend _isInitialized As Boolean = False
+        <NonSerialized()> Friend m_NeedsDefaultText As Boolean = False
 
         <NonSerialized()> Private m_Alpha As Integer = 255
         <NonSerialized()> Private m_AnimationOffset As Integer = 0
@@ -141,7 +141,7 @@ Namespace Brarevia.NetExplorerBar
             ' Every constructor creates the item collection. Clone, Draw and SetParentBar use it
             ' without a null check. It is Nothing only after dispose.
             m_Items = New ExplorerBarItems()
-            _isInitialized = True
+            m_NeedsDefaultText = True
 
         End Sub
 

@@ -177,9 +177,9 @@ Namespace Brarevia.NetExplorerBar
         Protected Overrides Sub OnInsert(ByVal index As Integer, ByVal value As Object)
             MyBase.OnInsert(index, value)
             Dim oGroup As ExplorerBarGroup = CType(value, ExplorerBarGroup)
-            If oGroup._isInitialized Then
+            If oGroup.m_NeedsDefaultText Then
                 ' Resetting the flag means a group gets a default name at most once.
-                oGroup._isInitialized = False
+                oGroup.m_NeedsDefaultText = False
                 If oGroup.Text = "" Then
                     oGroup.Text = "Group " + (Me.Count + 1).ToString
                 End If

@@ -25,7 +25,7 @@ Public Class ExplorerBarGroup
     ''' as zero, False or Nothing on a deserialized group. That includes m_Alpha and the measured
     ''' heights. SetParent, MeasureHeight, Draw and SetPositionAndAlpha fill these fields again.
     ''' </summary>
-    <NonSerialized()> Friend _initialized As Boolean = False
+    <NonSerialized()> Friend m_NeedsDefaultText As Boolean = False
     ''' <summary>
     ''' This is the opacity, 0 to 255, that Draw applies to the animation bitmap. SetPositionAndAlpha sets it.
     ''' </summary>
@@ -104,7 +104,7 @@ Public Class ExplorerBarGroup
     ''' </summary>
     Public Sub New()
         m_Items = New ExplorerBarItems
-        _initialized = True
+        m_NeedsDefaultText = True
     End Sub
 
     ''' <summary>

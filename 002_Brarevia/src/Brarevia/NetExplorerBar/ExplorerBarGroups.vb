@@ -268,8 +268,8 @@ Public Class ExplorerBarGroups
             ' The default name is given at most once per group, because the flag is reset here.
             ' The number is Count + 1 taken before the insert, so with 2 groups present an unnamed
             ' new group gets the default text followed by "3".
-            If ._initialized = True Then
-                ._initialized = False
+            If .m_NeedsDefaultText = True Then
+                .m_NeedsDefaultText = False
                 If .Text = "" Then _
                     .Text = ND_Strings.get_DefaultGroupText() & (Me.Count + 1).ToString()
             End If
